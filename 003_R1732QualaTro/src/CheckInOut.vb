@@ -1,0 +1,6 @@
+''' <summary>
+''' No behaviour of its own beyond the designer-generated form setup.
+''' </summary>
+Public Class CheckInOut
+
+End Class
