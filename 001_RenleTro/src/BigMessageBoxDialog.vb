@@ -209,10 +209,10 @@ Friend Class BigMessageBoxDialog
 
     Private Shared Function GetTextRightToLeft(ByVal Options As MessageBoxOptions) As RightToLeft
         If (Options And MessageBoxOptions.RtlReading) <> 0 Then
-            Return Windows.Forms.RightToLeft.Yes
+            Return System.Windows.Forms.RightToLeft.Yes
         Else
             ' Inherit makes the label follow the form's RightToLeft setting.
-            Return Windows.Forms.RightToLeft.Inherit
+            Return System.Windows.Forms.RightToLeft.Inherit
         End If
     End Function
 

@@ -63,7 +63,7 @@ Public MustInherit Class ODBCConnectionManager
           ' returned.
           If ex.Errors.Count > 0 AndAlso ex.Errors(0).NativeError = 1205 AndAlso RetryCount < 2 Then
             ' Deadlock victim, 1st retry, wait 200-500 ms and retry.
-            Threading.Thread.Sleep(New System.Random().Next(200, 500))
+            System.Threading.Thread.Sleep(New System.Random().Next(200, 500))
             Retry = True
           Else
             LogException(ex, CmdText)
@@ -94,7 +94,7 @@ Public MustInherit Class ODBCConnectionManager
         Catch ex As OdbcException
           If ex.Errors.Count > 0 AndAlso ex.Errors(0).NativeError = 1205 AndAlso RetryCount < 2 Then
             ' Deadlock victim, 1st retry, wait 200-500 ms and retry.
-            Threading.Thread.Sleep(New System.Random().Next(200, 500))
+            System.Threading.Thread.Sleep(New System.Random().Next(200, 500))
             Retry = True
           Else
             LogException(ex, CmdText)
@@ -233,18 +233,18 @@ Public MustInherit Class ODBCConnectionManager
   Public Sub LogException(Ex As Exception, CmdText As String)
     Dim OdbcExp As OdbcException = TryCast(Ex, OdbcException)
     If OdbcExp IsNot Nothing Then
-      Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): OdbcException: Count={1}", Threading.Thread.CurrentThread.Name, OdbcExp.Errors.Count)
+      Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): OdbcException: Count={1}", System.Threading.Thread.CurrentThread.Name, OdbcExp.Errors.Count)
       Dim Ofs As Integer = 0
       For Each oe As OdbcError In OdbcExp.Errors
-        Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): OdbcException: {1}, SQLState={2}, NativeError={3}, Message={4}", Threading.Thread.CurrentThread.Name, Ofs, oe.SQLState, oe.NativeError, oe.Message)
+        Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): OdbcException: {1}, SQLState={2}, NativeError={3}, Message={4}", System.Threading.Thread.CurrentThread.Name, Ofs, oe.SQLState, oe.NativeError, oe.Message)
         Ofs += 1
       Next
       If CmdText IsNot Nothing Then
-        Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): OdbcException: ODBC Command = '{1}'", Threading.Thread.CurrentThread.Name, CmdText)
+        Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): OdbcException: ODBC Command = '{1}'", System.Threading.Thread.CurrentThread.Name, CmdText)
       End If
     Else
       ' Log none Odbc exceptions.
-      Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): Exception: {1}", Threading.Thread.CurrentThread.Name, Ex.Message)
+      Logger.AppLogger.LogMsg(Logger.LogLevel.Error, "ODBCConnectionManager ({0}): Exception: {1}", System.Threading.Thread.CurrentThread.Name, Ex.Message)
     End If
   End Sub
 End Class

@@ -105,6 +105,21 @@ Namespace Logger
         ''' </remarks>
         Configuration = 5
 
+        ' Other names that callers use for the levels above.
+        Fatal = Critical
+        Crit = Critical
+        ERR = [Error]
+        ERR_MSG = [Error]
+        Errors = [Error]
+        Exception = [Error]
+        WARN = Warning
+        Important = Warning
+        Log = Information
+        Normal = Information
+        Message = Information
+        Trace = Configuration
+        Debug = Configuration
+        EXTDEBUG = Configuration
 
     End Enum
 

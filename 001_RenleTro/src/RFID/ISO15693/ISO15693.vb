@@ -123,6 +123,7 @@ Namespace RFID.ISO15693
         OneSlot = &H20
         OptionFlagNotSet = &H0
         OptionFlagSet = &H40
+        FlagDefault = &H0
     End Enum
 
     <Flags()> _

@@ -84,7 +84,7 @@ Namespace RFID.ISO15693
     End Property
 
     Public Overrides Function ToString() As String
-      Return String.Format("{0:X2}h {1:X2}h: {2}", CByte(Flags), CmdId, mData.AsString(Of Byte)("X2", " "))
+      Return String.Format("{0:X2}h {1:X2}h: {2}", CByte(Flags), CmdId, mData.AsString("X2", " "))
     End Function
 
 #End Region

@@ -75,7 +75,7 @@ Namespace RFID.ISO15693
     Public Overrides Function ToString() As String
       ' Error replies carry no data, so the error code is printed instead.
       If (IsError = False) Then
-        Return String.Format("{0:X2}h: {1}", CByte(mResponseFlags), mData.AsString(Of Byte)("X2", " "))
+        Return String.Format("{0:X2}h: {1}", CByte(mResponseFlags), mData.AsString("X2", " "))
       End If
 
       Return String.Format("{0:X2}h: {1:X2}h", CByte(mResponseFlags), CByte(ErrId))

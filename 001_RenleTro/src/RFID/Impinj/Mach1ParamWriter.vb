@@ -187,37 +187,37 @@ Namespace RFID.Impinj
         ''' The id goes first so the reader can peek it. The reader then skips one byte and reads
         ''' the value, so the value's type must be the one the parser expects for that id.
         ''' </summary>
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As Byte)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As Byte)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As UInt16)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As UInt16)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As UInt32)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As UInt32)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As UInt64)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As UInt64)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
 
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As SByte)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As SByte)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As Int16)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As Int16)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As Int32)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As Int32)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
-        Public Sub WriteOptFix(ByVal ParamId As Byte, ByVal value As Int64)
-            bw.Write(ParamId)
+        Public Sub WriteOptFix(ByVal ParamId As Integer, ByVal value As Int64)
+            bw.Write(CByte(ParamId))
             bw.Write(value)
         End Sub
 

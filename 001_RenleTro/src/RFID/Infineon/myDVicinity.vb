@@ -76,7 +76,7 @@ Namespace RFID.Infineon
 		Private Shared Function BuildRead(UID As UInt64, PageAddress As Byte, WithUID As Boolean) As ISO15693Command
 			' Every request starts with HighSpeed only. Addressed is ORed in later, so any flags
 			' set here are kept.
-			Dim Cmd As New ISO15693Command(RequestFlags.HighSpeed)
+			Dim Cmd As New ISO15693Command(RequestFlags.HighDataRate)
 			Cmd.CmdId = CustomCommandId ' set as custom, Infineon command Id is part of data
 
 			Dim writer As New RenleTro.Utility.ByteWriter(True)
@@ -105,7 +105,7 @@ Namespace RFID.Infineon
 		End Function
 
 		Private Shared Function BuildWrite(UID As UInt64, PageAddress As Byte, Data As Byte(), WithUID As Boolean) As ISO15693Command
-			Dim Cmd As New ISO15693Command(RequestFlags.HighSpeed)
+			Dim Cmd As New ISO15693Command(RequestFlags.HighDataRate)
 			Cmd.CmdId = CustomCommandId ' set as custom, Infineon command Id is part of data
 
 			Dim writer As New ByteWriter(True)
@@ -135,7 +135,7 @@ Namespace RFID.Infineon
 		End Function
 
 		Private Shared Function BuildWriteByte(UID As UInt64, PageAddress As Byte, ByteAddress As Byte, Data As Byte, WithUID As Boolean) As ISO15693Command
-			Dim Cmd As New ISO15693Command(RequestFlags.HighSpeed)
+			Dim Cmd As New ISO15693Command(RequestFlags.HighDataRate)
 			Cmd.CmdId = CustomCommandId ' set as custom, Infineon command Id is part of data
 
 			Dim writer As New ByteWriter(True)
@@ -166,7 +166,7 @@ Namespace RFID.Infineon
 		End Function
 
 		Private Shared Function BuildWriteAndReread(UID As UInt64, PageAddress As Byte, Data As Byte(), WithUID As Boolean) As ISO15693Command
-			Dim Cmd As New ISO15693Command(RequestFlags.HighSpeed)
+			Dim Cmd As New ISO15693Command(RequestFlags.HighDataRate)
 			Cmd.CmdId = CustomCommandId ' set as custom, Infineon command Id is part of data
 
 			Dim writer As New ByteWriter(True)
@@ -197,7 +197,7 @@ Namespace RFID.Infineon
 		''' Restricted writes carry a 32-bit counter value in place of raw page data.
 		''' </summary>
 		Private Shared Function BuildRestrictedWrite(UID As UInt64, PageAddress As Byte, CounterValue As UInt32, WithUID As Boolean) As ISO15693Command
-			Dim Cmd As New ISO15693Command(RequestFlags.HighSpeed)
+			Dim Cmd As New ISO15693Command(RequestFlags.HighDataRate)
 			Cmd.CmdId = CustomCommandId ' set as custom, Infineon command Id is part of data
 
 			Dim writer As New ByteWriter(True)
@@ -226,7 +226,7 @@ Namespace RFID.Infineon
 		End Function
 
 		Private Shared Function BuildRestrictedWriteAndReread(UID As UInt64, PageAddress As Byte, CounterValue As UInt32, WithUID As Boolean) As ISO15693Command
-			Dim Cmd As New ISO15693Command(RequestFlags.HighSpeed)
+			Dim Cmd As New ISO15693Command(RequestFlags.HighDataRate)
 			Cmd.CmdId = CustomCommandId ' set as custom, Infineon command Id is part of data
 
 			Dim writer As New ByteWriter(True)

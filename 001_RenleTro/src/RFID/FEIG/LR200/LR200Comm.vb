@@ -395,7 +395,7 @@ Public Class LR200Comm
         AddressLocation = (Address And CfgAddressMask)
         AddressLocation = (AddressLocation Or (Location And CfgLocationMask))
 
-        Return (SendReceive(ControlByte.WriteConfiguraton, BuildByteArray(AddressLocation, CfgRec)) = StatusCode.OK)
+        Return (SendReceive(ControlByte.WriteConfiguration, BuildByteArray(AddressLocation, CfgRec)) = StatusCode.OK)
 
     End Function
 
@@ -404,7 +404,7 @@ Public Class LR200Comm
         ' The payload is the single byte 4; the overload below sends the masked address instead.
         Dim DataBytes() As Byte = BuildByteArray(4, Nothing)
 
-        Return (SendReceive(ControlByte.SaveConfiguration, DataBytes) = StatusCode.OK)
+        Return (SendReceive(ControlByte.SaveConfigurationToEEPROM, DataBytes) = StatusCode.OK)
 
     End Function
 
@@ -418,7 +418,7 @@ Public Class LR200Comm
 
         Dim DataBytes() As Byte = BuildByteArray(AddressLocation, Nothing)
 
-        Return (SendReceive(ControlByte.SaveConfiguration, DataBytes) = StatusCode.OK)
+        Return (SendReceive(ControlByte.SaveConfigurationToEEPROM, DataBytes) = StatusCode.OK)
 
     End Function
 

@@ -115,7 +115,7 @@ Public Class L400Comm
     Public Function SystemGetInformation(Optional ByRef SysInfo As SystemInformation = Nothing) As Boolean
         SysInfo = Nothing
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.System.GetInformation)
+        Dim Cmd As New L400Command(CommandId.SystemGetInfo)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' Any reply longer than 9 bytes is accepted and handed to the parser. On success the
@@ -133,7 +133,7 @@ Public Class L400Comm
 
     Public Function SystemSetInformation(ByVal Description As String, ByVal Location As String, ByVal eMail As String) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.System.SetInformation)
+        Dim Cmd As New L400Command(CommandId.SystemSetInfo)
         Cmd.AppendData(Description)
         Cmd.AppendData(Location)
         Cmd.AppendData(eMail)
@@ -152,7 +152,7 @@ Public Class L400Comm
         Dim Result As Boolean = False
         ' BAUD_115200 is what the caller gets back on failure.
         BaudRate = BaudRates.BAUD_115200
-        Dim Cmd As New L400Command(CommandId.Serial.GetConfig)
+        Dim Cmd As New L400Command(CommandId.SerialGetConfig)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -170,7 +170,7 @@ Public Class L400Comm
 
     Public Function SerialSetConfig(ByVal BaudRate As BaudRates) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Serial.SetConfig, BaudRate)
+        Dim Cmd As New L400Command(CommandId.SerialSetConfig, BaudRate)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -185,7 +185,7 @@ Public Class L400Comm
     Public Function SerialGetStatus(ByRef Status As SerialStatus) As Boolean
         Dim Result As Boolean = False
         Status = Nothing
-        Dim Cmd As New L400Command(CommandId.Serial.GetStatus)
+        Dim Cmd As New L400Command(CommandId.SerialGetStatus)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 17 Then
@@ -201,7 +201,7 @@ Public Class L400Comm
     Public Function USBGetStatus(ByRef Status As USBStatus) As Boolean
         Dim Result As Boolean = False
         Status = Nothing
-        Dim Cmd As New L400Command(CommandId.USB.GetStatus)
+        Dim Cmd As New L400Command(CommandId.UsbGetStatus)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' Both a 17-byte and a 1-byte reply are accepted, so USBStatus.TryParse has to handle
@@ -219,7 +219,7 @@ Public Class L400Comm
     Public Function EthernetGetConfig(ByRef Config As EthernetConfig) As Boolean
         Dim Result As Boolean = False
         Config = Nothing
-        Dim Cmd As New L400Command(CommandId.Ethernet.GetConfig)
+        Dim Cmd As New L400Command(CommandId.EthGetConfig)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 17 Then
@@ -234,7 +234,7 @@ Public Class L400Comm
 
     Public Function EthernetSetConfig(ByVal Config As EthernetConfig) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Ethernet.SetConfig)
+        Dim Cmd As New L400Command(CommandId.EthSetConfig)
         ' The append order is the wire layout the firmware reads, so these fields must stay in
         ' this order.
         Cmd.AppendData(Config.DHCPEnabled)
@@ -256,7 +256,7 @@ Public Class L400Comm
     Public Function EthernetGetStatus(ByRef Status As EthernetStatus) As Boolean
         Dim Result As Boolean = False
         Status = Nothing
-        Dim Cmd As New L400Command(CommandId.Ethernet.GetStatus)
+        Dim Cmd As New L400Command(CommandId.EthGetStatus)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' Three reply sizes are accepted here: 39, 7 and 1 bytes. EthernetStatus.TryParse has
@@ -274,7 +274,7 @@ Public Class L400Comm
     Public Function HeartbeatGetConfig(ByRef Config As Byte) As Boolean
         Dim Result As Boolean = False
         Config = 0
-        Dim Cmd As New L400Command(CommandId.Heartbeat.GetConfig)
+        Dim Cmd As New L400Command(CommandId.HeartbeatGetConfig)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -289,7 +289,7 @@ Public Class L400Comm
 
     Public Function HeartbeatSetConfig(ByVal Config As Byte) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Heartbeat.SetConfig, Config)
+        Dim Cmd As New L400Command(CommandId.HeartbeatSetConfig, Config)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -305,7 +305,7 @@ Public Class L400Comm
         Dim Result As Boolean = False
         PrimaryTCPPort = 0
         SecondaryTCPPort = 0
-        Dim Cmd As New L400Command(CommandId.StxNG.GetConfig)
+        Dim Cmd As New L400Command(CommandId.StxNGGetConfig)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' The reply is two UInt16 ports, primary at offset 0 and secondary at offset 2.
@@ -322,7 +322,7 @@ Public Class L400Comm
 
     Public Function StxNGSetConfig(ByVal PrimaryTCPPort As UInt16, ByVal SecondaryTCPPort As UInt16) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.StxNG.SetConfig)
+        Dim Cmd As New L400Command(CommandId.StxNGSetConfig)
         ' The ports are sent in the same primary-then-secondary order StxNGGetConfig reads them
         ' back.
         Cmd.AppendData(PrimaryTCPPort)
@@ -342,7 +342,7 @@ Public Class L400Comm
         Dim Result As Boolean = False
         PrimaryTCPPort = 0
         SecondaryTCPPort = 0
-        Dim Cmd As New L400Command(CommandId.StxNG.GetStatus)
+        Dim Cmd As New L400Command(CommandId.StxNGGetStatus)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 4 Then
@@ -359,7 +359,7 @@ Public Class L400Comm
     Public Function LCDGetBacklight(ByRef Status As Boolean) As Boolean
         Dim Result As Boolean = False
         Status = False
-        Dim Cmd As New L400Command(CommandId.LCD.GetBacklight)
+        Dim Cmd As New L400Command(CommandId.LcdGetBacklight)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -374,7 +374,7 @@ Public Class L400Comm
 
     Public Function LCDSetBacklight(ByVal Status As Boolean) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.LCD.SetBacklight, Status)
+        Dim Cmd As New L400Command(CommandId.LcdSetBacklight, Status)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -389,7 +389,7 @@ Public Class L400Comm
     Public Function LCDGetMode(ByRef Mode As LCDMode) As Boolean
         Dim Result As Boolean = False
         Mode = LCDMode.OFF
-        Dim Cmd As New L400Command(CommandId.LCD.GetMode)
+        Dim Cmd As New L400Command(CommandId.LcdGetMode)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -404,7 +404,7 @@ Public Class L400Comm
 
     Public Function LCDSetMode(ByVal Mode As LCDMode) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.LCD.SetMode, Mode)
+        Dim Cmd As New L400Command(CommandId.LcdSetMode, Mode)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -421,7 +421,7 @@ Public Class L400Comm
         ' The 16-character limit is checked before anything is sent. A Message of Nothing raises
         ' NullReferenceException here.
         If Message.Length > 16 Then Throw New ArgumentException("Max Message Length = 16", "Message")
-        Dim Cmd As New L400Command(CommandId.LCD.DisplayMessage)
+        Dim Cmd As New L400Command(CommandId.LcdDisplayMessage)
         Cmd.AppendData(Line)
         Cmd.AppendData(Message)
         Dim Rsp As L400Response = Nothing
@@ -438,7 +438,7 @@ Public Class L400Comm
     Public Function KeypadRead(ByRef Keystate As Byte) As Boolean
         Dim Result As Boolean = False
         Keystate = 0
-        Dim Cmd As New L400Command(CommandId.Keypad.Read)
+        Dim Cmd As New L400Command(CommandId.KeypadRead)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -454,7 +454,7 @@ Public Class L400Comm
     Public Function RTCGetConfig(ByRef Config As RTCConfig) As Boolean
         Dim Result As Boolean = False
         Config = Nothing
-        Dim Cmd As New L400Command(CommandId.RTC.GetConfig)
+        Dim Cmd As New L400Command(CommandId.RTCGetConfig)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' The 6-byte reply corresponds to the six fields RTCSetConfig sends.
@@ -470,7 +470,7 @@ Public Class L400Comm
 
     Public Function RTCSetConfig(ByVal Config As RTCConfig) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.RTC.SetConfig)
+        Dim Cmd As New L400Command(CommandId.RTCSetConfig)
         ' Year through Seconds are sent in this fixed order, which the firmware relies on.
         Cmd.AppendData(Config.Year)
         Cmd.AppendData(Config.Month)
@@ -492,7 +492,7 @@ Public Class L400Comm
     Public Function PwdCheckGetConfig(ByRef Config As Boolean) As Boolean
         Dim Result As Boolean = False
         Config = False
-        Dim Cmd As New L400Command(CommandId.PwdChk.GetConfig)
+        Dim Cmd As New L400Command(CommandId.PwdCheckGetConfig)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -507,7 +507,7 @@ Public Class L400Comm
 
     Public Function PwdCheckSetConfig(ByVal Config As Boolean) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.PwdChk.SetConfig, Config)
+        Dim Cmd As New L400Command(CommandId.PwdCheckSetConfig, Config)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -522,7 +522,7 @@ Public Class L400Comm
     Public Function PwdCheckGetStatus(ByRef Status As Boolean) As Boolean
         Dim Result As Boolean = False
         Status = False
-        Dim Cmd As New L400Command(CommandId.PwdChk.GetStatus)
+        Dim Cmd As New L400Command(CommandId.PwdCheckGetStatus)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -537,7 +537,7 @@ Public Class L400Comm
 
     Public Function PwdSet(ByVal Type As AccessLevel, ByVal Password As String) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.PwdChk.Set)
+        Dim Cmd As New L400Command(CommandId.PwdSet)
         Cmd.AppendData(Type)
         Cmd.AppendData(Password)
         Dim Rsp As L400Response = Nothing
@@ -555,7 +555,7 @@ Public Class L400Comm
         Dim Result As Boolean = False
         ' On failure the caller is left with Anonymous, never a stale higher level.
         GrantedAccessLevel = AccessLevel.Anonymous
-        Dim Cmd As New L400Command(CommandId.PwdChk.Login)
+        Dim Cmd As New L400Command(CommandId.PwdLogin)
         Cmd.AppendData(Password)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
@@ -571,7 +571,7 @@ Public Class L400Comm
 
     Public Function PwdLogout() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.PwdChk.Logout)
+        Dim Cmd As New L400Command(CommandId.PwdLogout)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -587,7 +587,7 @@ Public Class L400Comm
         Dim Result As Boolean = False
         ' The reply must carry exactly BytesToSend data bytes to count as success.
         If BytesToSend > 2040 Then Throw New ArgumentOutOfRangeException("BytesToSend", "BytesToSend Max = 2040d")
-        Dim Cmd As New L400Command(CommandId.System.SpeedBench, BytesToSend)
+        Dim Cmd As New L400Command(CommandId.SpeedBench, BytesToSend)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = BytesToSend Then
@@ -604,7 +604,7 @@ Public Class L400Comm
         ' Success is judged only by the echoed length matching; the content is not compared. A
         ' ByteSequence of Nothing raises NullReferenceException here.
         If ByteSequence.Length > 128 Then Throw New ArgumentOutOfRangeException("ByteSequence", "ByteSequence Max Length = 128d")
-        Dim Cmd As New L400Command(CommandId.System.SpeedBench, ByteSequence)
+        Dim Cmd As New L400Command(CommandId.SpeedBench, ByteSequence)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = ByteSequence.Length Then
@@ -618,7 +618,7 @@ Public Class L400Comm
 
     Public Function Reboot() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.System.Reboot)
+        Dim Cmd As New L400Command(CommandId.Reboot)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' Success needs the empty reply to arrive within the response timeout.
@@ -634,7 +634,7 @@ Public Class L400Comm
     Public Function RadioGetCount(ByRef RadioCount As Byte) As Boolean
         Dim Result As Boolean = False
         RadioCount = 0
-        Dim Cmd As New L400Command(CommandId.Radio.GetRadioCount)
+        Dim Cmd As New L400Command(CommandId.RadioGetCount)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -650,7 +650,7 @@ Public Class L400Comm
     Public Function RadioGetInfo(ByRef Info As RadioInfo) As Boolean
         Dim Result As Boolean = False
         Info = Nothing
-        Dim Cmd As New L400Command(CommandId.Radio.GetInfo, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RadioGetInfo, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             ' Any non-empty reply is accepted and handed to RadioInfo.TryParse.
@@ -666,7 +666,7 @@ Public Class L400Comm
 
     Public Function RadioSaveConfig() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Radio.SaveConfig, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RadioSaveConfig, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -680,7 +680,7 @@ Public Class L400Comm
 
     Public Function RadioLoadConfig() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Radio.LoadConfig, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RadioLoadConfig, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -694,7 +694,7 @@ Public Class L400Comm
 
     Public Function RadioLoadFactoryConfig() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Radio.LoadFactoryConfig, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RadioRestoreFactoryConfig, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -711,7 +711,7 @@ Public Class L400Comm
     ''' </summary>
     Public Function ChannelGetStatus(ByVal ChannelNum As Byte, ByRef Status As ChannelStatus) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Channel.GetStatus)
+        Dim Cmd As New L400Command(CommandId.ChannelGetStatus)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(ChannelNum)
         Dim Rsp As L400Response = Nothing
@@ -730,7 +730,7 @@ Public Class L400Comm
     Public Function RFGetConfig(ByRef RFConfig As RFConfiguration) As Boolean
         Dim Result As Boolean = False
         RFConfig = Nothing
-        Dim Cmd As New L400Command(CommandId.RF.GetConfig, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RFGetConfig, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 15 Then
@@ -748,7 +748,7 @@ Public Class L400Comm
         ' RFConfig is dereferenced for every field below, so Nothing is rejected before anything
         ' is sent.
         If RFConfig Is Nothing Then Throw New ArgumentNullException("RFConfig", "RFConfig cannot be Null")
-        Dim Cmd As New L400Command(CommandId.RF.SetConfig)
+        Dim Cmd As New L400Command(CommandId.RFSetConfig)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(RFConfig.RFTagType)
         Cmd.AppendData(RFConfig.EmitChannelMask)
@@ -771,7 +771,7 @@ Public Class L400Comm
 
     Public Function TurnRFOn() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.RF.TurnOn, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RFOn, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -785,7 +785,7 @@ Public Class L400Comm
 
     Public Function TurnRFOff() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.RF.TurnOff, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RFOff, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -800,7 +800,7 @@ Public Class L400Comm
     Public Function RFIsOn(ByRef Value As Boolean) As Boolean
         Dim Result As Boolean = False
         Value = False
-        Dim Cmd As New L400Command(CommandId.RF.IsOn, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.RFIsOn, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -815,7 +815,7 @@ Public Class L400Comm
 
     Public Function MuxClearPatterns() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Mux.ClearPatterns, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.MuxClearPatterns, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -830,7 +830,7 @@ Public Class L400Comm
     Public Function MuxGetNumPatterns(ByRef NumberOfPatterns As Byte) As Boolean
         Dim Result As Boolean = False
         NumberOfPatterns = 0
-        Dim Cmd As New L400Command(CommandId.Mux.GetNumPatterns, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.MuxGetNbPatterns, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -849,7 +849,7 @@ Public Class L400Comm
     ''' </summary>
     Public Function MuxGetPattern(ByVal PatternNumber As Byte, ByRef Pattern As MuxPattern) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Mux.GetPattern)
+        Dim Cmd As New L400Command(CommandId.MuxGetPattern)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(PatternNumber)
         Dim Rsp As L400Response = Nothing
@@ -866,7 +866,7 @@ Public Class L400Comm
 
     Public Function MuxAddPattern(ByVal Pattern As MuxPattern) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Mux.AddPattern)
+        Dim Cmd As New L400Command(CommandId.MuxAddPattern)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         ' The append order is the pattern's wire layout and must stay as it is.
         Cmd.AppendData(Pattern.RFTagType)
@@ -890,9 +890,9 @@ Public Class L400Comm
     Public Function TagGetParam(ByVal RFTagType As TagType, ByVal ParamId As Byte, ByRef ParamValue As UInt16) As Boolean
         Dim Result As Boolean = False
         ParamValue = 0
-        ' Get and set share CommandId.Tag.Param. In the data sent, they differ only by the
+        ' Get and set share CommandId.TagGetParam. In the data sent, they differ only by the
         ' trailing ParamValue that TagSetParam appends.
-        Dim Cmd As New L400Command(CommandId.Tag.Param)
+        Dim Cmd As New L400Command(CommandId.TagGetParam)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(RFTagType)
         Cmd.AppendData(ParamId)
@@ -910,7 +910,7 @@ Public Class L400Comm
 
     Public Function TagSetParam(ByVal RFTagType As TagType, ByVal ParamId As Byte, ByVal ParamValue As UInt16) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Tag.Param)
+        Dim Cmd As New L400Command(CommandId.TagGetParam)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(RFTagType)
         Cmd.AppendData(ParamId)
@@ -931,7 +931,7 @@ Public Class L400Comm
         Dim Result As Boolean = False
         EventSupportedMask = TagEventMask.None
         MultiEventCapable = False
-        Dim Cmd As New L400Command(CommandId.Event.GetSupportedMask, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.EventGetSupportedMask, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 5 Then
@@ -950,7 +950,7 @@ Public Class L400Comm
     Public Function EventGetMask(ByRef EventMask As TagEventMask) As Boolean
         Dim Result As Boolean = False
         EventMask = TagEventMask.None
-        Dim Cmd As New L400Command(CommandId.Event.GetMask, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.EventGetMask, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 4 Then
@@ -965,7 +965,7 @@ Public Class L400Comm
 
     Public Function EventSetMask(ByVal EventMask As TagEventMask) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Event.SetMask)
+        Dim Cmd As New L400Command(CommandId.EventSetMask)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(EventMask)
         Dim Rsp As L400Response = Nothing
@@ -991,7 +991,7 @@ Public Class L400Comm
         ' TagEvents is replaced with a new list before anything is sent, so on failure the caller
         ' gets an empty list, never the old one or Nothing.
         TagEvents = New List(Of TagEvent)
-        Dim Cmd As New L400Command(CommandId.Event.Poll, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.EventsPoll, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength >= 2 Then
@@ -1047,7 +1047,7 @@ Public Class L400Comm
     Public Function ReadGetSupportedModeMask(ByRef ReadSupportedMask As ReadModeMask) As Boolean
         Dim Result As Boolean = False
         ReadSupportedMask = ReadModeMask.None
-        Dim Cmd As New L400Command(CommandId.Read.GetSupportedModeMask, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.ReadGetSupportedModeMask, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 2 Then
@@ -1063,7 +1063,7 @@ Public Class L400Comm
     Public Function ReadGetModeMask(ByRef ReadMode As ReadModeMask) As Boolean
         Dim Result As Boolean = False
         ReadMode = ReadModeMask.None
-        Dim Cmd As New L400Command(CommandId.Read.GetModeMask, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.ReadGetModeMask, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 2 Then
@@ -1078,7 +1078,7 @@ Public Class L400Comm
 
     Public Function ReadSetModeMask(ByVal ReadMode As ReadModeMask) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Read.SetModeMask)
+        Dim Cmd As New L400Command(CommandId.ReadSetModeMask)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         ' The mode mask is sent as two bytes, the same width the mode getters read back.
         Cmd.AppendData(CUShort(ReadMode))
@@ -1096,7 +1096,7 @@ Public Class L400Comm
     Public Function ReadGetModeParam(ByVal ReadMode As ReadModeMask, ByVal ParamId As Byte, ByRef ParamValue As UInt16) As Boolean
         Dim Result As Boolean = False
         ParamValue = 0
-        Dim Cmd As New L400Command(CommandId.Read.GetModeParam)
+        Dim Cmd As New L400Command(CommandId.ReadGetModeParam)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(CUShort(ReadMode))
         Cmd.AppendData(ParamId)
@@ -1114,7 +1114,7 @@ Public Class L400Comm
 
     Public Function ReadSetModeParam(ByVal ReadMode As ReadModeMask, ByVal ParamId As Byte, ByVal ParamValue As UInt16) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Read.SetModeParam)
+        Dim Cmd As New L400Command(CommandId.ReadSetModeParam)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(CUShort(ReadMode))
         Cmd.AppendData(ParamId)
@@ -1132,7 +1132,7 @@ Public Class L400Comm
 
     Public Function ReadStart() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Read.Start, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.ReadStart, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -1146,7 +1146,7 @@ Public Class L400Comm
 
     Public Function ReadStop() As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.Read.Stop, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.ReadStop, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -1161,7 +1161,7 @@ Public Class L400Comm
     Public Function ReadIsReading(ByRef Value As Boolean) As Boolean
         Dim Result As Boolean = False
         ' Value is not reset first, so on failure it keeps the caller's value.
-        Dim Cmd As New L400Command(CommandId.Read.IsReading, L400_RADIO_SUBSYSTEM_ID)
+        Dim Cmd As New L400Command(CommandId.ReadIsReading, L400_RADIO_SUBSYSTEM_ID)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 1 Then
@@ -1176,7 +1176,7 @@ Public Class L400Comm
 
     Public Function ISO15693CmdExec(ByVal WriteCommand As Boolean, ByVal RawCommand() As Byte, ByVal RxLength As UInt16) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.ISO15693.CmdExec)
+        Dim Cmd As New L400Command(CommandId.ISO15693CmdExec)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(WriteCommand)
         Cmd.AppendData(RawCommand)
@@ -1238,7 +1238,7 @@ Public Class L400Comm
     Public Function ISO15693WriteSingleBlock(ByVal BlockToWrite As Byte, ByVal Data() As Byte, Optional ByVal TagUID() As Byte = Nothing) As Boolean
         Dim Result As Boolean = False
         If TagUID IsNot Nothing AndAlso TagUID.Length <> 8 Then Throw New ArgumentNullException("TagUID", "TagUID Length Must be 8")
-        Dim Cmd As New L400Command(CommandId.ISO15693.WriteSingleBlock)
+        Dim Cmd As New L400Command(CommandId.ISO15693WriteSingleBlock)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(BlockToWrite)
         Cmd.AppendData(CByte(IIf(TagUID Is Nothing, AddressMode.NoAddressing, AddressMode.AddressedCommand)))
@@ -1296,7 +1296,7 @@ Public Class L400Comm
     Public Function ISO15693WriteMultipleBlocks(ByVal FirstBlock As Byte, ByVal NumberOfBlocks As Byte, ByVal Data() As Byte, Optional ByVal TagUID() As Byte = Nothing) As Boolean
         Dim Result As Boolean = False
         If TagUID IsNot Nothing AndAlso TagUID.Length <> 8 Then Throw New ArgumentNullException("TagUID", "TagUID Length Must be 8")
-        Dim Cmd As New L400Command(CommandId.ISO15693.WriteMultipleBlocks)
+        Dim Cmd As New L400Command(CommandId.ISO15693WriteMultipleBlocks)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(FirstBlock)
         Cmd.AppendData(NumberOfBlocks)
@@ -1346,7 +1346,7 @@ Public Class L400Comm
     Public Function ISO15693ReadMultipleBlocks(ByVal FirstBlock As Byte, ByVal NumberOfBlocks As Byte, ByRef Data() As Byte, Optional ByVal TagUID() As Byte = Nothing) As Boolean
         Dim Result As Boolean = False
         If TagUID IsNot Nothing AndAlso TagUID.Length <> 8 Then Throw New ArgumentNullException("TagUID", "TagUID Length Must be 8")
-        Dim Cmd As New L400Command(CommandId.ISO15693.WriteMultipleBlocks)
+        Dim Cmd As New L400Command(CommandId.ISO15693WriteMultipleBlocks)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(FirstBlock)
         Cmd.AppendData(NumberOfBlocks)
@@ -1408,7 +1408,7 @@ Public Class L400Comm
     ''' </summary>
     Private Function SLIWriteEAS(ByVal UID As UInt64, ByVal EASState As Boolean, ByVal WithUID As Boolean) As Boolean
         Dim Result As Boolean = False
-        Dim Cmd As New L400Command(CommandId.ISO15693.SLIEASWrite)
+        Dim Cmd As New L400Command(CommandId.SLIWriteEAS)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(EASState)
         If WithUID Then

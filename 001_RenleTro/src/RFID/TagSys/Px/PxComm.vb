@@ -78,7 +78,7 @@ Namespace RFID.TagSys.Px
 
         Public Function UpdateReaderInfo() As Boolean
             Dim B As Boolean = False
-            Dim Cmd As New PxCommand(CommandId.GetVersions)
+            Dim Cmd As New PxCommand(CommandId.IdentifyReader)
             Dim Rsp As PxResponse = Nothing
             ' GetVersions must return exactly 9 bytes. There are 2 version bytes and then 7 ASCII
             ' bytes of reader type. For example, bytes 1 and 5 give "1.5", and the type is a
@@ -98,7 +98,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ResetReader() As Boolean
             Dim B As Boolean
-            Dim Cmd As New PxCommand(CommandId.ResetReader)
+            Dim Cmd As New PxCommand(CommandId.Reset)
             Dim Rsp As PxResponse = Nothing
             B = TxCmdRxRsp(Cmd, Rsp)
             Return B
@@ -122,7 +122,7 @@ Namespace RFID.TagSys.Px
 
         Public Function PowerSupplyLevel(ByRef RangeValue As Byte) As Boolean
             Dim B As Boolean = False
-            Dim Cmd As New PxCommand(CommandId.PowerSupply)
+            Dim Cmd As New PxCommand(CommandId.MonitorPowerSupply)
             Dim Rsp As PxResponse = Nothing
             If TxCmdRxRsp(Cmd, Rsp) AndAlso Rsp.Data IsNot Nothing AndAlso Rsp.Data.Count = 1 AndAlso Rsp.Data(0).Length = 1 Then
                 RangeValue = Rsp.Data(0)(0)
@@ -183,7 +183,7 @@ Namespace RFID.TagSys.Px
 
         Public Function GetIO(ByRef State As Byte) As Boolean
             Dim B As Boolean = False
-            Dim CMD As New PxCommand(CommandId.GetIOState)
+            Dim CMD As New PxCommand(CommandId.GetIO)
             Dim Rsp As PxResponse = Nothing
             If TxCmdRxRsp(CMD, Rsp) AndAlso Rsp.Data IsNot Nothing AndAlso Rsp.Data.Count = 1 AndAlso Rsp.Data(0).Length = 1 Then
                 State = Rsp.Data(0)(0)
@@ -194,7 +194,7 @@ Namespace RFID.TagSys.Px
 
         Public Function SetIO(ByVal OutPutState As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim CMD As New PxCommand(CommandId.GetIOState)
+            Dim CMD As New PxCommand(CommandId.SetIO)
             Dim Rsp As PxResponse = Nothing
 
             Dim Payload As New Utility.ByteWriter(False)
@@ -208,7 +208,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOCmdExec(ByVal RequestType As PxISO15693CommandFlags, ByVal ISOCmd As ISO15693Command, ByRef Response As ISO15693Response) As Boolean
             Dim B As Boolean = False
-            Dim Cmd As New PxCommand(CommandId.ISO15693Cmd)
+            Dim Cmd As New PxCommand(CommandId.ISORawRequest)
             Dim Rsp As PxResponse = Nothing
 
             Dim Payload As New Utility.ByteWriter(False)
@@ -236,7 +236,7 @@ Namespace RFID.TagSys.Px
         Public Function ISOInventory(ByRef TagList As List(Of RFID.ISO15693.TagInfo)) As Boolean
             Dim B As Boolean = False
 
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.InventoryFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.Inventory)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Inventory Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.Inventory)
             TagList = New List(Of RFID.ISO15693.TagInfo)
 
             Dim Payload As New Utility.ByteWriter(True)
@@ -246,7 +246,7 @@ Namespace RFID.TagSys.Px
             Call ISOCmd.SetData(Payload.Data)
 
             'Encap Command
-            Dim Cmd As New PxCommand(CommandId.ISO15693Cmd)
+            Dim Cmd As New PxCommand(CommandId.ISORawRequest)
             Dim Rsp As PxResponse = Nothing
             Payload = New Utility.ByteWriter(False)
             Call Payload.Write(CByte(&H4)) 'Wait for Reply...
@@ -294,7 +294,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOGetSystemInfo(ByRef ISOTagInfo As RFID.ISO15693.TagInfo) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.GetSystemInfo)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.GetSystemInformation)
             Dim Response As ISO15693Response = Nothing
 
             ISOTagInfo = Nothing
@@ -313,7 +313,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOGetMultipleBlockSecurityStatus(ByVal UID As ULong, ByVal FirstBlockNumber As Byte, ByVal NumberOfBlocks As Byte, ByRef BlockStatus As Byte()) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.GetMultipleBlockSecurityStatus)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.GetMultipleBlockSecurityStatus)
             Dim Response As ISO15693Response = Nothing
 
             ' Zero is rejected here because NumberOfBlocks - 1 would not fit in a byte further
@@ -350,7 +350,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOGetMultipleBlockSecurityStatus(ByVal FirstBlockNumber As Byte, ByVal NumberOfBlocks As Byte, ByRef BlockStatus As Byte()) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.GetMultipleBlockSecurityStatus)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.GetMultipleBlockSecurityStatus)
             Dim Response As ISO15693Response = Nothing
 
             If NumberOfBlocks = 0 Then
@@ -380,7 +380,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOLockBlock(ByVal UID As ULong, ByVal BlockNumber As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.LockBlock)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.LockBlock)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -405,7 +405,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOLockBlock(ByVal BlockNumber As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.LockBlock)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.LockBlock)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -429,7 +429,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOReadSingleBlock(ByVal UID As ULong, ByVal BlockNumber As Byte, ByRef BlockData As Byte(), ByVal BlockSize As Byte) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.ReadSingleBlock)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.ReadSingleBlock)
             Dim Response As ISO15693Response = Nothing
 
             BlockData = Nothing
@@ -457,7 +457,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOReadSingleBlock(ByVal BlockNumber As Byte, ByRef BlockData As Byte(), ByVal BlockSize As Byte) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.ReadSingleBlock)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.ReadSingleBlock)
             Dim Response As ISO15693Response = Nothing
 
             BlockData = Nothing
@@ -482,7 +482,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOReadMultipleBlocks(ByVal UID As ULong, ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByRef BlockData As Byte(), ByVal BlockSize As Byte) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.ReadMultipleBlocks)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.ReadMultipleBlocks)
             Dim Response As ISO15693Response = Nothing
 
             BlockData = Nothing
@@ -508,7 +508,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOReadMultipleBlocks(ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByRef BlockData As Byte(), ByVal BlockSize As Byte) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.ReadMultipleBlocks)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.ReadMultipleBlocks)
             Dim Response As ISO15693Response = Nothing
 
             BlockData = Nothing
@@ -532,7 +532,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOWriteSingleBlock(ByVal UID As ULong, ByVal Block As Byte, ByVal BlockData As Byte(), ByVal BlockSize As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteSingleBlock)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteSingleBlock)
             Dim Response As ISO15693Response = Nothing
 
 
@@ -569,7 +569,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOWriteSingleBlock(ByVal Block As Byte, ByVal BlockData As Byte(), ByVal BlockSize As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteSingleBlock)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteSingleBlock)
             Dim Response As ISO15693Response = Nothing
 
             ReDim Preserve BlockData(BlockSize - 1)
@@ -597,7 +597,7 @@ Namespace RFID.TagSys.Px
 
         Private Function ISOWriteMultipleBlocks(ByVal UID As ULong, ByVal FirstBlockNumber As Byte, ByVal NumberofBlocks As Byte, ByVal BlockData As Byte(), ByVal WriteOptionFlag As Boolean, ByVal BlockSize As Byte) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteMultipleBlocks)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteMultipleBlocks)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -723,7 +723,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOWriteDSFID(ByVal UID As ULong, ByVal DSFID As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteDSFID)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteDSFID)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -748,7 +748,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOWriteDSFID(ByVal DSFID As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteDSFID)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteDSFID)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -772,7 +772,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOLockDSFID(ByVal UID As ULong, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.LockDSFID)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.LockDSFID)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -796,7 +796,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOLockDSFID(ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.LockDSFID)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.LockDSFID)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -817,7 +817,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOWriteAFI(ByVal UID As ULong, ByVal AFI As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteAFI)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteAFI)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -842,7 +842,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOWriteAFI(ByVal AFI As Byte, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.WriteAFI)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.WriteAFI)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -866,7 +866,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOLockAFI(ByVal UID As ULong, ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagSet Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.LockAFI)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.Addressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.LockAFI)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -890,7 +890,7 @@ Namespace RFID.TagSys.Px
 
         Public Function ISOLockAFI(ByVal WriteOptionFlag As Boolean) As Boolean
             Dim B As Boolean = False
-            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.AddressFlagClear Or RFID.ISO15693.RequestFlags.DataRateFlagSet Or RFID.ISO15693.RequestFlags.SubCarrierFlagSet, RFID.ISO15693.CommandId.LockAFI)
+            Dim ISOCmd As New ISO15693Command(RFID.ISO15693.RequestFlags.NotAddressed Or RFID.ISO15693.RequestFlags.HighDataRate Or RFID.ISO15693.RequestFlags.TwoSubCarriers, RFID.ISO15693.CommandId.LockAFI)
             Dim Response As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -911,7 +911,7 @@ Namespace RFID.TagSys.Px
 
         Public Function C270Inventory(ByVal FamilyCode As Byte, ByVal ApplicationNumber As Byte, ByVal NumTimeSlots As Byte, ByVal NumBlocks As Byte, ByVal FirstBlock As Byte, ByVal MaxRound As Byte, ByVal MaxChips As Byte, ByRef C270Tags As List(Of UInt64)) As Boolean
             Dim B As Boolean = False
-            Dim CMD As New PxCommand(CommandId.C270Inventory)
+            Dim CMD As New PxCommand(CommandId.C270Select)
             Dim Rsp As PxResponse = Nothing
             ' C270Tags stays Nothing when the exchange fails or the reader reports an error.
             C270Tags = Nothing
@@ -1255,7 +1255,7 @@ Namespace RFID.TagSys.Px
         Private Shared Sub DebugPrintPxPayload(ByVal Label As String, ByVal Frame As StxE2Frame)
             ' Debug.Print is compiled only into debug builds, so release builds do not log the
             ' frames.
-            System.Diagnostics.Debug.Print("{0}: {1}", Label, System.BitConverter.ToString(Frame.ToArray()))
+            System.Diagnostics.Debug.Print("{0}: {1}", Label, System.BitConverter.ToString(Frame.GetFrameBytes()))
         End Sub
 
         ''' <summary>
@@ -1265,19 +1265,19 @@ Namespace RFID.TagSys.Px
         Private Function CheckReader(ByVal TType As TagType) As Boolean
 
             Select Case TType
-                Case RFID.TagSys.TagType.C210, RFID.TagSys.TagType.C240
+                Case TagType.C210, TagType.C240
                     If mReaderInfo.ReaderType = P101_TEXTILE Then
                         Return True
                     Else
                         Return False
                     End If
-                Case RFID.TagSys.TagType.C220, RFID.TagSys.TagType.C320
+                Case TagType.C220, TagType.C320
                     If mReaderInfo.ReaderType = P101_LIBRARY Then
                         Return True
                     Else
                         Return False
                     End If
-                Case RFID.TagSys.TagType.C270
+                Case TagType.C270
                     If mReaderInfo.ReaderType = P101_LIBRARY Then
                         Return False
                     Else

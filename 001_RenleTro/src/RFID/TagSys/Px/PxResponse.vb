@@ -6,7 +6,7 @@ Namespace RFID.TagSys.Px
 ''' both CmdId and ErrId.
 ''' </summary>
 Friend Class PxResponse
-    Inherits RenleTro.RFID.StxE2Frame
+    Inherits StxE2Frame
 
     Public Sub New(ByVal Frame As StxE2Frame)
         MyBase.New(Frame)

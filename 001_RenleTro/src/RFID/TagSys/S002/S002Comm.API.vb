@@ -88,7 +88,7 @@ Partial Public Class S002Comm
         Dim Cmd As S002Command, Rsp As S002Response
         Dim Success As Boolean = False
 
-        Cmd = New S002Command(CommandId.ReaderGetType)
+        Cmd = New S002Command(CommandId.VersionQuery)
         Rsp = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If (Not Rsp.Data Is Nothing) AndAlso _
@@ -103,7 +103,7 @@ Partial Public Class S002Comm
                 mReaderInfo.S00xType = CType(Rsp.Data(0)(3), S00xReader)
 
                 'Get Reader Version
-                Cmd = New S002Command(CommandId.ReaderSchedulerGetVersion)
+                Cmd = New S002Command(CommandId.IdentifyReader)
                 If TxCmdRxRsp(Cmd, Rsp) Then
                     If (Not Rsp.Data Is Nothing) AndAlso _
                             (Rsp.Data.Count = 1) AndAlso _
@@ -134,7 +134,7 @@ Partial Public Class S002Comm
     Public Function ResetReader() As Boolean
 
         Dim Cmd As S002Command, Rsp As S002Response
-        Cmd = New S002Command(CommandId.ResetSystem)
+        Cmd = New S002Command(CommandId.ResetReader)
         Rsp = Nothing
 
         Return TxCmdRxRsp(Cmd, Rsp)
@@ -147,7 +147,7 @@ Partial Public Class S002Comm
     Public Function TurnRFOn(ByVal LowPowerMode As Boolean) As Boolean
 
         Dim Cmd As S002Command, Rsp As S002Response
-        Cmd = New S002Command(CommandId.PowerOnRF)
+        Cmd = New S002Command(CommandId.RFOn)
         Rsp = Nothing
 
         ' Without low power the command carries no data; with it, one mode byte is added.
@@ -166,7 +166,7 @@ Partial Public Class S002Comm
     Public Function TurnRFOff() As Boolean
 
         Dim Cmd As S002Command, Rsp As S002Response
-        Cmd = New S002Command(CommandId.PowerOffRF)
+        Cmd = New S002Command(CommandId.RFOff)
         Rsp = Nothing
 
         Return TxCmdRxRsp(Cmd, Rsp)
@@ -181,7 +181,7 @@ Partial Public Class S002Comm
 
         Dim sc As Boolean = False
         Dim Cmd As S002Command, Rsp As S002Response
-        Cmd = New S002Command(CommandId.ScanRFBuffer)
+        Cmd = New S002Command(CommandId.ScanRF)
         Rsp = Nothing
         RFTagType = TagType.NoTag
 
@@ -192,7 +192,7 @@ Partial Public Class S002Comm
     Public Function SetTagType(ByVal RFTagType As TagType) As Boolean
         Dim sc As Boolean = False
         Dim Cmd As S002Command, Rsp As S002Response
-        Cmd = New S002Command(CommandId.SetTagType)
+        Cmd = New S002Command(CommandId.DefineChipType)
         Rsp = Nothing
         ' TT is cleared before sending, so after any failure CheckTagPresent sees NoTag rather
         ' than an earlier result.
@@ -235,7 +235,7 @@ Partial Public Class S002Comm
 
         Dim Success As Boolean = False
         Dim Cmd As S002Command, Rsp As S002Response
-        Cmd = New S002Command(CommandId.IOStatus)
+        Cmd = New S002Command(CommandId.GetIO)
         Rsp = Nothing
         IOStatus = Nothing
 
@@ -259,7 +259,7 @@ Partial Public Class S002Comm
 
         Dim Cmd As S002Command, Rsp As S002Response
         ' GetIO sends this id with no data; this call adds two bytes.
-        Cmd = New S002Command(CommandId.IOStatus)
+        Cmd = New S002Command(CommandId.SetIO)
         Rsp = Nothing
 
         ' Nothing returns False before anything is sent and leaves mError untouched.
@@ -298,7 +298,7 @@ Partial Public Class S002Comm
 #Region "Standalone Mode Commands"
 
     Public Function SetStandaloneMode(ByVal Paramater As StandaloneModeParameter, ByVal Setting As Byte()) As Boolean
-        Dim Cmd As New S002Command(CommandId.StandaloneMode)
+        Dim Cmd As New S002Command(CommandId.SetStandAloneMode)
         Dim Rsp As S002Response = Nothing
         Dim CommandData = New ByteWriter
 
@@ -312,7 +312,7 @@ Partial Public Class S002Comm
 
     Public Function GetStandaloneModeSetting(ByVal Paramater As StandaloneModeParameter, ByRef Setting As Byte()) As Boolean
         Dim sc As Boolean = False
-        Dim Cmd As New S002Command(CommandId.StandaloneMode)
+        Dim Cmd As New S002Command(CommandId.GetStandAloneMode)
         Dim Rsp As S002Response = Nothing
         Dim CommandData = New ByteWriter
 
@@ -342,7 +342,7 @@ Partial Public Class S002Comm
         Dim CommandData As ByteWriter
 
         'Create Command
-        Cmd = New S002Command(CommandId.ReadChip)
+        Cmd = New S002Command(CommandId.C210Read)
         Rsp = Nothing
 
         'Make Sure Reader is Type to Perform Command
@@ -382,7 +382,7 @@ Partial Public Class S002Comm
         Dim CommandData As ByteWriter
         Dim R As ByteReader
 
-        Cmd = New S002Command(CommandId.ReadChip)
+        Cmd = New S002Command(CommandId.C240ReadBlock)
         Rsp = Nothing
 
         'Make Sure Reader is Type to Perform Command
@@ -414,7 +414,7 @@ Partial Public Class S002Comm
         Dim Cmd As S002Command, Rsp As S002Response
         Dim CommandData As ByteWriter, R As ByteReader
 
-        Cmd = New S002Command(CommandId.ReadChip)
+        Cmd = New S002Command(CommandId.C240ReadBlock)
         Rsp = Nothing
 
         'Make Sure Reader is Type to Perform Command
@@ -460,7 +460,7 @@ Partial Public Class S002Comm
         Dim Cmd As S002Command, Rsp As S002Response
         Dim CommandData As ByteWriter, R As ByteReader
 
-        Cmd = New S002Command(CommandId.ReadChip)
+        Cmd = New S002Command(CommandId.C240ReadBlock)
         Rsp = Nothing
 
         'Make Sure Reader is Type to Perform Command
@@ -507,7 +507,7 @@ Partial Public Class S002Comm
         Dim Cmd As S002Command, Rsp As S002Response
         Dim D As ByteWriter
 
-        Cmd = New S002Command(CommandId.WriteChip)
+        Cmd = New S002Command(CommandId.C240WritePage)
         Rsp = Nothing
 
         'Make Sure Reader is Type to Perform Command
@@ -542,7 +542,7 @@ Partial Public Class S002Comm
         Dim Cmd As S002Command, Rsp As S002Response
         Dim Data As ByteWriter
 
-        Cmd = New S002Command(CommandId.CheckPassword)
+        Cmd = New S002Command(CommandId.C240CheckPassword)
         Rsp = Nothing
 
         'Make Sure Reader is Type to Perform Command
@@ -611,7 +611,7 @@ Partial Public Class S002Comm
 
         ' The getter uses the same command id as ISOSetAlikeWritingRequestTimings but sends no
         ' data.
-        Cmd = New S002Command(CommandId.ISO15693SetAlikeWritingRequestTimings)
+        Cmd = New S002Command(CommandId.ISOGetTimings)
         Rsp = Nothing
 
         If TxCmdRxRsp(Cmd, Rsp) Then
@@ -637,7 +637,7 @@ Partial Public Class S002Comm
         Dim Cmd As S002Command, Rsp As S002Response
         Dim CmdData As ByteWriter
 
-        Cmd = New S002Command(CommandId.ISO15693SetAlikeWritingRequestTimings)
+        Cmd = New S002Command(CommandId.ISOSetTimings)
         Rsp = Nothing
         ' Only the first value is range-checked, to 0 through 63 (&H3F). RepetitionShiftTiming
         ' goes out as given.
@@ -669,7 +669,7 @@ Partial Public Class S002Comm
         Dim sc As Boolean = False
         Dim Cmd As S002Command, Rsp As S002Response
 
-        Cmd = New S002Command(CommandId.ISOCmdExec)
+        Cmd = New S002Command(CommandId.ISOGeneric)
         Rsp = Nothing
         Dim CmdData As New ByteWriter
         CmdData.Write(CByte(RequestType))   'Request Type
@@ -729,7 +729,7 @@ Partial Public Class S002Comm
         'Create ISO15693 Inventory Commmand
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Inventory, _
             ISO15693.CommandId.Inventory)
         ' TagList is replaced before sending, so when the command fails callers get an empty list
@@ -740,7 +740,7 @@ Partial Public Class S002Comm
         ISOCmd.SetData(CmdData.Data)
 
         'Set Up S002 Command For ISO Command Request
-        Dim Cmd As New S002Command(CommandId.ISOCmdExec)
+        Dim Cmd As New S002Command(CommandId.ISOGeneric)
         Dim Rsp As S002Response = Nothing
 
         'Set Up S002 Command. Must Specify Acknowledge With UID
@@ -759,7 +759,7 @@ Partial Public Class S002Comm
                     ' Only the low nibble of the first byte is the entry's error code. Entries
                     ' with an error are skipped, and the call still returns True if every entry
                     ' failed.
-                    If (TagInfoBuf(0) And &HF) = ISO15693.ErrorErrorCode.NoError Then
+                    If (TagInfoBuf(0) And &HF) = ISO15693.ErrorId.NoError Then
                         'Chip Successful, Creat Chip Add Info Data Structure
                         Dim TagInfo As New ISO15693.TagInfo
                         ' Entry layout: byte 1 holds the information flags, byte 2 the DSFID, and
@@ -785,8 +785,8 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
-            ISO15693.CommandId.GetSystemInfo)
+            ISO15693.RequestFlags.HighDataRate, _
+            ISO15693.CommandId.GetSystemInformation)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
         'Make Function Call
@@ -810,7 +810,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.GetMultipleBlockSecurityStatus)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -852,7 +852,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.GetMultipleBlockSecurityStatus)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -886,7 +886,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.LockBlock)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -916,7 +916,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.LockBlock)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -944,7 +944,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.ReadSingleBlock)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -980,7 +980,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.ReadSingleBlock)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1033,7 +1033,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.ReadMultipleBlocks)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1078,7 +1078,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.WriteSingleBlock)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -1114,7 +1114,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.WriteSingleBlock)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1145,7 +1145,7 @@ Partial Public Class S002Comm
         Dim sc As Boolean = False
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.WriteMultipleBlocks)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -1313,7 +1313,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.WriteDSFID)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -1342,7 +1342,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.WriteDSFID)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1367,7 +1367,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.LockDSFID)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -1394,7 +1394,7 @@ Partial Public Class S002Comm
         Dim sc As Boolean = False
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.LockDSFID)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1418,7 +1418,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.WriteAFI)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -1447,7 +1447,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.WriteAFI)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 
@@ -1472,7 +1472,7 @@ Partial Public Class S002Comm
 
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate Or _
+            ISO15693.RequestFlags.HighDataRate Or _
             ISO15693.RequestFlags.Addressed, _
             ISO15693.CommandId.LockAFI)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
@@ -1498,7 +1498,7 @@ Partial Public Class S002Comm
         Dim sc As Boolean = False
         Dim ISOCmd As New ISO15693.ISO15693Command( _
             ISO15693.RequestFlags.FlagDefault Or _
-            ISO15693.RequestFlags.DataRate, _
+            ISO15693.RequestFlags.HighDataRate, _
             ISO15693.CommandId.LockAFI)
         Dim Rsp As ISO15693.ISO15693Response = Nothing
 

@@ -63,6 +63,8 @@ Namespace RFID.TagSys.S004
         UID = &HF
         EPC = &H12
         ISO15693 = &HE
+        MFC = &H10
+        MFU = &H11
     End Enum
 
     Public Enum C270ReadType As Integer
@@ -114,6 +116,8 @@ Namespace RFID.TagSys.S004
         C370InventoryRead = &H20
         C370InventoryFastRead = &H40
         ResetRF = &H80
+        GetMultipleResponses = &H10
+        LimitNumOfResp = &H20
     End Enum
 
     <Flags()> _
@@ -124,5 +128,7 @@ Namespace RFID.TagSys.S004
         WriteRequest = &H8
         ReplyRate53Kbps = &H40
         ResetRF = &H80
+        GetMultipleResponses = &H10
+        LimitNumOfResp = &H20
     End Enum
 End Namespace

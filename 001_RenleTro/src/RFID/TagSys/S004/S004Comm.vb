@@ -246,7 +246,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.Addressed Or RequestFlags.DataRateFlagSet Or RequestFlags.InventoryFlagSet, ISO15693.CommandId.Inventory)
+            RFIDCommand = New ISO15693Command(RequestFlags.Addressed Or RequestFlags.HighDataRate Or RequestFlags.Inventory, ISO15693.CommandId.Inventory)
 
             ' TagList is replaced before the exchange, so on failure the caller receives an empty
             ' list, not its old one.
@@ -341,7 +341,7 @@ Namespace RFID.TagSys.S004
             Dim RFIDCommand As ISO15693Command
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.GetSystemInformation)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.GetSystemInformation)
 
             Dim RFIDResponse As ISO15693Response = Nothing
             If ISOCmdExec(S004ISO15693CommandFlags.WaitReply, RFIDCommand, RFIDResponse) Then
@@ -385,7 +385,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.GetMultipleBlockSecurityStatus)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.GetMultipleBlockSecurityStatus)
 
             Dim RFIDResponse As ISO15693Response = Nothing
 
@@ -467,7 +467,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.Lock)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.LockBlock)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -543,7 +543,7 @@ Namespace RFID.TagSys.S004
 
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.ReadSingleBlock)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.ReadSingleBlock)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -637,7 +637,7 @@ Namespace RFID.TagSys.S004
 
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.ReadMultipleBlock)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.ReadMultipleBlocks)
 
             Dim RFIDResponse As ISO15693Response = Nothing
 
@@ -734,7 +734,7 @@ Namespace RFID.TagSys.S004
             Dim Retval As Boolean = False
 
             ' Starts from Select_Flag instead of OptionFlagSet, unlike the read and lock commands.
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.Select_Flag, ISO15693.CommandId.WriteSingleBlock)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.[Select], ISO15693.CommandId.WriteSingleBlock)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -799,7 +799,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.Select_Flag, ISO15693.CommandId.WriteMultipleBlocks)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.[Select], ISO15693.CommandId.WriteMultipleBlocks)
             Dim RFIDResponse As ISO15693Response = Nothing
 
             If WriteOptionFlag Then
@@ -1010,7 +1010,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.WriteDSFID)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.WriteDSFID)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -1067,7 +1067,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.LockDSFID)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.LockDSFID)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -1126,7 +1126,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.WriteAFI)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.WriteAFI)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -1180,7 +1180,7 @@ Namespace RFID.TagSys.S004
             Dim bw As Utility.ByteWriter
             Dim Retval As Boolean = False
 
-            RFIDCommand = New ISO15693Command(RequestFlags.DataRateFlagSet Or RequestFlags.OptionFlagSet, ISO15693.CommandId.LockAFI)
+            RFIDCommand = New ISO15693Command(RequestFlags.HighDataRate Or RequestFlags.OptionFlagSet, ISO15693.CommandId.LockAFI)
 
 
             Dim RFIDResponse As ISO15693Response = Nothing
@@ -1307,19 +1307,19 @@ Namespace RFID.TagSys.S004
                             ' command's FrameId. Any other value is reported as InvalidResponse.
                             If Rsp.ErrId = Cmd.FrameId Then
 
-                                mError = S004Response.ErrStatID.Success ' 0 'this is ok
+                                mError = StatusCodes.OKAY ' 0 'this is ok
                                 RetVal = True
                             Else
-                                mError = S004Response.ErrStatID.InvalidResponse  '8
+                                mError = StatusCodes.UnexpectedReply  '8
                             End If
                         Else
                             mError = Rsp.ErrId
                         End If
                     Else
-                        mError = S004Response.ErrStatID.ResponseTimedOut    '1 
+                        mError = StatusCodes.COMMNOTACTIVE    '1 
                     End If
                 Else
-                    mError = S004Response.ErrStatID.CommandSendFailed
+                    mError = StatusCodes.COMMBUFFEREMPTY
                 End If
                 watch.Stop()
                 ' The time covers sending, waiting and parsing for this exchange only.

@@ -41,21 +41,21 @@ Public Module S004Support
 
         Select Case CType(ErrId, ErrorId)
 
-            Case ErrorId.BufferIsFull : Return "Reader Buffer is Full"
-            Case ErrorId.NoRFOn : Return "RF is NOT On"
+            Case ErrorId.ReaderBufferFull : Return "Reader Buffer is Full"
+            Case ErrorId.RFIsOff : Return "RF is NOT On"
             Case ErrorId.UnstableReceiver : Return "Unstable Receiver"
             Case ErrorId.IncorrectChipConfiguration : Return "Incorrect Chip Configuration for this Command"
             Case ErrorId.UnknownTag : Return "Unknown Tag"
-            Case ErrorId.AdrOrBlc : Return "Invalid Number of Pages and/or Number of Blocks"
+            Case ErrorId.InvalidNumberOfPagesBlocks : Return "Invalid Number of Pages and/or Number of Blocks"
             Case ErrorId.WriteError : Return "Write Error"
-            Case ErrorId.NoChipInField : Return "No Chip Found In The Field"
-            Case ErrorId.ReadError : Return "Can NOT Read the Chip"
+            Case ErrorId.NoChipFoundInField : Return "No Chip Found In The Field"
+            Case ErrorId.CanNotReadTheChip : Return "Can NOT Read the Chip"
             Case ErrorId.IncorrectPassword : Return "Incorrect Password"
             Case ErrorId.Collision : Return "Collision"
-            Case ErrorId.VerifWriteError : Return "Impossible Read After Write"
+            Case ErrorId.ImpossibleReadAfterWrite : Return "Impossible Read After Write"
             Case ErrorId.LockedAccessToATag : Return "Locked Access To A Tag"
-            Case ErrorId.UnknownCmd : Return "Unknown Command"
-            Case ErrorId.NbOfData : Return "Incorrect Number of Data"
+            Case ErrorId.UnknownCommand : Return "Unknown Command"
+            Case ErrorId.IncorrectNumberOfData : Return "Incorrect Number of Data"
             Case ErrorId.EepromFailure : Return "EEPROM Failure"
             ' The fallback gives the id in decimal, e.g. 200 rather than C8h.
             Case Else : Return "Unknown Error Id: " & ErrId
