@@ -4,7 +4,7 @@ Imports RenleTro.Logger
 Namespace Communications
 
 ''' <summary>
-''' Serial link. DataReceived runs on a SerialPort worker thread, so Windows Forms handlers of
+''' Serial link. DataRx and LineRx run on the connection's reader thread, so Windows Forms handlers of
 ''' DataRx or LineRx must marshal to the UI thread before touching controls.
 ''' </summary>
 Public Class SerialConnection
@@ -14,8 +14,7 @@ Public Class SerialConnection
     Private Const COM_READ_TIMEOUT As Integer = 1500    'milliseconds
 
     ''' <summary>
-    ''' Copied to the port only when Connect opens it, so changing it later does not affect an open
-    ''' port.
+    ''' The reader thread hands received bytes on once at least this many wait.
     ''' </summary>
     Private mReceiveBytesThreshold As Integer = 1
 
@@ -50,8 +49,8 @@ Public Class SerialConnection
     End Function
 
     ''' <summary>
-    ''' Each call creates a new SerialPort. The handler is attached only after Open succeeds, so a
-    ''' failed Open logs, returns False and leaves no handler.
+    ''' Each call creates a new SerialPort. The reader thread starts only after Open succeeds, so a
+    ''' failed Open logs, returns False and leaves no thread.
     ''' </summary>
     Public Overloads Function Connect(ByVal ComPort As String,
                                       ByVal BaudRate As Integer,
@@ -65,10 +64,13 @@ Public Class SerialConnection
 
             mSerialPort.ReadTimeout = COM_READ_TIMEOUT
             mSerialPort.WriteTimeout = COM_WRITE_TIMEOUT
-            mSerialPort.ReceivedBytesThreshold = mReceiveBytesThreshold
             mSerialPort.Open()
 
-            AddHandler mSerialPort.DataReceived, AddressOf mSerialPort_DataReceived
+            ' SerialPort.DataReceived and ReceivedBytesThreshold are not served everywhere (Mono),
+            ' so a reader thread waits for ReceiveBytesThreshold bytes and hands them on itself.
+            Dim Reader As New System.Threading.Thread(AddressOf ReadPort)
+            Reader.IsBackground = True
+            Reader.Start(mSerialPort)
 
             Return True
         Catch ex As Exception
@@ -100,6 +102,21 @@ Public Class SerialConnection
             Return False
         End Try
     End Function
+
+    Private Sub ReadPort(ByVal Port As Object)
+        Dim SerialPort As SerialPort = CType(Port, SerialPort)
+        Try
+            Do While SerialPort Is mSerialPort AndAlso SerialPort.IsOpen
+                If SerialPort.BytesToRead >= mReceiveBytesThreshold Then
+                    mSerialPort_DataReceived(SerialPort, Nothing)
+                Else
+                    System.Threading.Thread.Sleep(10)
+                End If
+            Loop
+        Catch ex As Exception
+            ' The port was closed under the thread.
+        End Try
+    End Sub
 
     Private Sub mSerialPort_DataReceived(ByVal sender As Object,
                                          ByVal e As SerialDataReceivedEventArgs)

@@ -22,6 +22,7 @@ Public Class DebugLogger
             ByVal Level As LogLevel,
             ByVal Fmt As String, ByVal ParamArray Params() As Object) As Boolean
         Try
+            System.Diagnostics.Debug.WriteLine(Me.FormatMessage(Timestamp, Level, Fmt, Params))
             Return True
         Catch ex As Exception
             '  Don't cause the calling code to bomb out, just because

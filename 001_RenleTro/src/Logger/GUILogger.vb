@@ -97,7 +97,7 @@ Public Class GUILogger
 
                 ' Create item
                 Dim ts As String = Timestamp.ToString("MM/dd HH:mm:ss")
-                Dim levelstr As String = Level.ToString
+                Dim levelstr As String = LevelName(Level)
                 Dim item As New ListViewItem(
                     New String() {
                         ts,

@@ -123,4 +123,15 @@ Namespace Logger
 
     End Enum
 
+    <CLSCompliant(True)> _
+    Public Module LogLevelNames
+        ''' <summary>
+        ''' The first name that LogLevel declares for Level (Error, not ERR or Exception).
+        ''' </summary>
+        Public Function LevelName(ByVal Level As LogLevel) As String
+            Dim Field As Reflection.FieldInfo = Array.Find(GetType(LogLevel).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static), Function(f) Level.Equals(f.GetValue(Nothing)))
+            Return If(Field Is Nothing, Level.ToString, Field.Name)
+        End Function
+    End Module
+
 End Namespace

@@ -170,7 +170,7 @@ Namespace Logger
             ' Timestamp.ToString runs outside the Try, so an invalid TimestampFormat makes this
             ' function throw. Level prints as its enum name, e.g. "<timestamp>: Warning: Disk
             ' low".
-            Return String.Format("{0}: {1}: {2}", Timestamp.ToString(Me.mTimestampFormat), Level, Msg)
+            Return String.Format("{0}: {1}: {2}", Timestamp.ToString(Me.mTimestampFormat), LevelName(Level), Msg)
         End Function
 
     End Class

@@ -32,12 +32,12 @@ Namespace RENTAVIK
             End Get
         End Property
         ''' <summary>
-        ''' Counts characters, not encoded bytes. A Nothing payload throws here; Channel builds
-        ''' frames from Message.Payload, which is never Nothing.
+        ''' Counts the payload's UTF-8 bytes, as they go on the wire. A Nothing payload throws here;
+        ''' Channel builds frames from Message.Payload, which is never Nothing.
         ''' </summary>
         Public ReadOnly Property Size() As Integer
             Get
-                Return Me.mPayload.Length
+                Return Text.Encoding.UTF8.GetByteCount(Me.mPayload)
             End Get
         End Property
         Public Property Payload() As String

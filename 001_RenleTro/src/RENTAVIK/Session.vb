@@ -197,7 +197,7 @@ Namespace RENTAVIK
             Public Sub PostFrame(s As Session)
                 Dim c = s.FindChannelByNumber(ChanNum)
                 If c IsNot Nothing Then s.PostFrame(
-                    New Frame(c, Frame.GetMessageType([Type]), MsgNum, DataBuf.ToString))
+                    New Frame(c, Frame.GetMessageType([Type]), MsgNum, Encoding.UTF8.GetString(Encoding.GetEncoding(28591).GetBytes(DataBuf.ToString))))
             End Sub
         End Class
 
@@ -443,7 +443,7 @@ Namespace RENTAVIK
         Private Sub ProcessRxData(RxData As Byte(), Count As Integer)
             Try
                 For IX As Integer = 0 To Count - 1
-                    Dim ch As Char = Chr(RxData(IX))
+                    Dim ch As Char = ChrW(RxData(IX))
                     Select Case mPktState.State
                         Case 0 'IDLE
                             If ch = "[" Then
