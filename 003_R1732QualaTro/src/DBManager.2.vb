@@ -28,11 +28,11 @@ Partial Public Class DBManager
                 ' give False.
                 Return oDS.Tables(0).Rows.Count = 1
             Catch ex As Exception
-                AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupZone: {0}", ex.Message)
+                AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupZone: {0}", ex.Message)
             End Try
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupZone: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupZone: {0}", ex.Message)
         End Try
 
         ' Reached after any logged error, so an error and an unknown zone look the same to the
@@ -75,7 +75,7 @@ Partial Public Class DBManager
             Return ToolList
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.GetToolsCheckedOutToEmployee: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.GetToolsCheckedOutToEmployee: {0}", ex.Message)
         End Try
     End Function
 
@@ -99,11 +99,11 @@ Partial Public Class DBManager
                 End If
                 Return False
             Catch ex As Exception
-                AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupTagAssocByTagId: {0}", ex.Message)
+                AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupTagAssocByTagId: {0}", ex.Message)
             End Try
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.SelectTagAssocByTagId: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.SelectTagAssocByTagId: {0}", ex.Message)
         End Try
 
         Return False
@@ -148,7 +148,7 @@ Partial Public Class DBManager
             Return (DA.ExecuteNonQuery(str))
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.UpdateTool: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.UpdateTool: {0}", ex.Message)
         End Try
 
         Return False
@@ -192,7 +192,7 @@ Partial Public Class DBManager
             Return t
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolByUTC: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolByUTC: {0}", ex.Message)
         Finally
             If Not ds Is Nothing Then
                 ds = Nothing
@@ -218,7 +218,7 @@ Partial Public Class DBManager
             Return t
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolByUTC: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolByUTC: {0}", ex.Message)
         Finally
             If Not ds Is Nothing Then
                 ds = Nothing
@@ -244,7 +244,7 @@ Partial Public Class DBManager
                 End Select
             End If
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.GetToolStatus: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.GetToolStatus: {0}", ex.Message)
         End Try
     End Function
 
@@ -283,7 +283,7 @@ Partial Public Class DBManager
             intRet = DA.ExecuteNonQuery(sSQL)
             Return intRet
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.UpdateToolStatus: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.UpdateToolStatus: {0}", ex.Message)
         End Try
 
     End Function
@@ -296,7 +296,7 @@ Partial Public Class DBManager
             ' duplicated ToolID both give False.
             Return (DA.ExecuteNonQuery(sSQL) = 1)
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.DeleteToolById: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.DeleteToolById: {0}", ex.Message)
         End Try
         Return False
 
@@ -321,11 +321,11 @@ Partial Public Class DBManager
                 End If
                 Return False
             Catch ex As Exception
-                AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolById: {0}", ex.Message)
+                AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolById: {0}", ex.Message)
             End Try
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolById: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupToolById: {0}", ex.Message)
         End Try
 
         Return False
@@ -341,7 +341,7 @@ Partial Public Class DBManager
             Return False
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.doestoolexist: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.doestoolexist: {0}", ex.Message)
             ' Unlike the lookups above, this rethrows, so a database error is not mistaken for a
             ' missing tool. The wrapper names the current method through StackFrame.
             Throw New Exception("Error in " & New StackFrame().GetMethod().Name & "().", ex)
@@ -460,7 +460,7 @@ Partial Public Class DBManager
                     Exit Select
             End Select
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.LookupemployeeById: {0}", GardeNix.Utilities.getFullErrorMessage(ex))
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.LookupemployeeById: {0}", GardeNix.Utilities.getFullErrorMessage(ex))
         End Try
 
         Return False
@@ -500,11 +500,11 @@ Partial Public Class DBManager
                 Return True
 
             Catch ex As Exception
-                AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.GetEmployeeInfo: {0}", ex.Message)
+                AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.GetEmployeeInfo: {0}", ex.Message)
             End Try
 
         Catch ex As Exception
-            AppLogger.LogMsg(Logger.LogLevel.ERROR, "Globals: Exception in DBManager.GetEmployeeInfo: {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.ERROR, "Globals: Exception in DBManager.GetEmployeeInfo: {0}", ex.Message)
         End Try
 
         Return False

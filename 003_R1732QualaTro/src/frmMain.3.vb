@@ -91,7 +91,7 @@ Partial Public Class frmMain
         Try
             ' Clearing first keeps the file logger from being added twice if startup runs again.
             AppLogger.Clear()
-            AppLogger.Add(New FileLogger(Logger.LogLevel.Message))
+            AppLogger.Add(New FileLogger(LogLevel.Message))
 
             'MAIN SCREEN
             CartID = My.Settings.CartID
@@ -412,7 +412,7 @@ Partial Public Class frmMain
 
             Return lvi
         Catch ex As Exception
-            AppLogger.LogMsgUncond(Logger.LogLevel.Message, "Error creating listviewitem:  " & ex.Message)
+            AppLogger.LogMsgUncond(LogLevel.Message, "Error creating listviewitem:  " & ex.Message)
         Finally
 
         End Try

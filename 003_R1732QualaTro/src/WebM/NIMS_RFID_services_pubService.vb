@@ -119,3 +119,36 @@ Namespace WebM
     End Class
     
 End Namespace
+
+Namespace WebM
+
+    '''<remarks>The person that GetName answers with.</remarks>
+    <System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://localhost/NIMS_RFID/services/pub/getName")>  _
+    Partial Public Class __PersonInfo
+        Public FirstName As String
+        Public LastName As String
+    End Class
+
+    '''<remarks/>
+    Public Delegate Sub GetNameCompletedEventHandler(ByVal sender As Object, ByVal e As GetNameCompletedEventArgs)
+
+    '''<remarks/>
+    Partial Public Class GetNameCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+
+        Private results() As Object
+
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+
+        '''<remarks/>
+        Public ReadOnly Property Result() As __PersonInfo
+            Get
+                Me.RaiseExceptionIfNecessary()
+                Return CType(Me.results(0), __PersonInfo)
+            End Get
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,50 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmWebBrowser
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.wbReport = New System.Windows.Forms.WebBrowser()
+        Me.SuspendLayout()
+        '
+        'wbReport
+        '
+        Me.wbReport.Location = New System.Drawing.Point(0, 0)
+        Me.wbReport.Name = "wbReport"
+        Me.wbReport.Size = New System.Drawing.Size(800, 600)
+        Me.wbReport.TabIndex = 0
+        Me.wbReport.Dock = System.Windows.Forms.DockStyle.Fill
+        '
+        'frmWebBrowser
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(800, 600)
+        Me.Controls.Add(Me.wbReport)
+        Me.Name = "frmWebBrowser"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Report"
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents wbReport As System.Windows.Forms.WebBrowser
+End Class
