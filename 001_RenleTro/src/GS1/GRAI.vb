@@ -129,7 +129,7 @@ Public Class GRAI
    ''' are not equal.
    ''' </summary>
    Public Overrides Function Equals(ByVal obj As Object) As Boolean
-      Dim TestValue As SSCC = TryCast(obj, SSCC)
+      Dim TestValue As GRAI = TryCast(obj, GRAI)
       If (TestValue Is Nothing) Then Return False
       If (Not Text.Equals(TestValue.Text)) Then Return False
       If (CompanyPrefixLength <> TestValue.CompanyPrefixLength) Then Return False

@@ -255,7 +255,7 @@ Public MustInherit Class EPCAbstract
         If URI.StartsWith(EPCAbstract.URI_EPC_TAG_PREFIX & SSCC96.URI_EPC_TAG_ENC_NAME & ":") Then Return SSCC96.ParseURITagEncoding(URI.Split(":")(4))
         ' Accepts a decimal count of 0..9999, then ".x", then 24 to 51 uppercase hex digits.
         If Regex.Match(URI, "\Aurn:epc:raw:(?:[0-9]|[1-9][0-9]{1,3})\.x[0-9A-F]{24,51}\Z").Success Then
-            RawData = URI.Split(":")(4)
+            RawData = URI.Split(":")(3)
             RawDataSplit = RawData.Split(".")
             ByteLen = CType(RawDataSplit(0), Integer)
             ' Substring(1) drops the leading "x".

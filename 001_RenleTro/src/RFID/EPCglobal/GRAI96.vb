@@ -338,8 +338,7 @@ Public Class GRAI96
     Public Shared Function ParseHexString(ByVal HexString As String) As GRAI96
         ' 24 hex digits hold the 96 bits.
         If (HexString.Length <> 24) Then Throw New ArithmeticException("Invalid HexString Length")
-        Dim BitSet As New BitSet(HexString)
-        Return New GRAI96(BitSet.GetBytes())
+        Return New GRAI96(HexString)
     End Function
 
     ''' <summary>

@@ -378,9 +378,7 @@ Namespace RFID.EPCglobal
                 Throw New ArithmeticException("Invalid HexString Length")
             End If
 
-            Dim bs As New BitSet(HexString)
-            Dim bytes As Byte() = bs.GetBytes
-            Return New SGTIN96(bytes)
+            Return New SGTIN96(HexString)
         End Function
 
         Public Shared Function LookupPartitionValue(ByVal CompanyPrefixLength As Integer) As Byte

@@ -330,9 +330,7 @@ Namespace RFID.EPCglobal
                 Throw New ArithmeticException("Invalid HexString Length")
             End If
 
-            Dim bs As New BitSet(HexString)
-            Dim bytes As Byte() = bs.GetBytes
-            Return New SSCC96(bytes)
+            Return New SSCC96(HexString)
         End Function
 
         Friend Sub SetFromBitSet(ByVal BitSet As BitSet)

@@ -15,7 +15,7 @@ Public Module Constants
 #Region "Tag Identification (TID) Memory Bank"
     'Allocation Class Identifier:
     Public Const TIDAllocClassId As Byte = &HE2
-    Public Const TIDAllocClassIdData As UInteger = &HE200000UI
+    Public Const TIDAllocClassIdData As UInteger = &HE2000000UI
     ''' <summary>
     ''' Selects the top byte of a 32-bit TID, the same byte GetAllocClassIdFromTID returns.
     ''' </summary>
