@@ -45,7 +45,8 @@ Friend Class Session
                 End Select
                 w.Send(mStream, mPacketSize)
             Loop
-        Catch ex As IOException
+        Catch ex As Exception
+            If Not TypeOf ex Is IOException Then Console.Error.WriteLine("Session ended: {0}", ex)
         Finally
             mStream.Dispose()
             mDb?.Dispose()
@@ -207,6 +208,7 @@ Friend Class Backend
         For i = 0 To statements.Count - 1
             Dim s = statements(i)
             Dim more = If(i < last OrElse inProc, TdsWriter.DONE_MORE, 0)
+            Dim mark = w.Length
             Try
                 Using batch As New NpgsqlBatch(mConn)
                     Dim cmd As New NpgsqlBatchCommand(s.Text)
@@ -229,8 +231,9 @@ Friend Class Backend
                     w.Done(token, status, curCmd, CLng(cmd.Rows))
                 End Using
                 If s.Text.StartsWith("CREATE TABLE", StringComparison.OrdinalIgnoreCase) Then LoadDeclared()
-            Catch ex As PostgresException
-                w.Error(ErrorNumber(ex.SqlState), 16, ex.MessageText)
+            Catch ex As Exception
+                w.Length = mark
+                w.Error(ErrorNumber(ex), 16, If(TryCast(ex, PostgresException)?.MessageText, ex.Message))
                 w.Done(token, TdsWriter.DONE_ERROR Or If(inProc, TdsWriter.DONE_MORE, 0), 0, 0)
                 Return False
             End Try
@@ -243,6 +246,7 @@ Friend Class Backend
     Public Function CallFunction(ByVal w As TdsWriter, ByVal name As String, ByVal params As List(Of (String, Object))) As Boolean
         Const Touched = "SELECT coalesce(sum(n_tup_ins + n_tup_upd + n_tup_del), 0)::bigint FROM pg_stat_xact_user_tables"
         Dim args = String.Join(", ", params.Select(Function(p) p.Item1 & " => @" & p.Item1))
+        Dim mark = w.Length
         Try
             Using tx = mConn.BeginTransaction()
                 Dim before = CLng(New NpgsqlCommand(Touched, mConn).ExecuteScalar())
@@ -265,9 +269,10 @@ Friend Class Backend
                 If after > before Then w.Done(TdsWriter.TOKEN_DONEINPROC, TdsWriter.DONE_MORE Or TdsWriter.DONE_COUNT, &HC5, after - before)
             End Using
             Return True
-        Catch ex As PostgresException
+        Catch ex As Exception
+            w.Length = mark
             ' 2812: could not find stored procedure
-            w.Error(If(ex.SqlState = "42883", 2812, ErrorNumber(ex.SqlState)), 16, ex.MessageText)
+            w.Error(If(TryCast(ex, PostgresException)?.SqlState = "42883", 2812, ErrorNumber(ex)), 16, If(TryCast(ex, PostgresException)?.MessageText, ex.Message))
             Return False
         End Try
     End Function
@@ -280,8 +285,8 @@ Friend Class Backend
     End Function
 
     ''' <summary>SQL Server's numbers for the errors that callers tell apart.</summary>
-    Private Shared Function ErrorNumber(ByVal sqlState As String) As Integer
-        Select Case sqlState
+    Private Shared Function ErrorNumber(ByVal ex As Exception) As Integer
+        Select Case TryCast(ex, PostgresException)?.SqlState
             Case "42601" : Return 102   ' syntax error
             Case "42P01" : Return 208   ' invalid object name
             Case "42703" : Return 207   ' invalid column name

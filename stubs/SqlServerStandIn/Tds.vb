@@ -33,6 +33,17 @@ Friend Class TdsWriter
     ''' <summary>Every error message written, for callers without a client (the schema loader).</summary>
     Public ReadOnly Errors As New List(Of String)
 
+    ''' <summary>Bytes written so far; setting it drops what came after.</summary>
+    Public Property Length As Long
+        Get
+            Return mBuf.Length
+        End Get
+        Set(ByVal value As Long)
+            mBuf.SetLength(value)
+            mBuf.Position = value
+        End Set
+    End Property
+
     Public Sub B(ByVal v As Integer)
         mOut.Write(CByte(v And &HFF))
     End Sub
