@@ -96,6 +96,7 @@ Friend Class Session
     Private Function Login(ByVal r As TdsReader, ByVal w As TdsWriter) As Boolean
         r.Pos = 8
         Dim packetSize = r.I32()
+        If packetSize < 512 Then packetSize = 4096
         Dim field = Function(index As Integer) As Byte()
                         r.Pos = 36 + index * 4
                         Dim offset = r.U16(), length = r.U16()
