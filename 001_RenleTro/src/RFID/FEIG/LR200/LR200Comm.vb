@@ -401,8 +401,9 @@ Public Class LR200Comm
 
     Public Function SaveConfigurationToEEPROM() As Boolean
 
-        ' The payload is the single byte 4; the overload below sends the masked address instead.
-        Dim DataBytes() As Byte = BuildByteArray(4, Nothing)
+        ' The payload is the mode bit for all blocks; the overload below sends the masked address
+        ' instead.
+        Dim DataBytes() As Byte = BuildByteArray(CfgModeMask, Nothing)
 
         Return (SendReceive(ControlByte.SaveConfigurationToEEPROM, DataBytes) = StatusCode.OK)
 
@@ -424,8 +425,9 @@ Public Class LR200Comm
 
     Public Function SetDefaultConfiguration(ByVal Location As CfgLocation) As Boolean
 
-        ' The value 4 is always set, and the location bit from Location is added to it.
-        Dim ModeLoc As Byte = 4
+        ' The mode bit for all blocks is always set, and the location bit from Location is added
+        ' to it.
+        Dim ModeLoc As Byte = CfgModeMask
         ModeLoc = ModeLoc Or (Location And CfgLocationMask)
 
         Dim DataBytes() As Byte = BuildByteArray(ModeLoc, Nothing)
@@ -1052,12 +1054,10 @@ Public Class LR200Comm
                     DebugPrintOBIDPayload("Rx", Rsp)
 
                     ' A reply counts as a failed exchange if its control byte differs from the
-                    ' command's or if it is flagged as an error.
+                    ' command's; its status is the caller's to judge.
                     If CByte(Rsp.CtrlByte) = Cmd.ControlId Then
 
-                        If Not Rsp.IsError Then
-                            Return True
-                        End If
+                        Return True
 
                     End If
 
@@ -1092,7 +1092,7 @@ Public Class LR200Comm
                                  Optional ByVal CommandData() As Byte = Nothing, _
                                  Optional ByRef ReplyData() As Byte = Nothing) As StatusCode
 
-        Dim Cmd As New LR200.OBIDCommand(CtrlByte)
+        Dim Cmd As New LR200.OBIDCommand(CtrlByte) With {.COMAdrs = Me.mAddress}
         Dim Rsp As LR200.OBIDResponse = Nothing
 
         If Not CommandData Is Nothing Then
