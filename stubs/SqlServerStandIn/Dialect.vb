@@ -120,7 +120,7 @@ Friend Module Dialect
         For i = 2 To sig.Count - 1
             If sig(i).Kind = Kind.Str AndAlso Comparisons.Contains(sig(i - 1).Text) AndAlso sig(i - 2).Kind = Kind.Word AndAlso
                dateTimeColumns.Contains(sig(i - 2).Text.ToLowerInvariant()) Then
-                ToDateTime(New List(Of (Token As Token, Index As Integer)) From {(sig(i), i)})
+                ToDateTime(New List(Of Token) From {sig(i)})
             End If
         Next
         result.Add(New Statement With {.Text = String.Concat(toks.Select(Function(t) t.Text)).Trim()})
@@ -128,8 +128,8 @@ Friend Module Dialect
 
     ''' <summary>The items of the parenthesised list that opens at sig(open), split at its top-level
     ''' commas; close is set to the index of its closing parenthesis.</summary>
-    Private Function SplitList(ByVal sig As List(Of Token), ByVal open As Integer, ByRef close As Integer) As List(Of List(Of (Token As Token, Index As Integer)))
-        Dim parts As New List(Of List(Of (Token As Token, Index As Integer))) From {New List(Of (Token As Token, Index As Integer))}
+    Private Function SplitList(ByVal sig As List(Of Token), ByVal open As Integer, ByRef close As Integer) As List(Of List(Of Token))
+        Dim parts As New List(Of List(Of Token)) From {New List(Of Token)}
         Dim depth = 0
         close = sig.Count
         For i = open + 1 To sig.Count - 1
@@ -141,23 +141,23 @@ Friend Module Dialect
                 depth -= 1
             End If
             If t.Text = "," AndAlso depth = 0 Then
-                parts.Add(New List(Of (Token As Token, Index As Integer)))
+                parts.Add(New List(Of Token))
             Else
-                parts.Last().Add((t, i))
+                parts.Last().Add(t)
             End If
         Next
         Return parts
     End Function
 
     ''' <summary>Makes one value that SQL Server would convert to datetime readable by PostgreSQL.</summary>
-    Private Sub ToDateTime(ByVal value As List(Of (Token As Token, Index As Integer)))
+    Private Sub ToDateTime(ByVal value As List(Of Token))
         If value.Count = 0 Then Return
-        If value.Count = 1 AndAlso value(0).Token.Kind = Kind.Str Then
-            Dim inner = value(0).Token.Text.Substring(1, value(0).Token.Text.Length - 2)
-            If TimeOnly.IsMatch(inner) Then value(0).Token.Text = "'1900-01-01 " & inner.Trim() & "'"
-        ElseIf value.All(Function(v) v.Token.Kind = Kind.Number OrElse "+-*/()".Contains(v.Token.Text)) Then
-            value(0).Token.Text = "(TIMESTAMP '1900-01-01' + (" & value(0).Token.Text
-            value.Last().Token.Text &= ") * INTERVAL '1 day')"
+        If value.Count = 1 AndAlso value(0).Kind = Kind.Str Then
+            Dim inner = value(0).Text.Substring(1, value(0).Text.Length - 2)
+            If TimeOnly.IsMatch(inner) Then value(0).Text = "'1900-01-01 " & inner.Trim() & "'"
+        ElseIf value.All(Function(v) v.Kind = Kind.Number OrElse "+-*/()".Contains(v.Text)) Then
+            value(0).Text = "(TIMESTAMP '1900-01-01' + (" & value(0).Text
+            value.Last().Text &= ") * INTERVAL '1 day')"
         End If
     End Sub
 
@@ -167,7 +167,7 @@ Friend Module Dialect
         Dim defs As New List(Of String)
         Dim comments As New List(Of Statement)
         For Each part In SplitList(sig, open, 0)
-            Dim words = part.Select(Function(p) p.Token).Where(Function(t) Not t.Is_("CLUSTERED") AndAlso Not t.Is_("NONCLUSTERED")).ToList()
+            Dim words = part.Where(Function(t) Not t.Is_("CLUSTERED") AndAlso Not t.Is_("NONCLUSTERED")).ToList()
             Dim first = words(0)
             If {"CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK"}.Any(Function(k) first.Is_(k)) Then
                 defs.Add(String.Join(" ", words.Select(Function(t) t.Text)))

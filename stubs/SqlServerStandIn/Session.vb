@@ -231,7 +231,6 @@ Friend Class Backend
                     If curCmd <> 0 Then status = status Or TdsWriter.DONE_COUNT
                     w.Done(token, status, curCmd, CLng(cmd.Rows))
                 End Using
-                If s.Text.StartsWith("CREATE TABLE", StringComparison.OrdinalIgnoreCase) Then LoadDeclared()
             Catch ex As Exception
                 w.Length = mark
                 w.Error(ErrorNumber(ex), 16, If(TryCast(ex, PostgresException)?.MessageText, ex.Message))
@@ -239,6 +238,7 @@ Friend Class Backend
                 Return False
             End Try
         Next
+        If statements.Any(Function(s) s.Text.StartsWith("COMMENT ON COLUMN")) Then LoadDeclared()
         Return True
     End Function
 
