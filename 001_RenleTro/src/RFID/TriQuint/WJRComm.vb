@@ -369,7 +369,7 @@ Namespace RFID.TriQuint
         Public Function UpdateReaderInfo() As Boolean
             Dim Success As Boolean = False
             'Call command to request reader info
-            Dim CmdReaderInfo As New WJRCommand(CmdId.CmdGetReaderInformation)
+            Dim CmdReaderInfo As New WJRCommand(CmdId.ReaderInfo)
             'Parse the reader info from command response data
             'setup response object
             Dim Rsp As WJRResponse = Nothing
@@ -412,7 +412,7 @@ Namespace RFID.TriQuint
         Public Function EnterBootloader() As Boolean
             Dim Success As Boolean = False
 
-            Dim CmdEnterBootLoader As New WJRCommand(CmdId.CmdEnterBootloader)
+            Dim CmdEnterBootLoader As New WJRCommand(CmdId.EnterBootloader)
             Dim Rsp As WJRResponse = Nothing
 
             ' Only the send is checked. No reply is awaited, so True means the frame went out.
@@ -448,7 +448,7 @@ Namespace RFID.TriQuint
             Dim End_Flag As Boolean = False   'Last Data Packet Received (CmdComplete) and Data Parsed Successfully
 
             'Create Command Request Object
-            Dim InventoryCmd As New WJRCommand(CmdId.CmdGEN2Inventory)
+            Dim InventoryCmd As New WJRCommand(CmdId.Gen2Command)
 
             'Setup Response Object
             Dim InventoryRsp As WJRResponse = Nothing
@@ -579,7 +579,7 @@ Namespace RFID.TriQuint
             Dim Success As Boolean = False
 
             'create command object for WJP type and subtype & payload
-            Dim Cmd As New WJRCommand(CmdId.CmdGEN2SelectListControl)                          '($60)
+            Dim Cmd As New WJRCommand(CmdId.Gen2Command)                          '($60)
             Dim WriteRsp As WJRResponse = Nothing
 
 
@@ -588,9 +588,9 @@ Namespace RFID.TriQuint
 
             'add payload
             Dim Args As New ByteWriter
-            ' The first byte selects the select-list operation. Its value is borrowed from
-            ' StatusCode, and the remaining fields are read by position.
-            Args.Write(CType(StatusCode.Command, Byte))                     '16
+            ' The first byte selects the select-list operation, and the remaining fields are read
+            ' by position.
+            Args.Write(CType(Gen2Subcommands.SelectAdd, Byte))                     '16
             Args.Write(Record.Target)
             Args.Write(Record.Action)
             Args.Write(Record.MemBank)
@@ -620,7 +620,7 @@ Namespace RFID.TriQuint
             Dim Success As Boolean = False
 
             'create command object for WJP type and subtype & payload
-            Dim Cmd As New WJRCommand(CmdId.CmdGEN2SelectListControl)                             '($60)
+            Dim Cmd As New WJRCommand(CmdId.Gen2Command)                             '($60)
             Dim WriteRsp As WJRResponse = Nothing
 
             'Check that reader is connected
@@ -628,7 +628,7 @@ Namespace RFID.TriQuint
 
             'add payload
             Dim Args As New ByteWriter
-            Args.Write(CType(StatusCode.Status, Byte))
+            Args.Write(CType(Gen2Subcommands.SelectRemove, Byte))
             Args.Write(Index)
             Cmd.SetData(Args.Data) 'use Index value
 
@@ -660,7 +660,7 @@ Namespace RFID.TriQuint
 
 
             'create command object for WJP type and subtype & payload
-            Dim Cmd As New WJRCommand(CmdId.CmdGEN2SelectListControl)                         '($60)            
+            Dim Cmd As New WJRCommand(CmdId.Gen2Command)                         '($60)            
             Dim WriteRsp As WJRResponse = Nothing
             Dim LastData As Byte() = Nothing
             Dim i As Integer = 0
@@ -674,7 +674,7 @@ Namespace RFID.TriQuint
 
             'add payload
             Dim Args As New ByteWriter
-            Args.Write(CType(StatusCode.ReadIndex, Byte))
+            Args.Write(CType(Gen2Subcommands.SelectRead, Byte))
             Cmd.SetData(Args.Data) 'use Index value
 
             'send command and get response
@@ -771,7 +771,7 @@ Namespace RFID.TriQuint
 
 
             'create command object for WJP type and subtype & payload
-            Dim ReadMemoryBankCmd As New WJRCommand(CmdId.CmdGen2ReadMemoryBank)        '($20)
+            Dim ReadMemoryBankCmd As New WJRCommand(CmdId.Gen2Command)        '($20)
             Dim ReadMemoryBankRsp As WJRResponse = Nothing
             Dim LastResponseData As Byte() = Nothing
 
@@ -782,7 +782,7 @@ Namespace RFID.TriQuint
 
             'add payload
             Dim CmdArgs As New ByteWriter
-            CmdArgs.Write(CType(StatusCode.Command, Byte))
+            CmdArgs.Write(CType(Gen2Subcommands.Read, Byte))
             CmdArgs.Write(Me.mActiveAntenna)
             CmdArgs.Write(Me.mRFPower)
             CmdArgs.Write(Me.mSL)
@@ -831,7 +831,6 @@ Namespace RFID.TriQuint
                                     Dim BR As New ByteReader(LastResponseData)
 
                                     'Local Temp Variables
-                                    Dim WordCount As Byte = 0
 
                                     'Loop through payload reading frames
                                     While Not BR.EndOfData
@@ -919,7 +918,7 @@ Namespace RFID.TriQuint
 
 
             'create command object for WJP type and subtype & payload
-            Dim WriteCmd As New WJRCommand(CmdId.CmdGen2WriteMemoryBank)        '($21)
+            Dim WriteCmd As New WJRCommand(CmdId.Gen2Command)        '($21)
             Dim WriteRsp As WJRResponse = Nothing
             Dim LastResponseData As Byte() = Nothing
 
@@ -928,7 +927,7 @@ Namespace RFID.TriQuint
 
             'add payload
             Dim CmdArgs As New ByteWriter
-            CmdArgs.Write(CType(StatusCode.Status, Byte))         '(CmdWordCount ($21))
+            CmdArgs.Write(CType(Gen2Subcommands.Write, Byte))         '(CmdWordCount ($21))
             CmdArgs.Write(Me.mActiveAntenna)
             CmdArgs.Write(Me.mRFPower)
             CmdArgs.Write(Me.mSL)
