@@ -11,7 +11,7 @@ Namespace RFID.TriQuint
   ''' </summary>
   Public Class WJRBootloader
     Private mRdrCom As ByteStreamIO
-    Private mRxDataHoldBuffer As Byte() = Nothing
+    Private mRxDataHoldBuffer As Byte() = New Byte() {}
 
 
 #Region "Public Methods"
@@ -55,9 +55,6 @@ Namespace RFID.TriQuint
       Dim bytes() As Byte
 
       bytes = ArrayEx.Concat(mRxDataHoldBuffer, mRxDataHoldBuffer.Length, Data, Count)
-
-      Do
-      Loop While bytes.Length > 0
 
       mRxDataHoldBuffer = bytes
     End Sub

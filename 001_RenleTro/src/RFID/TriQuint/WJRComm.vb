@@ -470,7 +470,7 @@ Namespace RFID.TriQuint
             Dim InventoryArgs As New ByteWriter
             ' The seven fields are written in this fixed order. The reader takes them by position,
             ' so the order is part of the command format.
-            InventoryArgs.Write(1)
+            InventoryArgs.Write(CByte(1))
             InventoryArgs.Write(mActiveAntenna)
             InventoryArgs.Write(Me.mRFPower)
             InventoryArgs.Write(mSL)
@@ -706,14 +706,13 @@ Namespace RFID.TriQuint
                                 'Read Token Count - Number of Records to Process
                                 Dim TokenCount As Byte = BR.ReadByte()
 
-                                ' ReDim gives TokenCount + 1 elements because VB takes the upper
-                                ' bound, not the length.
-                                ReDim SelectList(TokenCount)
+                                ' VB takes the upper bound, so TokenCount - 1 gives TokenCount elements.
+                                ReDim SelectList(TokenCount - 1)
 
                                 'Loop Thru Tokens Reading Select Record
                                 For i = 1 To (TokenCount * 39) - 1 Step 39
 
-                                    Dim SR As New SelectRecord(BR.ReadBytes(39))
+                                    SelectList(i \ 39) = New SelectRecord(BR.ReadBytes(39))
 
 
                                 Next 'Record Data
@@ -742,7 +741,7 @@ Namespace RFID.TriQuint
 
             End If
 
-            Return Success
+            Return End_Flag
 
         End Function
 
