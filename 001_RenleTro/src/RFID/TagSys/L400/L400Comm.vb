@@ -238,10 +238,10 @@ Public Class L400Comm
         ' The append order is the wire layout the firmware reads, so these fields must stay in
         ' this order.
         Cmd.AppendData(Config.DHCPEnabled)
-        Cmd.AppendData(Config.IPAddress)
-        Cmd.AppendData(Config.NetworkMask)
-        Cmd.AppendData(Config.Gateway)
-        Cmd.AppendData(Config.DNS)
+        Cmd.AppendData(BitConverter.GetBytes(Config.IPAddress))
+        Cmd.AppendData(BitConverter.GetBytes(Config.NetworkMask))
+        Cmd.AppendData(BitConverter.GetBytes(Config.Gateway))
+        Cmd.AppendData(BitConverter.GetBytes(Config.DNS))
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = 0 Then
@@ -604,7 +604,7 @@ Public Class L400Comm
         ' Success is judged only by the echoed length matching; the content is not compared. A
         ' ByteSequence of Nothing raises NullReferenceException here.
         If ByteSequence.Length > 128 Then Throw New ArgumentOutOfRangeException("ByteSequence", "ByteSequence Max Length = 128d")
-        Dim Cmd As New L400Command(CommandId.SpeedBench, ByteSequence)
+        Dim Cmd As New L400Command(CommandId.Loopback, ByteSequence)
         Dim Rsp As L400Response = Nothing
         If TxCmdRxRsp(Cmd, Rsp) Then
             If Rsp.DataLength = ByteSequence.Length Then
@@ -1346,7 +1346,7 @@ Public Class L400Comm
     Public Function ISO15693ReadMultipleBlocks(ByVal FirstBlock As Byte, ByVal NumberOfBlocks As Byte, ByRef Data() As Byte, Optional ByVal TagUID() As Byte = Nothing) As Boolean
         Dim Result As Boolean = False
         If TagUID IsNot Nothing AndAlso TagUID.Length <> 8 Then Throw New ArgumentNullException("TagUID", "TagUID Length Must be 8")
-        Dim Cmd As New L400Command(CommandId.ISO15693WriteMultipleBlocks)
+        Dim Cmd As New L400Command(CommandId.ISO15693ReadMultipleBlocks)
         Cmd.AppendData(L400_RADIO_SUBSYSTEM_ID)
         Cmd.AppendData(FirstBlock)
         Cmd.AppendData(NumberOfBlocks)

@@ -161,7 +161,7 @@ Namespace RFID.TagSys.L400
 
 #Region "Public Methods"
 
-		Public Sub GetTagData(ByVal TagData() As Byte)
+		Public Sub GetTagData(ByRef TagData() As Byte)
 			ReDim TagData((mTagData.Length - 1))
 
 			Array.Copy(mTagData, TagData, mTagData.Length)
