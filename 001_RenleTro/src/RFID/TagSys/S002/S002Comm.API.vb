@@ -244,8 +244,7 @@ Partial Public Class S002Comm
             If (Not Rsp.Data Is Nothing) AndAlso _
                     (Rsp.Data.Count = 1) AndAlso _
                     (Rsp.Data(0).Length = 4) Then
-                IOStatus = New S00xIO
-                S00xIO.TryParse(Rsp.Data(0))
+                IOStatus = S00xIO.TryParse(Rsp.Data(0))
                 Success = True
             End If
         End If

@@ -1,7 +1,6 @@
 Imports System.Threading
 Imports L400Reader
 Imports RenleTro.RFID.TagSys.L400
-Imports StxE2Reader
 
 Public Class L400Tests
 
