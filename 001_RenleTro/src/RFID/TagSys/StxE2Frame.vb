@@ -19,7 +19,7 @@ Public Class StxE2Frame
 
     Private Const MIN_FRAME_NOTSECURED_LENGTH As Integer = 4
     Private Const MIN_FRAME_NOTADDRESSED_LENGTH As Integer = 5
-    Private Const MIN_FRAME_FASTMODE_LENGTH As Integer = 3
+    Private Const MIN_FRAME_FASTMODE_LENGTH As Integer = 5
 
     'this value is in the header part of the frame....
     ' we are using an byte in the header to mean "fastmode" and this is what we will use if we are dealing with

@@ -173,6 +173,7 @@ Namespace RFID.TagSys.S004
 
 
                                 End Select
+                                Retval = True
                             End If
                         End If
 
