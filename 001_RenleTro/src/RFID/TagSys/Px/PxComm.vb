@@ -951,7 +951,7 @@ Namespace RFID.TagSys.Px
                                 Dim Index As Integer = 0
                                 'LastByteMissing - Then Chip ID Dropped First byte!!!!!
                                 For Each b1 As Byte() In Rsp.Data
-
+                                    C270Tags.Add(BitConverter.ToUInt64(b1, 0))
 
                                 Next
 
