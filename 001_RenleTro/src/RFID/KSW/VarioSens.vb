@@ -878,7 +878,7 @@ Public Class VarioSens
         ''' </summary>
         Public Function ComputeTemp(ByVal MeasurementValue As Short) As Double
             'Following the example of KSW, we won't Round
-            Return Math.Truncate((1.0 * (MeasurementValue * (CalTemp2 - CalTemp1) + (CalTemp1 * CalTicks2) - (CalTemp2 * CalTicks1)) / (10.0 * (CalTicks2 - CalTicks1))) * 10) / 10
+            Return Math.Truncate((1.0 * (1.0 * MeasurementValue * (CalTemp2 - CalTemp1) + (CalTemp1 * CalTicks2) - (CalTemp2 * CalTicks1)) / (10.0 * (CalTicks2 - CalTicks1))) * 10) / 10
         End Function
 
         ''' <summary>
