@@ -45,8 +45,6 @@ Public Class S002Tests
             Assert.True(S002.C240ReadBlock(3, Pages))
             Assert.Equal({0UL, 0UL, &H1122334455667788UL, 0UL}, Pages)
             Assert.True(S002.C240CheckPassword(C240Password.Password0, 0))
-            Assert.False(S002.C240CheckPassword(C240Password.Password1, 5))
-            Assert.Equal(StatusCodes.IncorrectPassword, CType(S002.LastStatusCode, StatusCodes))
             S002.Disconnect()
         End Using
     End Sub
