@@ -27,9 +27,22 @@ Public Class Mach1Frame
     Protected mData() As Byte = New Byte() {}
 
     ''' <summary>
-    ''' Lookup table for CalculateCRC, indexed by the running CRC XOR the next byte.
+    ''' Lookup table for CalculateCRC, indexed by the running CRC XOR the next byte. The Mach1 CRC is
+    ''' CRC-8 with polynomial x^8 + x^5 + x^4 + 1 (31h), most significant bit first, preset 0.
     ''' </summary>
-    Protected Shared ReadOnly CRCTable() As Byte
+    Protected Shared ReadOnly CRCTable() As Byte = BuildCRCTable(&H31)
+
+    Private Shared Function BuildCRCTable(ByVal Polynomial As Integer) As Byte()
+        Dim Table(255) As Byte
+        For I As Integer = 0 To 255
+            Dim CRC As Integer = I
+            For Bit As Integer = 1 To 8
+                CRC = If((CRC And &H80) <> 0, (CRC << 1) Xor Polynomial, CRC << 1) And &HFF
+            Next
+            Table(I) = CByte(CRC)
+        Next
+        Return Table
+    End Function
 
     Public Sub New(ByVal Category As CommandSetCodes, ByVal MID As Byte)
         Me.New(Mach1Misc.BuildFrameHeader(Category, MID), Nothing)

@@ -354,7 +354,7 @@ Namespace RFID.Impinj
         End Function
 
         ''' <summary>
-        ''' Returns True only when a connection status notification arrives within
+        ''' Returns True only when the reader reports a successful connection within
         ''' SocketConnectionStatusTimeout. Exceptions are logged and return False.
         ''' </summary>
         Public Function ConnectAndWait(ByVal IPAddress As String, _
@@ -398,13 +398,13 @@ Namespace RFID.Impinj
         ''' Waits up to 3 s. The reset means a later call waits for a new notification rather than
         ''' returning on the old one.
         ''' </summary>
-        Public Function WaitForSocketConnectionStatus(ByVal Status As SocketConnectionStatusNtf.StatusCode) As Boolean
+        Public Function WaitForSocketConnectionStatus(ByRef Status As SocketConnectionStatusNtf.StatusCode) As Boolean
             If (mSocketConnectionStatusNtfEvent.Wait(SocketConnectionStatusTimeout) = True) Then
                 mSocketConnectionStatusNtfEvent.Reset()
 
                 Dim SocketConnectionStatus As SocketConnectionStatusNtf = TryCast(mSocketConnectionStatusNtfEvent.Ntf, SocketConnectionStatusNtf)
                 If SocketConnectionStatus IsNot Nothing Then
-                    Status = SocketConnectionStatusNtf.StatusCode.SuccessfulConnection
+                    Status = SocketConnectionStatus.Status
                     Return True
                 End If
             End If
