@@ -1,6 +1,13 @@
 Imports System.Collections.Concurrent
 Imports RenleTro.RFID.Impinj
 
+' Run alone: the driver's 1 s connect and 3 s status waits rest on thread-pool callbacks, which
+' tests running beside them can hold up under Mono.
+<CollectionDefinition("Speedway", DisableParallelization:=True)>
+Public Class SpeedwayCollection
+End Class
+
+<Collection("Speedway")>
 Public Class SpeedwayTests
 
     Private Shared Function Connected(ByVal Reader As SpeedwayReader, Optional ByVal Boot As Boolean = True) As Speedway
