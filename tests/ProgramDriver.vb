@@ -27,8 +27,9 @@ Friend Class ProgramDriver
 
     Public Shared ReadOnly Settings As R1732___QualaTro.My.MySettings = R1732___QualaTro.My.MySettings.Default
 
-    Public Shared ReadOnly ConnectionString As String =
-        CType(Configuration.ConfigurationManager.GetSection("userSettings/R1732___QualaTro.My.MySettings"), Configuration.ClientSettingsSection).Settings.Get("SQLConnectionString").Value.ValueXml.InnerText
+    ''' <summary>The program's own (app.config), unless TOOLSAVER_CONNECTION names another database.</summary>
+    Public Shared ReadOnly ConnectionString As String = If(Environment.GetEnvironmentVariable("TOOLSAVER_CONNECTION"),
+        CType(Configuration.ConfigurationManager.GetSection("userSettings/R1732___QualaTro.My.MySettings"), Configuration.ClientSettingsSection).Settings.Get("SQLConnectionString").Value.ValueXml.InnerText)
 
     Public Sub Answer(ParamArray Answers() As Action(Of Form))
         For Each A As Action(Of Form) In Answers
