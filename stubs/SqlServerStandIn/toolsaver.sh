@@ -10,11 +10,11 @@ asPG() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else sudo -u p
 PGV=$(ls /usr/lib/postgresql | sort -n | tail -1)
 $SUDO pg_ctlcluster "$PGV" main status >/dev/null 2>&1 || { $SUDO pg_ctlcluster "$PGV" main start && echo PGSTARTED=1; } || exit 1
 PGPORT=$(pg_lsclusters -h | awk -v v="$PGV" '$1==v && $2=="main" {print $3}')
-[ "${1:-}" = fresh ] && { (cd / && asPG psql -q -p "$PGPORT" -c 'DROP DATABASE IF EXISTS "ToolSaver" WITH (FORCE)' -c 'DROP ROLE IF EXISTS "RFID_SVC"') || exit 1; }
+[ "${1:-}" = fresh ] && { (cd / && asPG psql -q -p "$PGPORT" -c 'DROP DATABASE IF EXISTS "ToolSaver" WITH (FORCE)') || exit 1; }
 STANDIN="dotnet stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll"
 dotnet build stubs/SqlServerStandIn -v q -nologo >/dev/null || exit 1
 if ! (cd / && asPG psql -p "$PGPORT" -tAc "SELECT 1 FROM pg_database WHERE datname = 'ToolSaver'") | grep -q 1; then
-  (cd / && asPG psql -q -p "$PGPORT" -c "CREATE ROLE \"RFID_SVC\" LOGIN PASSWORD 'ToolSaver-dev'" -c 'CREATE DATABASE "ToolSaver" OWNER "RFID_SVC"') || exit 1
+  (cd / && asPG psql -q -p "$PGPORT" -c "DO \$\$BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname = 'RFID_SVC') THEN CREATE ROLE \"RFID_SVC\" LOGIN PASSWORD 'ToolSaver-dev'; END IF; END\$\$" -c 'CREATE DATABASE "ToolSaver" OWNER "RFID_SVC"') || exit 1
   $STANDIN --load 003_R1732QualaTro/src/ToolSaver.sql \
     --postgres "Host=127.0.0.1;Port=$PGPORT;Username=RFID_SVC;Password=ToolSaver-dev;Database=ToolSaver" >/dev/null || exit 1
 fi
