@@ -472,9 +472,8 @@ Public Class XMLRequestHelper
     End Function
 
     ''' <summary>
-    ''' Returns every attribute of the element, keyed by name. A missing element gives an empty
-    ''' dictionary, never Nothing. Attribute names are unique within a well-formed element, so Add
-    ''' cannot meet a duplicate key.
+    ''' Returns the AttrName attribute of the element, keyed by name. A missing element or attribute
+    ''' gives an empty dictionary, never Nothing.
     ''' </summary>
     Public Shared Function ExtractAttributeValuesFromEIPReply(ByVal RespText As String, ByVal EIPName As String, ByVal AttrName As String) As IDictionary(Of String, String)
         Dim AttrValues As New Dictionary(Of String, String)
@@ -487,7 +486,7 @@ Public Class XMLRequestHelper
         If EIPNode IsNot Nothing Then
             Dim Attr As XmlNode
             For Each Attr In EIPNode.Attributes
-                AttrValues.Add(Attr.Name, Attr.Value)
+                If Attr.Name = AttrName Then AttrValues.Add(Attr.Name, Attr.Value)
             Next
         End If
 

@@ -71,8 +71,8 @@ Public Class GUILogger
                 )
             Else
                 '  Get rid of the top item if needed to limit the number of log entries
-                While Me.mLogListView.Items.Count > MAX_LOG_ENTRIES
-                    ' Trims to 200 rows before the add, so the list holds at most 201.
+                While Me.mLogListView.Items.Count >= MAX_LOG_ENTRIES
+                    ' Trims to 199 rows before the add, so the list holds at most 200.
                     mLogListView.Items.RemoveAt(0)
                 End While
 

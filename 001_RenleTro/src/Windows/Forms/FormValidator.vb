@@ -520,6 +520,7 @@ Namespace Windows.Forms
 			Protected mMaxValue As Double
 			Protected mAlwaysAllowZero As Boolean
 			Protected mAllowBlank As Boolean
+			Private Shared ReadOnly DecimalSeparator As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
 
 			Public Sub New(ByVal Owner As FormValidator, ByVal Ctrl As Control, ByVal MinValue As Double, ByVal MaxValue As Double, ByVal AlwaysAllowZero As Boolean, ByVal AllowBlank As Boolean)
 				MyBase.New(Owner, Ctrl)
@@ -539,7 +540,8 @@ Namespace Windows.Forms
 			End Sub
 
 			Public Overrides Sub OnKeyPress(ByVal Ctrl As System.Windows.Forms.Control, ByVal e As System.Windows.Forms.KeyPressEventArgs)
-				e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar))
+				' The decimal separator is let through as well, so a fraction can be typed.
+				e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) OrElse DecimalSeparator.Contains(e.KeyChar))
 			End Sub
 
 			Public Overrides Function DoValidation(Ctrl As Control) As Boolean
@@ -548,7 +550,7 @@ Namespace Windows.Forms
 					Return mAllowBlank
 				End If
 				RawText = Ctrl.Text
-				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+$") Then
+				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+(" & Text.RegularExpressions.Regex.Escape(DecimalSeparator) & "[0123456789]+)?$") Then
 					Return False
 				End If
 				Dim tmp As Double = CDbl(RawText)
