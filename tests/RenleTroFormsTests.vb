@@ -2,6 +2,7 @@ Imports System.Drawing
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports RenleTro
+Imports RenleTro.Logger
 Imports RenleTro.Windows.Forms
 
 <Collection("Forms")>
@@ -44,6 +45,115 @@ Public Class RenleTroFormsTests
             Assert.Equal({"q", "W", "{BACKSPACE}", "-"}, pressed)
             Assert.Equal("q-", tb.Text)
             oskButton.CloseKeyboard()
+        End Using
+    End Sub
+
+
+    <Fact>
+    Public Sub FormValidatorRefusesEmptyAndOutOfRangeFields()
+        Using name As New TextBox, int As New TextBox, lng As New TextBox, dbl As New TextBox
+            Dim validator As New FormValidator
+            validator.AddNotBlank(name, "")
+            validator.AddInteger(int, "", 1, 100)
+            validator.AddLong(lng, "", 1, 10000000000L)
+            validator.AddDouble(dbl, "", 0.5, 9.5)
+            Assert.Same(name, validator.GetFirstInvalidControl())
+            Assert.Equal(FormValidator.InvalidBackColor, name.BackColor)
+            name.Text = "Hammer" : int.Text = "101" : lng.Text = "20000000000" : dbl.Text = (9.6).ToString
+            Assert.Same(int, validator.GetFirstInvalidControl())
+            Assert.False(validator.IsControlValid(lng) OrElse validator.IsControlValid(dbl))
+            int.Text = "100" : lng.Text = "10000000000" : dbl.Text = (2.5).ToString
+            Assert.True(validator.AllControlsAreValid())
+            Assert.NotEqual(FormValidator.InvalidBackColor, dbl.BackColor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ControlUtilsClonesAndFindsControls()
+        Using panel As New Panel With {.Name = "pnl"}, menu As New MenuStrip
+            Dim group As New GroupBox With {.Name = "grp"}
+            group.Controls.Add(New Label With {.Name = "lbl", .Text = "Zone"})
+            group.Controls.Add(New CheckBox With {.Name = "chk", .ThreeState = True, .CheckState = CheckState.Indeterminate})
+            panel.Controls.Add(group)
+            Dim copy As Control = CloneControl(panel, "2", True)
+            Assert.Equal("Zone", FindDescendant(copy, "lbl_2").Text)
+            Assert.Equal(CheckState.Indeterminate, CType(FindDescendant(copy, "chk_2"), CheckBox).CheckState)
+            Assert.Same(group, FindDescendant(panel, "grp"))
+            Dim file As New ToolStripMenuItem("File")
+            file.DropDownItems.Add(New ToolStripMenuItem("Exit") With {.Name = "mnuExit"})
+            menu.Items.Add(file)
+            Dim menuCopy As MenuStrip = CloneMenuStrip(menu, "2")
+            Assert.Equal("mnuExit_2", CType(menuCopy.Items(0), ToolStripMenuItem).DropDownItems(0).Name)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SplashScreenShowsTextAndBackground()
+        Using splash As New SplashScreen
+            splash.Show()
+            Pump()
+            Assert.StartsWith("Version " & GetType(BoW).Assembly.GetName().Version.Major, FindDescendant(splash, "Version").Text)
+            Assert.NotEqual("ApplicationTitle", FindDescendant(splash, "ApplicationTitle").Text)
+            Assert.Equal(New Size(496, 303), FindDescendant(splash, "MainLayoutPanel").BackgroundImage.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BigMessageBoxDialogIconsLoad()
+        ' What BigMessageBoxDialog.InitializeComponent reads through ComponentResourceManager.
+        Dim resources As New Resources.ResourceManager("RenleTro.BigMessageBoxDialog", GetType(BoW).Assembly)
+        Using icons As New ImageList
+            icons.ImageStream = CType(resources.GetObject("ilIcons.ImageStream"), ImageListStreamer)
+            Assert.Equal(4, icons.Images.Count)
+            Assert.Equal(New Size(48, 48), icons.Images(3).Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadingCircleSpinsInMenu()
+        Using form As New Form, menu As New MenuStrip
+            Dim item As New LoadingCircleToolStripMenuItem
+            menu.Items.Add(item)
+            form.Controls.Add(menu)
+            form.Show()
+            Dim first As String = MiddleRow(item.LoadingCircleControl)
+            Pump()
+            Assert.True(item.Visible AndAlso item.Width > 0 AndAlso item.Height > 0)
+            Assert.NotEqual(first, MiddleRow(item.LoadingCircleControl))
+        End Using
+    End Sub
+
+    ''' <summary>The pixels of a control's middle row, as drawn now.</summary>
+    Private Shared Function MiddleRow(ByVal ctrl As Control) As String
+        Using bmp As New Bitmap(ctrl.Width, ctrl.Height)
+            ctrl.DrawToBitmap(bmp, New Rectangle(Point.Empty, bmp.Size))
+            Return String.Join(",", Enumerable.Range(0, bmp.Width).Select(Function(x) bmp.GetPixel(x, bmp.Height \ 2).ToArgb()))
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub LogoShowsItsImage()
+        Using logo As New RenleTroRFIDLogo225x133
+            Assert.Equal(New Size(255, 133), CType(FindDescendant(logo, "picLogo"), PictureBox).Image.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GUILoggerColoursRowsByLevelAndKeepsItsLimit()
+        Using form As New Form, list As New ListView
+            form.Controls.Add(list)
+            form.Show()
+            Dim log As New GUILogger(LogLevel.Configuration, list)
+            log.LogMsg(LogLevel.Error, "disk {0}", "full")
+            log.LogMsg(LogLevel.Warning, "slow")
+            Assert.Equal("disk full", list.Items(0).SubItems(2).Text)
+            Assert.Equal(Color.LightPink, list.Items(0).BackColor)
+            Assert.Equal(Color.LightGoldenrodYellow, list.Items(1).BackColor)
+            For i As Integer = 1 To 250
+                log.LogMsg(LogLevel.Information, "row {0}", i)
+            Next
+            Assert.Equal(200, list.Items.Count)
+            Assert.Equal("row 250", list.Items(199).SubItems(2).Text)
         End Using
     End Sub
 
