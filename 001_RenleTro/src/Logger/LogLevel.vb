@@ -105,7 +105,33 @@ Namespace Logger
         ''' </remarks>
         Configuration = 5
 
+        ' Other names that callers use for the levels above.
+        Fatal = Critical
+        Crit = Critical
+        ERR = [Error]
+        ERR_MSG = [Error]
+        Errors = [Error]
+        Exception = [Error]
+        WARN = Warning
+        Important = Warning
+        Log = Information
+        Normal = Information
+        Message = Information
+        Trace = Configuration
+        Debug = Configuration
+        EXTDEBUG = Configuration
 
     End Enum
+
+    <CLSCompliant(True)> _
+    Public Module LogLevelNames
+        ''' <summary>
+        ''' The first name that LogLevel declares for Level (Error, not ERR or Exception).
+        ''' </summary>
+        Public Function LevelName(ByVal Level As LogLevel) As String
+            Dim Field As Reflection.FieldInfo = Array.Find(GetType(LogLevel).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static), Function(f) Level.Equals(f.GetValue(Nothing)))
+            Return If(Field Is Nothing, Level.ToString, Field.Name)
+        End Function
+    End Module
 
 End Namespace
