@@ -18,7 +18,7 @@ Public Class RenleTroFormsTests
     Private Shared Sub Pump()
         For i As Integer = 1 To 20
             Application.DoEvents()
-            Threading.Thread.Sleep(10)
+            System.Threading.Thread.Sleep(10)
         Next
     End Sub
 
