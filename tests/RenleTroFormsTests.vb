@@ -5,7 +5,6 @@ Imports RenleTro
 Imports RenleTro.Logger
 Imports RenleTro.Windows.Forms
 
-<Collection("Forms")>
 Public Class RenleTroFormsTests
 
     <DllImport("libX11")> Private Shared Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
