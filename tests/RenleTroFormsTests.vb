@@ -98,13 +98,15 @@ Public Class RenleTroFormsTests
     End Sub
 
     <Fact>
-    Public Sub BigMessageBoxDialogIconsLoad()
-        ' What BigMessageBoxDialog.InitializeComponent reads through ComponentResourceManager.
-        Dim resources As New Resources.ResourceManager("RenleTro.BigMessageBoxDialog", GetType(BoW).Assembly)
-        Using icons As New ImageList
-            icons.ImageStream = CType(resources.GetObject("ilIcons.ImageStream"), ImageListStreamer)
-            Assert.Equal(4, icons.Images.Count)
-            Assert.Equal(New Size(48, 48), icons.Images(3).Size)
+    Public Sub BigMessageBoxDialogShowsTextIconAndButtons()
+        Using dialog As New BigMessageBoxDialog("Tool 17 is out", "Check in", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, 0)
+            dialog.Show()
+            Pump()
+            Assert.Equal({"Check in", "Tool 17 is out", "&Yes", "&No"}, {dialog.Text, dialog.lblText.Text, dialog.btn2.Text, dialog.btn3.Text})
+            Assert.False(dialog.btn1.Visible)
+            Assert.Same(dialog.btn3, dialog.AcceptButton)
+            Assert.Equal(New Size(48, 48), dialog.lblIcon.ImageList.Images(dialog.lblIcon.ImageIndex).Size)
+            Assert.Equal(1, dialog.lblIcon.ImageIndex)
         End Using
     End Sub
 
