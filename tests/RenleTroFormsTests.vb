@@ -95,6 +95,10 @@ Public Class RenleTroFormsTests
             Assert.NotEqual("ApplicationTitle", FindDescendant(splash, "ApplicationTitle").Text)
             Assert.Equal(New Size(496, 303), FindDescendant(splash, "MainLayoutPanel").BackgroundImage.Size)
         End Using
+        ' Load leaves an invisible stand-in main form open; close it.
+        For Each leftOver As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            leftOver.Close()
+        Next
     End Sub
 
     <Fact>

@@ -21,5 +21,6 @@ Public Class SocatPty
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Socat.HasExited Then Socat.Kill()
+        Socat.WaitForExit()
     End Sub
 End Class
