@@ -72,3 +72,51 @@ Public Class ProgramStartTests
     End Sub
 
 End Class
+
+''' <summary>Exit in the menu ends the program's own process at once: a user's run, in a display of its own.</summary>
+Public Class ProgramExitTests
+
+    Private Shared Function Run(ByVal Program As String, ByVal Arguments As String, ByVal Display As String) As Process
+        Dim Start As New ProcessStartInfo(Program, Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Start.EnvironmentVariables("DISPLAY") = Display
+        Start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(Start)
+    End Function
+
+    Private Shared Function Xdo(ByVal Display As String, ByVal Arguments As String) As String
+        Using Tool As Process = Run("xdotool", Arguments, Display)
+            Dim Output As String = Tool.StandardOutput.ReadToEnd()
+            Tool.WaitForExit()
+            Return Output.Trim()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ExitInTheMenuEndsTheProgram()
+        ' A screen tall enough for the menu to open below its button.
+        Dim Display As String = ":" & New Random().Next(150, 400)
+        Using Screen As Process = Run("Xvfb", Display & " -screen 0 1280x1600x24 -nolisten tcp", Display)
+            Try
+                Threading.Thread.Sleep(1000)
+                Dim Exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "003_R1732QualaTro", "src", "bin", "Debug", "net48", "R1732QualaTro.exe")
+                Using Program As Process = Run("mono", """" & Exe & """", Display)
+                    Dim Prompt As String = Xdo(Display, "search --sync --name ""Read Badge""").Split(CChar(vbLf))(0)
+                    Xdo(Display, "windowfocus --sync " & Prompt & " key Return")
+                    Dim Main As String = Xdo(Display, "search --sync --name ""FENROZA Zone Monitor""").Split(CChar(vbLf))(0)
+                    Threading.Thread.Sleep(3000)
+                    Dim Size() As String = Xdo(Display, "getwindowgeometry " & Main).Split(CChar(vbLf)).Last().Split(" "c).Last().Split("x"c)
+                    Dim Width As Integer = CInt(Size(0)), Height As Integer = CInt(Size(1))
+                    ' The Menu button at the status strip's right end, then Exit, the last of its eight items.
+                    Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 0.5 click 1 sleep 1 mousemove --window {0} {3} {4} sleep 0.5 click 1", Main, Width - 45, Height - 25, Width - 68, Height + 163))
+                    Dim Ended As Boolean = Program.WaitForExit(10000)
+                    If Not Ended Then Program.Kill()
+                    Assert.True(Ended)
+                    Assert.Equal(0, Program.ExitCode)
+                End Using
+            Finally
+                Screen.Kill()
+            End Try
+        End Using
+    End Sub
+
+End Class
