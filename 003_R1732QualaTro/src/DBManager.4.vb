@@ -181,7 +181,9 @@ Partial Public Class DBManager
                 Else
                     basePath &= ("\" & row("FileName").ToString)
                 End If
-                results.Add(basePath)
+                ' In the form the file system gives (as PhotosCleanUp's GetFiles names it), which a
+                ' PictureBox loads under Mono too.
+                results.Add(Path.GetFullPath(basePath))
             Next
             Return results
         Catch ex As Exception

@@ -374,8 +374,8 @@ Partial Public Class frmMain
                         Exit Sub
                     End If
 
-                    ' The live camera is stopped so the stored photo is shown instead.
-                    VideoCam.Stop()
+                    ' The live camera, if any (UseCamera), is stopped so the stored photo is shown instead.
+                    VideoCam?.Stop()
 
                     lblPictureTotal.Text = FMR_AR.Photos.Count.ToString & " Photos"
                     picTool.ImageLocation = FMR_AR.Photos(0)

@@ -351,7 +351,7 @@ Partial Public Class frmMain
 
             ' The live feed is paused so the stored photo stays on screen; tmrCamera restarts the
             ' feed after its interval.
-            VideoCam.Stop()
+            VideoCam?.Stop()
             tmrCamera.Enabled = True
 
             picTool.ImageLocation = images(cur_image)
@@ -391,7 +391,7 @@ Partial Public Class frmMain
 
             Next
 
-            VideoCam.Stop()
+            VideoCam?.Stop()
             tmrCamera.Enabled = True
 
             picTool.ImageLocation = images(cur_image)
@@ -585,7 +585,7 @@ Partial Public Class frmMain
     ''' camera restarts once after the interval.
     ''' </summary>
     Private Sub tmrCamera_Tick(sender As System.Object, e As System.EventArgs) Handles tmrCamera.Tick
-        VideoCam.Start()
+        VideoCam?.Start()
         tmrCamera.Enabled = False
     End Sub
 

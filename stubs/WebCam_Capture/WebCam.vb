@@ -39,8 +39,11 @@ Public Class WebCam
 End Class
 
 Public Class VideoHelper
-    ''' <summary>Saves a captured frame as a JPEG file.</summary>
+    ''' <summary>Saves a captured frame as a JPEG file (through a file stream, so that a path written with
+    ''' backslashes names the same file under MONO_IOMAP as the program's other file calls).</summary>
     Public Shared Sub SaveImageCapture(ByVal Image As Image, ByVal FilePath As String)
-        Image.Save(FilePath, ImageFormat.Jpeg)
+        Using Stream As New IO.FileStream(FilePath, IO.FileMode.Create)
+            Image.Save(Stream, ImageFormat.Jpeg)
+        End Using
     End Sub
 End Class

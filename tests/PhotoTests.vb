@@ -1,0 +1,113 @@
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.IO
+Imports R1732___QualaTro
+
+''' <summary>Tool photos from the web camera (frmMain's picture panel), clsCamera and the name service.</summary>
+Public Class PhotoTests
+
+    Private ReadOnly Id As String = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
+
+    Public Sub New()
+        ProgramDriver.Exec("Insert Into Zones (Zone) Values (@p0)", Id)
+        ProgramDriver.Exec("Insert Into WorkGroups (WorkGroup, Zone) Values ('Welders', @p0)", Id)
+        ProgramDriver.Exec("Insert Into Employees (EmployeeId, LastName, FirstName) Values (@p0, 'Smith', 'Ann')", Id)
+        ProgramDriver.Exec("Insert Into Tools (ToolId, Description) Values (@p0, 'Torque wrench')", Id)
+        ProgramDriver.Exec("Insert Into TagAssoc (TagId, AssetType, AssetId) Values (@p0, 'T', @p0)", Id)
+        ProgramDriver.Settings.LastZone = Id
+        ' A folder of its own, written as the program writes folders (a trailing backslash).
+        ProgramDriver.Settings.PhotoStorageLocation = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ToolSaverPhotos", Id)).FullName & "\"
+    End Sub
+
+    ''' <summary>Logs in, checks in the tool by its typed tag and selects its row.</summary>
+    Private Function ReadTool(ByVal Driver As ProgramDriver) As frmMain
+        Driver.Answer(ProgramDriver.Badge(Id), ProgramDriver.Badge(Id), ProgramDriver.ToolTag(Id))
+        Dim Main As frmMain = Driver.Start()
+        Main.tcMain.SelectedIndex = 0
+        Main.btnCheckInTools.PerformClick()
+        ProgramDriver.Pump()
+        Main.lvCheckInOut.Items(0).Selected = True
+        ProgramDriver.Pump()
+        Return Main
+    End Function
+
+    Private Shared Sub Raise(ByVal Control As Control, ByVal EventName As String, ByVal e As EventArgs)
+        Control.GetType().GetMethod("On" & EventName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Control, {e})
+        ProgramDriver.Pump()
+    End Sub
+
+    ''' <summary>True when the camera puts new frames into the tool picture box.</summary>
+    Private Shared Function Moving(ByVal Main As frmMain) As Boolean
+        Dim Frame As Image = Main.picTool.Image
+        ProgramDriver.Pump()
+        Return Main.picTool.Image IsNot Frame
+    End Function
+
+    Private Shared Sub ClickLink(ByVal Link As LinkLabel)
+        Raise(Link, "LinkClicked", New LinkLabelLinkClickedEventArgs(Link.Links(0)))
+    End Sub
+
+    <Fact>
+    Public Sub TakePictureSavesTheLiveFrameAndTheCameraTimerRestartsTheVideo()
+        ProgramDriver.Settings.PhotoTimeOutSeconds = "1"
+        Using Driver As New ProgramDriver()
+            Dim Main As frmMain = ReadTool(Driver)
+            Assert.True(Moving(Main))
+            Main.btnTakePicture.PerformClick()
+            Dim Saved As String = Path.Combine(ProgramDriver.Settings.PhotoStorageLocation.TrimEnd("\"c), Id & "_1.jpg")
+            Assert.Equal(ImageFormat.Jpeg.Guid, Image.FromFile(Saved).RawFormat.Guid)
+            Assert.Equal(Id & "_1.jpg", ProgramDriver.Rows("Select FileName From PhotoInfo Where ToolID = @p0", Id).Rows(0)(0))
+            Assert.Equal("1 Photo", Main.lblPictureTotal.Text)
+            Assert.Equal(3, Main.lvCheckInOut.Items(0).ImageIndex)
+            ' The video stands still on the picture taken until the camera timer starts it again.
+            Assert.False(Moving(Main))
+            ProgramDriver.Pump(1000)
+            Assert.False(Main.tmrCamera.Enabled)
+            Assert.True(Moving(Main))
+            ClickLink(Main.llStopVideo)
+            Assert.False(Moving(Main))
+            ClickLink(Main.llStartVideo)
+            Assert.True(Moving(Main))
+            Assert.Equal({"Read Badge", "Read Badge", "Read Tool"}, Driver.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StoredPhotosShowWhenTheToolIsReadAgainAndCanBeBrowsedEnlargedAndDeleted()
+        ' Without a camera, as a fresh start with UseCamera off has it.
+        ProgramDriver.Settings.UseCamera = False
+        VideoCam = Nothing
+        Dim Photos As New List(Of String)
+        For Number As Integer = 1 To 2
+            Photos.Add(Path.Combine(ProgramDriver.Settings.PhotoStorageLocation.TrimEnd("\"c), Id & "_" & Number & ".jpg"))
+            Using Photo As New Bitmap(40 * Number, 30)
+                Photo.Save(Photos.Last(), ImageFormat.Jpeg)
+            End Using
+            ProgramDriver.Exec("Insert Into PhotoInfo (ToolID, PhotoLocation, FileName) Values (@p0, @p1, @p2)", Id, ProgramDriver.Settings.PhotoStorageLocation, Path.GetFileName(Photos.Last()))
+        Next
+        Try
+            Using Driver As New ProgramDriver()
+                Dim Main As frmMain = ReadTool(Driver)
+                Assert.Equal("2 Photos", Main.lblPictureTotal.Text)
+                Assert.Equal(Photos(0), Main.picTool.ImageLocation)
+                Assert.Equal(40, Main.picTool.Image.Width)
+                Main.btnNextPhoto.PerformClick()
+                Assert.Equal(Photos(1), Main.picTool.ImageLocation)
+                Main.btnPreviousPhoto.PerformClick()
+                Assert.Equal(Photos(0), Main.picTool.ImageLocation)
+                Raise(Main.picTool, "MouseHover", EventArgs.Empty)
+                Assert.Equal(40, Application.OpenForms.OfType(Of frmShowPhotoLarge)().Single().picPhotoLarge.Image.Width)
+                Raise(Main.picTool, "MouseLeave", EventArgs.Empty)
+                Assert.Empty(Application.OpenForms.OfType(Of frmShowPhotoLarge)())
+                ClickLink(Main.llDeletePicture)
+                Assert.False(File.Exists(Photos(0)))
+                Assert.True(File.Exists(Photos(1)))
+                Assert.Equal(Path.GetFileName(Photos(1)), ProgramDriver.Rows("Select FileName From PhotoInfo Where ToolID = @p0", Id).Rows.Cast(Of Data.DataRow)().Single()(0))
+                Assert.Equal("1", Main.lblPictureTotal.Text)
+            End Using
+        Finally
+            ProgramDriver.Settings.UseCamera = True
+        End Try
+    End Sub
+
+End Class
