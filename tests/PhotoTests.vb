@@ -111,3 +111,30 @@ Public Class PhotoTests
     End Sub
 
 End Class
+
+''' <summary>clsCamera (nothing in the program creates it) as a caller uses it, and the SOAP name look-up.</summary>
+Public Class CameraAndNameServiceTests
+
+    <Fact>
+    Public Sub CameraSelectsTheVideoDeviceAndSavesItsPictureUnderTheNextFreeNumber()
+        Dim Camera As New clsCamera()
+        Assert.True(Camera.GetDevice())
+        Assert.Equal("Loopback Video Camera", Camera.DeviceName)
+        Camera.SavePath = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ToolSaverPhotos", Guid.NewGuid().ToString("N"))).FullName & "/"
+        File.WriteAllText(Camera.SavePath & "1.jpg", "")
+        Assert.True(Camera.GrabPic())
+        Assert.Equal(Camera.CameraMemoryStream.ToArray(), File.ReadAllBytes(Camera.SavePath & "2.jpg"))
+        Assert.Equal(ImageFormat.Jpeg.Guid, Image.FromStream(Camera.CameraMemoryStream).RawFormat.Guid)
+    End Sub
+
+    <Fact>
+    Public Sub GetNameAsksTheServiceAtTheSettingsAddressForThePersonWithThatSSN()
+        Dim Port As Integer = RentavikTests.FreePort()
+        ProgramDriver.Settings("QualaTro_WebM_NIMS_RFID_services_pubService") = "http://127.0.0.1:" & Port & "/TestNameWebService/GetName.asmx"
+        Using Service As New NameService(Port, "123456789,Ann,Smith", "987654321,Bob,Jones")
+            Dim Person As WebM.__PersonInfo = New WebM.NIMS_RFID_services_pubService().GetName("987654321")
+            Assert.Equal({"Bob", "Jones"}, {Person.FirstName, Person.LastName})
+        End Using
+    End Sub
+
+End Class
