@@ -43,6 +43,15 @@ Public Class PhotoTests
         Return Main.picTool.Image IsNot Frame
     End Function
 
+    ''' <summary>The image that the box shows once it has loaded its file (in the background).</summary>
+    Private Shared Function Loaded(ByVal Box As PictureBox) As Image
+        For Wait As Integer = 1 To 100
+            If Box.Image IsNot Nothing AndAlso Box.Image IsNot Box.InitialImage Then Exit For
+            ProgramDriver.Pump(50)
+        Next
+        Return Box.Image
+    End Function
+
     Private Shared Sub ClickLink(ByVal Link As LinkLabel)
         Raise(Link, "LinkClicked", New LinkLabelLinkClickedEventArgs(Link.Links(0)))
     End Sub
@@ -90,13 +99,13 @@ Public Class PhotoTests
                 Dim Main As frmMain = ReadTool(Driver)
                 Assert.Equal("2 Photos", Main.lblPictureTotal.Text)
                 Assert.Equal(Photos(0), Main.picTool.ImageLocation)
-                Assert.Equal(40, Main.picTool.Image.Width)
+                Assert.Equal(40, Loaded(Main.picTool).Width)
                 Main.btnNextPhoto.PerformClick()
                 Assert.Equal(Photos(1), Main.picTool.ImageLocation)
                 Main.btnPreviousPhoto.PerformClick()
                 Assert.Equal(Photos(0), Main.picTool.ImageLocation)
                 Raise(Main.picTool, "MouseHover", EventArgs.Empty)
-                Assert.Equal(40, Application.OpenForms.OfType(Of frmShowPhotoLarge)().Single().picPhotoLarge.Image.Width)
+                Assert.Equal(40, Loaded(Application.OpenForms.OfType(Of frmShowPhotoLarge)().Single().picPhotoLarge).Width)
                 Raise(Main.picTool, "MouseLeave", EventArgs.Empty)
                 Assert.Empty(Application.OpenForms.OfType(Of frmShowPhotoLarge)())
                 ClickLink(Main.llDeletePicture)
@@ -130,11 +139,24 @@ Public Class CameraAndNameServiceTests
     <Fact>
     Public Sub GetNameAsksTheServiceAtTheSettingsAddressForThePersonWithThatSSN()
         Dim Port As Integer = RentavikTests.FreePort()
-        ProgramDriver.Settings("QualaTro_WebM_NIMS_RFID_services_pubService") = "http://127.0.0.1:" & Port & "/TestNameWebService/GetName.asmx"
         Using Service As New NameService(Port, "123456789,Ann,Smith", "987654321,Bob,Jones")
-            Dim Person As WebM.__PersonInfo = New WebM.NIMS_RFID_services_pubService().GetName("987654321")
-            Assert.Equal({"Bob", "Jones"}, {Person.FirstName, Person.LastName})
+            ' In a domain of its own: once Mono's web service client has run, ConfigurationManager
+            ' reads System.Web's configuration instead of the application's, for the rest of the domain.
+            Dim Domain As AppDomain = AppDomain.CreateDomain("GetName", Nothing, AppDomain.CurrentDomain.SetupInformation)
+            Try
+                Domain.SetData("Url", "http://127.0.0.1:" & Port & "/TestNameWebService/GetName.asmx")
+                Domain.DoCallBack(AddressOf GetName)
+                Assert.Equal({"Bob", "Jones"}, Domain.GetData("Person"))
+            Finally
+                AppDomain.Unload(Domain)
+            End Try
         End Using
+    End Sub
+
+    Private Shared Sub GetName()
+        ProgramDriver.Settings("QualaTro_WebM_NIMS_RFID_services_pubService") = AppDomain.CurrentDomain.GetData("Url")
+        Dim Person As WebM.__PersonInfo = New WebM.NIMS_RFID_services_pubService().GetName("987654321")
+        AppDomain.CurrentDomain.SetData("Person", {Person.FirstName, Person.LastName})
     End Sub
 
 End Class
