@@ -147,6 +147,8 @@ Partial Public Class frmMain
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The reader's thread would keep the program running.
+            If disposing AndAlso SysMgr IsNot Nothing Then SysMgr.Stop()
         Finally
             ' Base disposal runs last, after the components this form owns have been released.
             MyBase.Dispose(disposing)
