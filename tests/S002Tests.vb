@@ -93,4 +93,12 @@ Public Class S002Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AVariableLengthReplyIsCutWholeFromTheBytesAfterIt()
+        ' Two tags' parts (count, data), FFh and the CRC; then the next reply.
+        Dim Bytes As Byte() = {&HE, &H28, &HFF, 2, &HAA, &HBB, 1, &HCC, &HFF, 0, 0, &HE, &H28, 0, 0, 0}
+        Assert.NotNull(RenleTro.RFID.TagSys.StxE2Frame.Parse(Bytes))
+        Assert.Equal(New Byte() {&HE, &H28, 0, 0, 0}, Bytes)
+    End Sub
+
 End Class

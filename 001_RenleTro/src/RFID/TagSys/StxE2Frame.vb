@@ -220,9 +220,9 @@ Public Class StxE2Frame
 
         Get
 
-            ' One extra byte for the FFh terminator. E.g. NOTADDRESSED with 7 data bytes: 5 + 7 =
-            ' 12, or 13 when variable length.
-            If mIsVariableLength = True Then Return MinimumFrameLength + DataLen + 1
+            ' Variable length adds a count byte per part and the FFh terminator. E.g. NOTADDRESSED
+            ' with 7 data bytes: 5 + 7 = 12, or 15 as two variable-length parts.
+            If mIsVariableLength = True Then Return MinimumFrameLength + DataLen + mData.Count + 1
 
             Return MinimumFrameLength + DataLen
 
