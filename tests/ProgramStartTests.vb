@@ -106,9 +106,15 @@ Public Class ProgramExitTests
                     Threading.Thread.Sleep(3000)
                     Dim Size() As String = Xdo(Display, "getwindowgeometry " & Main).Split(CChar(vbLf)).Last().Split(" "c).Last().Split("x"c)
                     Dim Width As Integer = CInt(Size(0)), Height As Integer = CInt(Size(1))
-                    ' The Menu button at the status strip's right end, then Exit, the last of its eight items.
-                    Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 0.5 click 1 sleep 1 mousemove --window {0} {3} {4} sleep 0.5 click 1", Main, Width - 45, Height - 25, Width - 68, Height + 163))
-                    Dim Ended As Boolean = Program.WaitForExit(10000)
+                    ' The Menu button at the status strip's right end, then Exit, the last of its eight
+                    ' items (again if a busy machine let the click land before the menu was up).
+                    Dim Ended As Boolean = False
+                    For Attempt As Integer = 1 To 3
+                        Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1 sleep 2 mousemove --window {0} {3} {4} sleep 1 click 1", Main, Width - 45, Height - 25, Width - 68, Height + 163))
+                        Ended = Program.WaitForExit(5000)
+                        If Ended Then Exit For
+                        Xdo(Display, "key Escape")
+                    Next
                     If Not Ended Then Program.Kill()
                     Assert.True(Ended)
                     Assert.Equal(0, Program.ExitCode)
