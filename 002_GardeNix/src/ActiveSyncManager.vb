@@ -114,7 +114,7 @@ Public Class ActiveSyncManager
             End If
 
         Catch ex As Exception
-            Throw New Exception("Error copying file to the desktop", ex.InnerException)
+            Throw New Exception("Error copying file to the desktop", ex)
         End Try
 
     End Function
@@ -156,7 +156,7 @@ Public Class ActiveSyncManager
             End If
 
         Catch ex As Exception
-            Throw New Exception("Error copying file to the handheld", ex.InnerException)
+            Throw New Exception("Error copying file to the handheld", ex)
         End Try
 
     End Function
