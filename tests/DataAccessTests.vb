@@ -9,6 +9,7 @@ Imports RenleTro.Data
 ''' <summary>GardeNix DataAccess and the RenleTro.Data managers on ODBC (unixODBC and odbc-postgresql's
 ''' driver, on the database that .ci/run makes for them) and on SQL Server Compact (the stubs/SqlServerCe
 ''' stand-in, on a SQLite file).</summary>
+<Collection("GardeNix")>
 Public Class DataAccessTests
 
     Friend Const OdbcConnectionString As String = "Driver={PostgreSQL Unicode};Server=localhost;Port=5432;Database=odbc_jobs;Uid=odbc_jobs;Pwd=odbc-dev"

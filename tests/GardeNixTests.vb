@@ -5,6 +5,13 @@ Imports GardeNix
 Imports Microsoft.Win32
 Imports OpenNETCF.Desktop.Communication
 
+''' <summary>Runs after the parallel tests, alone: blocked calls of these tests starve Mono's small thread
+''' pool, where the loopback tests' one-second connects complete.</summary>
+<CollectionDefinition("GardeNix", DisableParallelization:=True)>
+Public Class GardeNixCollection
+End Class
+
+<Collection("GardeNix")>
 Public Class ActiveSyncManagerTests
 
     ''' <summary>The handheld is the stand-in's folder: docked when it is made, taken away when it is deleted.</summary>
@@ -54,6 +61,7 @@ Public Class ActiveSyncManagerTests
 
 End Class
 
+<Collection("GardeNix")>
 Public Class UtilitiesTests
 
     ''' <summary>HKCU and HKCR are Mono's own registry here.</summary>

@@ -96,28 +96,29 @@ Namespace OpenNETCF.Desktop.Communication
         Public Event Terminated()
 
         Private mDocked As Boolean
-        Private ReadOnly mWatch As Timer
 
         Friend Sub New()
-            mWatch = New Timer(AddressOf Watch, Nothing, 0, 200)
+            Call New Thread(AddressOf Watch) With {.IsBackground = True, .Name = "ActiveSync"}.Start()
         End Sub
 
         ''' <summary>Docked: ActiveSync answers, gets the handheld's address and goes active. Taken away:
         ''' it disconnects and goes inactive.</summary>
-        Private Sub Watch(ByVal state As Object)
-            SyncLock Me
+        Private Sub Watch()
+            Do
                 Dim docked = Directory.Exists(RAPI.DeviceFolder)
-                If docked = mDocked Then Return
-                mDocked = docked
-                If docked Then
-                    RaiseEvent Answer()
-                    RaiseEvent IPChange(BitConverter.ToInt32(Net.IPAddress.Loopback.GetAddressBytes(), 0))
-                    RaiseEvent Active()
-                Else
-                    RaiseEvent Disconnect()
-                    RaiseEvent Inactive()
+                If docked <> mDocked Then
+                    mDocked = docked
+                    If docked Then
+                        RaiseEvent Answer()
+                        RaiseEvent IPChange(BitConverter.ToInt32(Net.IPAddress.Loopback.GetAddressBytes(), 0))
+                        RaiseEvent Active()
+                    Else
+                        RaiseEvent Disconnect()
+                        RaiseEvent Inactive()
+                    End If
                 End If
-            End SyncLock
+                Thread.Sleep(100)
+            Loop
         End Sub
 
         ''' <summary>The address as ActiveSync hands it over, first byte lowest, in dotted form.</summary>
