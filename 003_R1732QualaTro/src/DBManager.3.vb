@@ -34,21 +34,21 @@ Partial Public Class DBManager
                 If ToolRec.LastCalDate > "01/01/1801" Then
                     astrInsertTool(6) = StringToInsertValue(ToolRec.LastCalDate.ToShortDateString(), 50, True)
                 Else
-                    astrInsertTool(6) = "01/01/1801"
+                    astrInsertTool(6) = "'01/01/1801'"
                 End If
             End If
             If IsDate(ToolRec.CalDueDate) Then
                 If ToolRec.CalDueDate > "01/01/1801" Then
                     astrInsertTool(7) = StringToInsertValue(ToolRec.CalDueDate.ToShortDateString(), 50, True)
                 Else
-                    astrInsertTool(7) = "01/01/1801"
+                    astrInsertTool(7) = "'01/01/1801'"
                 End If
             End If
             If IsDate(ToolRec.InServiceDate) Then
                 If ToolRec.InServiceDate > "01/01/1801" Then
                     astrInsertTool(8) = StringToInsertValue(ToolRec.InServiceDate.ToShortDateString(), 50, True)
                 Else
-                    astrInsertTool(8) = "01/01/1801"
+                    astrInsertTool(8) = "'01/01/1801'"
                 End If
             End If
 
@@ -56,7 +56,7 @@ Partial Public Class DBManager
                 If ToolRec.OutServiceDate > "01/01/1801" Then
                     astrInsertTool(9) = StringToInsertValue(ToolRec.OutServiceDate.ToShortDateString(), 50, True)
                 Else
-                    astrInsertTool(9) = "01/01/1801"
+                    astrInsertTool(9) = "'01/01/1801'"
                 End If
             End If
 

@@ -92,7 +92,7 @@ Partial Class DBManager
     Public Function InsertTagAssoc(ByVal TagAssocRec As TagAssocRecord) As Boolean
 
         Try
-            Dim SQL As String = String.Format("INSERT INTO TagAssoc ( TagId, AssetType, AssetId ) VALUES ( {0}, {1}, {2} )", StringToInsertValue(TagAssocRec.TagId, 16, False), CharToInsertValue(TagAssocRec.AssetType, False), StringToInsertValue(TagAssocRec.AssetId, 20, False))
+            Dim SQL As String = String.Format("INSERT INTO TagAssoc ( TagId, AssetType, AssetId ) VALUES ( {0}, {1}, {2} )", StringToInsertValue(TagAssocRec.TagId, 20, False), CharToInsertValue(TagAssocRec.AssetType, False), StringToInsertValue(TagAssocRec.AssetId, 20, False))
 
             ' True only when the insert reports exactly one affected row. Any exception is logged
             ' and turns into False.
@@ -318,7 +318,7 @@ Partial Class DBManager
             ' The history row stores the action code and the timestamp together with the same tag,
             ' asset type and asset id fields as TagAssoc.
             Dim SQL As String = String.Format("INSERT INTO TagAssocHistory ( TagId, AssetType, AssetId, ActionCode, Timestamp ) VALUES ( {0}, {1}, {2}, {3}, {4} )", _
-                                              StringToInsertValue(TagAssocRec.TagId, 16, False), _
+                                              StringToInsertValue(TagAssocRec.TagId, 20, False), _
                                               CharToInsertValue(TagAssocRec.AssetType, False), _
                                            StringToInsertValue(TagAssocRec.AssetId, 20, False), _
                                            CharToInsertValue(ActionCode, False), _

@@ -7,13 +7,13 @@ CREATE TABLE Employees (
 )
 GO
 CREATE TABLE TagAssoc (
-    TagId varchar(16) NOT NULL,
+    TagId varchar(20) NOT NULL,
     AssetType char(1) NOT NULL,
     AssetId varchar(20) NOT NULL
 )
 GO
 CREATE TABLE TagAssocHistory (
-    TagId varchar(16) NULL,
+    TagId varchar(20) NULL,
     AssetType char(1) NULL,
     AssetId varchar(20) NULL,
     ActionCode char(1) NULL,
