@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Drawing
 Imports R1732___QualaTro
 
 ''' <summary>frmMain's tool jobs as a user does them: zones and work groups, check-in, check-out,
@@ -30,8 +31,8 @@ Public Class ToolJobTests
         Dim Tag As String = Name & Id
         ProgramDriver.Exec("Insert Into Tools (ToolId, Description, CalDueDate, SAMM_ID) Values (@p0, @p1, '2030-05-06', 'S-1')", Tag, "Tool " & Name)
         ProgramDriver.Exec("Insert Into TagAssoc (TagId, AssetType, AssetId) Values (@p0, 'T', @p0)", Tag)
-        If Quantity > 0 Then ProgramDriver.Exec("Insert Into FENROZA_Activity (ActionCode, Zone, WorkGroup, ToolID, TagID, Disposition, Quantity, DateIN) " &
-                                                "Values ('I', @p0, @p1, @p2, @p2, 1, @p3, @p4)", Zone, WorkGroup, Tag, Quantity, Now)
+        If Quantity > 0 Then ProgramDriver.Exec("Insert Into FENROZA_Activity (ActionCode, Zone, WorkGroup, ToolID, TagID, Disposition, Quantity, TimeStamp, DateIN, DateOut) " &
+                                                "Values ('I', @p0, @p1, @p2, @p2, 1, @p3, @p4, @p4, '1900-01-01')", Zone, WorkGroup, Tag, Quantity, Now)
         Return Tag
     End Function
 
@@ -44,6 +45,34 @@ Public Class ToolJobTests
     Private Shared Function Rows(ByVal Sql As String, ParamArray Values() As Object) As DataRowCollection
         Return ProgramDriver.Rows(Sql, Values).Rows
     End Function
+
+    <Fact>
+    Public Sub TheZoneChosenFromTheZoneLabelIsSavedAndItsWorkGroupTabsListItsTools()
+        Dim Tool As String = AddTool("Z", 1)
+        ProgramDriver.Exec("Insert Into Zones (Zone) Values (@p0)", "Y" & Id)
+        ProgramDriver.Settings.LastZone = "Y" & Id
+        Dim Choose As Action(Of Form) = Sub(f)
+                                            Dim Zones As frmZoneSelect = f
+                                            Zones.lstZones.SelectedItem = Zone
+                                            Zones.btnOK.PerformClick()
+                                        End Sub
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), Choose)
+            Dim Main As frmMain = Driver.Start()
+            Assert.Equal({"All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main.lblZoneValue, {EventArgs.Empty})
+            ProgramDriver.Pump()
+            Assert.Equal({"Read Badge", "Select Zone"}, Driver.Dialogs)
+            Assert.Equal({Zone, Zone}, {Main.lblZoneValue.Text, ProgramDriver.Settings.LastZone})
+            Assert.Equal({WorkGroup, "All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
+            For Each Page As TabPage In Main.tcMain.TabPages
+                Main.tcMain.SelectedTab = Page
+                ProgramDriver.Pump()
+                Assert.Same(Page, Main.lvTemplate.Parent)
+                Assert.Equal({Tool}, Main.lvTemplate.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+            Next
+            Assert.Equal(WorkGroup, Main.lvTemplate.Items(0).Group.Header)
+        End Using
+    End Sub
 
     <Fact>
     Public Sub CheckInFillsAKnownToolRecordsANewOneAndSavesTheirInRows()
@@ -83,6 +112,60 @@ Public Class ToolJobTests
             Assert.Equal({Known, Known, 1, "", False, False, 1, WorkGroup, "Ann"}, Saved(0).ItemArray)
             Assert.Equal({"N" & Id, NewTag, 3, "Boxed", True, True, 1, WorkGroup, "Ann"}, Saved(1).ItemArray)
             Assert.Equal(2, Main.lvTemplate.Items.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckOutListsTheOpenRowsMarksATagReadAndAManualOneAndSavesTheirDisposition()
+        Dim One As String = AddTool("A", 1), Five As String = AddTool("B", 5)
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
+            Dim Main As frmMain = Start(Driver)
+            Driver.Answer(ProgramDriver.Badge(Badge), ProgramDriver.ToolTag(One))
+            Click(Main.btnCheckOutTools)
+            Dim Items = Main.lvCheckInOut.Items.Cast(Of ListViewItem)().OrderBy(Function(i) i.Text).ToList()
+            Assert.Equal({One, Five}, Items.Select(Function(i) i.Text))
+            Assert.Equal({Color.LightGreen, Color.White}, Items.Select(Function(i) i.BackColor))
+
+            Items(1).Selected = True
+            ProgramDriver.Pump()
+            Driver.Answer(ProgramDriver.Typed("2"))
+            Click(Main.btnManualCheckOut)
+            Assert.Equal({"3", Color.LightGreen.Name}, {Items(1).SubItems(2).Text, Items(1).BackColor.Name})
+
+            Click(Main.btnSaveAll)
+            Dim Saved = Rows("Select ToolID, ActionCode, Disposition, Quantity, DateOut From FENROZA_Activity Where Zone = @p0 Order By ToolID", Zone)
+            Assert.Equal({One, "O", 0, 0}, Saved(0).ItemArray.Take(4))
+            Assert.Equal({Five, "O", 1, 3}, Saved(1).ItemArray.Take(4))
+            Assert.InRange(CDate(Saved(0)("DateOut")), Now.AddMinutes(-2), Now.AddMinutes(1))
+            Assert.Equal({Five}, Main.lvTemplate.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TagInitializationAssociatesANewToolAndDecommissionRemovesTheAssociation()
+        Dim Tag As String = "T" & Id
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), ProgramDriver.ToolTag(Tag))
+            Dim Main As frmMain = Start(Driver)
+            Main.TagInitializationToolStripMenuItem.PerformClick()
+            ProgramDriver.Pump()
+            Assert.Equal({Tag, "Tag Initialization"}, {Main.lblTagID.Text, Main.lblWorkGroupCheckInOut.Text})
+            Main.txtToolID.Text = "I" & Id
+            Main.txtDescription.Text = "Grinder"
+            Main.txtQuantityCheckedIn.Text = "1"
+            Driver.Answer(ProgramDriver.Click("Cancel"))
+            Click(Main.btnSaveItem)
+            Click(Main.btnSaveAll)
+            Assert.False(Main.pnlCheckInOut.Visible)
+            Assert.Equal("Grinder", Rows("Select Description From Tools Where ToolId = @p0", "I" & Id)(0)(0))
+            Assert.Equal("I" & Id, Rows("Select AssetId From TagAssoc Where TagId = @p0", Tag)(0)(0))
+            Assert.Equal("A", Rows("Select ActionCode From TagAssocHistory Where TagId = @p0 And AssetId = @p1", Tag, "I" & Id)(0)(0))
+
+            Driver.Answer(ProgramDriver.ToolTag(Tag), ProgramDriver.Click("Yes"), ProgramDriver.Click("OK"))
+            Main.DecommissionToolStripMenuItem.PerformClick()
+            ProgramDriver.Pump()
+            Assert.Equal(0, Rows("Select * From TagAssoc Where TagId = @p0", Tag).Count)
+            Assert.Equal({"Read Badge", "Read Tool", "Read Tool", "Read Tool", "Delete Tag", "R1732QualaTro"}, Driver.Dialogs)
+            Assert.Equal(AppState.IDLE, CurrentState)
         End Using
     End Sub
 
