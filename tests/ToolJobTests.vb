@@ -29,12 +29,19 @@ Public Class ToolJobTests
     ''' <summary>A tool with its tag; with a quantity, also checked in to the work group.</summary>
     Private Function AddTool(ByVal Name As String, Optional ByVal Quantity As Integer = 0) As String
         Dim Tag As String = Name & Id
-        ProgramDriver.Exec("Insert Into Tools (ToolId, Description, CalDueDate, SAMM_ID) Values (@p0, @p1, '2030-05-06', 'S-1')", Tag, "Tool " & Name)
+        ProgramDriver.Exec("Insert Into Tools (ToolId, Description, LastCalDate, CalDueDate, InServiceDate, OutServiceDate, SAMM_ID) " &
+                           "Values (@p0, @p1, '2024-01-02', '2030-05-06', '2024-01-01', '1801-01-01', 'S-1')", Tag, "Tool " & Name)
         ProgramDriver.Exec("Insert Into TagAssoc (TagId, AssetType, AssetId) Values (@p0, 'T', @p0)", Tag)
         If Quantity > 0 Then ProgramDriver.Exec("Insert Into FENROZA_Activity (ActionCode, Zone, WorkGroup, ToolID, TagID, Disposition, Quantity, TimeStamp, DateIN, DateOut) " &
                                                 "Values ('I', @p0, @p1, @p2, @p2, 1, @p3, @p4, @p4, '1900-01-01')", Zone, WorkGroup, Tag, Quantity, Now)
         Return Tag
     End Function
+
+    ''' <summary>A click on a control that has no PerformClick.</summary>
+    Private Shared Sub Raise(ByVal Target As Control, ByVal OnEvent As String, ByVal Args As EventArgs)
+        Target.GetType().GetMethod(OnEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {Args})
+        ProgramDriver.Pump()
+    End Sub
 
     ''' <summary>A click, then the time a user takes before the next one.</summary>
     Private Shared Sub Click(ByVal Target As Button)
@@ -59,8 +66,7 @@ Public Class ToolJobTests
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), Choose)
             Dim Main As frmMain = Driver.Start()
             Assert.Equal({"All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
-            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main.lblZoneValue, {EventArgs.Empty})
-            ProgramDriver.Pump()
+            Raise(Main.lblZoneValue, "OnClick", EventArgs.Empty)
             Assert.Equal({"Read Badge", "Select Zone"}, Driver.Dialogs)
             Assert.Equal({Zone, Zone}, {Main.lblZoneValue.Text, ProgramDriver.Settings.LastZone})
             Assert.Equal({WorkGroup, "All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
@@ -79,6 +85,7 @@ Public Class ToolJobTests
         Dim Known As String = AddTool("K")
         ' A reader's tag as the program writes it: a 64-bit number in decimal, 20 digits.
         Dim NewTag As String = CStr(ULong.MaxValue - CULng(New Random().Next()))
+        ProgramDriver.Exec("Insert Into Remarks (RemarkText) Values (@p0)", "Boxed " & Id)
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
             Dim Main As frmMain = Start(Driver)
             Driver.Answer(ProgramDriver.Badge(Badge), ProgramDriver.ToolTag(Known))
@@ -92,7 +99,9 @@ Public Class ToolJobTests
             Main.txtToolID.Text = "N" & Id
             Main.txtDescription.Text = "Torque wrench"
             Main.txtQuantityCheckedIn.Text = "3"
-            Main.txtRemarks.Text = "Boxed"
+            Click(Main.btnSelectRemark)
+            Main.lstRemarks.SelectedItem = "Boxed " & Id
+            Assert.Equal({"Boxed " & Id, "False"}, {Main.txtRemarks.Text, Main.lstRemarks.Visible.ToString()})
             Main.chkInspected.Checked = True
             Main.chkLanyard.Checked = True
             Driver.Answer(ProgramDriver.Click("Cancel"))
@@ -110,21 +119,27 @@ Public Class ToolJobTests
                              "Where Zone = @p0 And ActionCode = 'I' Order By ToolID", Zone)
             Assert.Equal(2, Saved.Count)
             Assert.Equal({Known, Known, 1, "", False, False, 1, WorkGroup, "Ann"}, Saved(0).ItemArray)
-            Assert.Equal({"N" & Id, NewTag, 3, "Boxed", True, True, 1, WorkGroup, "Ann"}, Saved(1).ItemArray)
+            Assert.Equal({"N" & Id, NewTag, 3, "Boxed " & Id, True, True, 1, WorkGroup, "Ann"}, Saved(1).ItemArray)
             Assert.Equal(2, Main.lvTemplate.Items.Count)
         End Using
     End Sub
 
     <Fact>
     Public Sub CheckOutListsTheOpenRowsMarksATagReadAndAManualOneAndSavesTheirDisposition()
-        Dim One As String = AddTool("A", 1), Five As String = AddTool("B", 5)
+        Dim One As String = AddTool("A", 1), Five As String = AddTool("B", 5), Kept As String = AddTool("C", 1)
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
             Dim Main As frmMain = Start(Driver)
             Driver.Answer(ProgramDriver.Badge(Badge), ProgramDriver.ToolTag(One))
             Click(Main.btnCheckOutTools)
             Dim Items = Main.lvCheckInOut.Items.Cast(Of ListViewItem)().OrderBy(Function(i) i.Text).ToList()
-            Assert.Equal({One, Five}, Items.Select(Function(i) i.Text))
-            Assert.Equal({Color.LightGreen, Color.White}, Items.Select(Function(i) i.BackColor))
+            Assert.Equal({One, Five, Kept}, Items.Select(Function(i) i.Text))
+            Assert.Equal({Color.LightGreen, Color.White, Color.White}, Items.Select(Function(i) i.BackColor))
+
+            Items(2).Selected = True
+            Driver.Answer(ProgramDriver.Click("Yes"))
+            Main.DeleteItemFromCheckInOut.PerformClick()
+            ProgramDriver.Pump()
+            Assert.Equal(2, Main.lvCheckInOut.Items.Count)
 
             Items(1).Selected = True
             ProgramDriver.Pump()
@@ -136,8 +151,9 @@ Public Class ToolJobTests
             Dim Saved = Rows("Select ToolID, ActionCode, Disposition, Quantity, DateOut From FENROZA_Activity Where Zone = @p0 Order By ToolID", Zone)
             Assert.Equal({One, "O", 0, 0}, Saved(0).ItemArray.Take(4))
             Assert.Equal({Five, "O", 1, 3}, Saved(1).ItemArray.Take(4))
+            Assert.Equal({Kept, "I", 1, 1}, Saved(2).ItemArray.Take(4))
             Assert.InRange(CDate(Saved(0)("DateOut")), Now.AddMinutes(-2), Now.AddMinutes(1))
-            Assert.Equal({Five}, Main.lvTemplate.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+            Assert.Equal({Five, Kept}, Main.lvTemplate.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(t) t))
         End Using
     End Sub
 
@@ -166,6 +182,84 @@ Public Class ToolJobTests
             Assert.Equal(0, Rows("Select * From TagAssoc Where TagId = @p0", Tag).Count)
             Assert.Equal({"Read Badge", "Read Tool", "Read Tool", "Read Tool", "Delete Tag", "R1732QualaTro"}, Driver.Dialogs)
             Assert.Equal(AppState.IDLE, CurrentState)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DoubleClickingAListedToolOpensItsEditorWhoseChangesAreSaved()
+        Dim Tool As String = AddTool("E", 2)
+        Dim Edit As Action(Of Form) = Sub(f)
+                                          Dim Editor As frmEditToolRecord = f
+                                          Assert.Equal({Tool, "Tool E", "2"}, {Editor.lblTagID.Text, Editor.txtDescription.Text, Editor.txtQuantityCheckedIn.Text})
+                                          Editor.txtDescription.Text = "Drill"
+                                          Editor.txtQuantityCheckedIn.Text = "4"
+                                          Editor.txtRemarks.Text = "Worn"
+                                          Editor.chkInspected.Checked = True
+                                          Editor.rbDispo2.Checked = True
+                                          Editor.btnSaveItem.PerformClick()
+                                      End Sub
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), Edit)
+            Dim Main As frmMain = Start(Driver)
+            Main.lvTemplate.Items(0).Selected = True
+            Raise(Main.lvTemplate, "OnDoubleClick", EventArgs.Empty)
+            Assert.Equal({"Read Badge", "Edit Tool Record"}, Driver.Dialogs)
+            Assert.Equal({4, "Worn", True, False, 3}, Rows("Select Quantity, Remarks, Inspected, Lanyard, Disposition From FENROZA_Activity Where ToolID = @p0", Tool)(0).ItemArray)
+            Assert.Equal({"Drill", CObj(New Date(2024, 1, 2)), CObj(New Date(2030, 5, 6)), "S-1"},
+                         Rows("Select Description, LastCalDate, CalDueDate, SAMM_ID From Tools Where ToolId = @p0", Tool)(0).ItemArray)
+            Assert.Equal(0, Main.lvTemplate.Items.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheListEditorsAddAndDeleteToolDescriptionsRemarksZonesAndWorkGroups()
+        ProgramDriver.Exec("Insert Into ToolDescriptionList (ToolDescription) Values (@p0)", "Old " & Id)
+        ProgramDriver.Exec("Insert Into Remarks (RemarkText) Values (@p0)", "Old " & Id)
+        ProgramDriver.Exec("Insert Into Zones (Zone) Values (@p0)", "Old " & Id)
+        Dim Tools As Action(Of Form) = Sub(f)
+                                           Dim Editor As frmEditToolList = f
+                                           Editor.lstEditedTools.SelectedItem = "Old " & Id
+                                           Editor.btnRemoveSelected.PerformClick()
+                                           Editor.txtEditBox.Text = "New " & Id
+                                           Editor.btnAddThis.PerformClick()
+                                           Editor.btnExitAndSave.PerformClick()
+                                       End Sub
+        Dim Remarks As Action(Of Form) = Sub(f)
+                                             Dim Editor As frmEditRemarks = f
+                                             Editor.lstRemarks.SelectedItem = "Old " & Id
+                                             Editor.btnRemoveRemark.PerformClick()
+                                             Editor.txtNewRemark.Text = "New " & Id
+                                             Editor.btnAddRemark.PerformClick()
+                                             Editor.btnDone.PerformClick()
+                                         End Sub
+        Dim Zones As Action(Of Form) = Sub(f)
+                                           Dim Editor As frmEditZone = f
+                                           Editor.lstZones.SelectedItem = "Old " & Id
+                                           Raise(Editor.llRemoveZone, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(Editor.llRemoveZone.Links(0)))
+                                           Editor.txtNewZone.Text = "New " & Id
+                                           Editor.btnSaveZone.PerformClick()
+                                           Editor.btnDone.PerformClick()
+                                       End Sub
+        Dim Groups As Action(Of Form) = Sub(f)
+                                            Dim Editor As frmEditWorkGroups = f
+                                            Editor.lstWorkGroups.SelectedItem = WorkGroup
+                                            Editor.btnRemoveWorkGroup.PerformClick()
+                                            Editor.txtNewWorkGroup.Text = "New " & Id
+                                            Editor.btnAddWorkGroup.PerformClick()
+                                            Editor.btnDone.PerformClick()
+                                        End Sub
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), Tools, Remarks, Zones, Groups, ProgramDriver.Click("Yes"))
+            Dim Main As frmMain = Start(Driver)
+            For Each Item As ToolStripItem In {Main.EditToolListToolStripMenuItem, Main.EditRemarksToolStripMenuItem, Main.EditZonesMenuItem, Main.EditWorkGroupsToolStripMenuItem}
+                Item.PerformClick()
+                ProgramDriver.Pump()
+            Next
+            Assert.Equal({"Read Badge", "frmEditToolList", "Edit Remarks", "Edit Zones", "Edit WorkGroups", "Remove Group"}, Driver.Dialogs)
+            For Each Table As String() In {({"ToolDescriptionList", "ToolDescription"}), ({"Remarks", "RemarkText"}), ({"Zones", "Zone"}), ({"WorkGroups", "WorkGroup"})}
+                Assert.Equal({"New " & Id}, Rows("Select " & Table(1) & " From " & Table(0) & " Where " & Table(1) & " In (@p0, @p1)", "Old " & Id, "New " & Id).Cast(Of DataRow)().Select(Function(r) r(0)))
+            Next
+            Assert.Equal(0, Rows("Select * From WorkGroups Where WorkGroup = @p0", WorkGroup).Count)
+            Assert.Equal({"New " & Id, "All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
+            Assert.Contains("New " & Id, AllRemarks)
         End Using
     End Sub
 

@@ -63,12 +63,12 @@ Public Class ToolRecord
                     ' an empty string, which throws, and the columns after it in the loop are then
                     ' left unset.
                     Case "LASTCALDATE" : Me.LastCalDate = oDR(oCol.ColumnName).ToString & ""
-                    Case "NEXTCALDATE" : Me.CalDueDate = oDR(oCol.ColumnName).ToString & ""
+                    Case "CALDUEDATE" : Me.CalDueDate = oDR(oCol.ColumnName).ToString & ""
                     Case "INSERVICEDATE" : Me.InServiceDate = oDR(oCol.ColumnName).ToString & ""
                     Case "OUTSERVICEDATE" : Me.OutServiceDate = oDR(oCol.ColumnName).ToString & ""
                     Case "MAXCOMRATING" : Me.MaxComRating = oDR(oCol.ColumnName).ToString & ""
                     Case "MAXCOMCATEGORY" : Me.MaxComCategory = oDR(oCol.ColumnName).ToString & ""
-                    Case "SAMMID" : Me.SAMMId = oDR(oCol.ColumnName).ToString & ""
+                    Case "SAMM_ID" : Me.SAMMId = oDR(oCol.ColumnName).ToString & ""
                     Case "SAMM_STATUS" : Me.SAMMStatus = oDR(oCol.ColumnName).ToString & ""
                     Case "SHELFLIFE" : Me.ShelfLife = oDR(oCol.ColumnName).ToString & ""
                     Case "TAGID" : Me.TagID = oDR(oCol.ColumnName).ToString & ""

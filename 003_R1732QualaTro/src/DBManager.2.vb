@@ -131,8 +131,8 @@ Partial Public Class DBManager
                     "CatID = '" & EscapeSqlText(ToolRec.CatID) & "', " & _
                     "MFRName = '" & EscapeSqlText(ToolRec.MFRName) & "', " & _
                     "MFRPart = '" & EscapeSqlText(ToolRec.MFRPart) & "', " & _
-                    "LastCalDate = " & DateToInsertValue(CDate(ToolRec.LastCalDate.ToShortDateString), "MM/dd/yyy hh:mm:ss") & ", " & _
-                    "CalDueDate =" & DateToInsertValue(CDate(ToolRec.CalDueDate.ToShortDateString), "MM/dd/yyy hh:mm:ss") & ", " & _
+                    "LastCalDate = " & DateToInsertValue(CDate(ToolRec.LastCalDate.ToShortDateString), "MM/dd/yyy HH:mm:ss") & ", " & _
+                    "CalDueDate =" & DateToInsertValue(CDate(ToolRec.CalDueDate.ToShortDateString), "MM/dd/yyy HH:mm:ss") & ", " & _
                     "InServiceDate = '" & ToolRec.InServiceDate.ToShortDateString & "', " & _
                     "OutServiceDate = '" & ToolRec.OutServiceDate.ToShortDateString & "', " & _
                     "MaxComRating = '" & EscapeSqlText(ToolRec.MaxComRating) & "', " & _

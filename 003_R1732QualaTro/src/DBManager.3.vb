@@ -177,7 +177,7 @@ Partial Public Class DBManager
         Return strReturn
     End Function
 
-    Public Function DateToInsertValue(ByVal DateVal As DateTime, Optional ByVal DateFmt As String = "MM/dd/yyy hh:mm:ss") As String
+    Public Function DateToInsertValue(ByVal DateVal As DateTime, Optional ByVal DateFmt As String = "MM/dd/yyy HH:mm:ss") As String
         '' Convert the Date to a string to be inserted
         Return "'" & DateVal.ToString(DateFmt) & "'"
     End Function

@@ -322,7 +322,7 @@ Partial Class DBManager
                                               CharToInsertValue(TagAssocRec.AssetType, False), _
                                            StringToInsertValue(TagAssocRec.AssetId, 20, False), _
                                            CharToInsertValue(ActionCode, False), _
-                                           DateToInsertValue(Timestamp, "MM/dd/yyy hh:mm:ss"))
+                                           DateToInsertValue(Timestamp, "MM/dd/yyy HH:mm:ss"))
 
             Return (DA.ExecuteNonQuery(SQL) = 1)
         Catch ex As Exception
