@@ -18,9 +18,17 @@ Public Class ToolJobTests
         ProgramDriver.Settings.LastZone = Zone
     End Sub
 
-    ''' <summary>Logs in and opens the work group's tab.</summary>
+    ''' <summary>Logs in, clicks the start-up splash away and opens the first tab.</summary>
     Private Function Start(ByVal Driver As ProgramDriver) As frmMain
         Dim Main As frmMain = Driver.Start()
+        ' The splash reads the display's events on its own thread, and a list box that scrolls
+        ' under Mono waits for one of them: it would wait for good.
+        Do While Main.bwSplashy.IsBusy
+            For Each Splash As Form In Application.OpenForms.OfType(Of frmSplashTrans)().Where(Function(f) f.IsHandleCreated).ToList()
+                Splash.BeginInvoke(New MethodInvoker(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Splash, {EventArgs.Empty})))
+            Next
+            ProgramDriver.Pump(50)
+        Loop
         Main.tcMain.SelectedIndex = 0
         ProgramDriver.Pump()
         Return Main
@@ -64,7 +72,7 @@ Public Class ToolJobTests
                                             Zones.btnOK.PerformClick()
                                         End Sub
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), Choose)
-            Dim Main As frmMain = Driver.Start()
+            Dim Main As frmMain = Start(Driver)
             Assert.Equal({"All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
             Raise(Main.lblZoneValue, "OnClick", EventArgs.Empty)
             Assert.Equal({"Read Badge", "Select Zone"}, Driver.Dialogs)
