@@ -188,6 +188,7 @@ Public Class ToolJobTests
             Main.DecommissionToolStripMenuItem.PerformClick()
             ProgramDriver.Pump()
             Assert.Equal(0, Rows("Select * From TagAssoc Where TagId = @p0", Tag).Count)
+            Assert.Equal(1, Rows("Select * From TagAssocHistory Where TagId = @p0 And AssetId = @p1 And ActionCode = 'D'", Tag, "I" & Id).Count)
             Assert.Equal({"Read Badge", "Read Tool", "Read Tool", "Read Tool", "Delete Tag", "R1732QualaTro"}, Driver.Dialogs)
             Assert.Equal(AppState.IDLE, CurrentState)
         End Using

@@ -240,6 +240,7 @@ Partial Public Class frmMain
                         ' Only Yes removes the association; No and Cancel keep it.
                         If MsgBox("Are you sure you want to remove the tag assocation for this " & TlRec.Description & "?", MsgBoxStyle.YesNoCancel, "Delete Tag") = MsgBoxResult.Yes Then
                             If DBMgr.DeleteTagAssocByTagId(clientTagID) = True Then
+                                DBMgr.InsertTagAssocHistory(New TagAssocRecord(clientTagID, ASSET_TYPE_TOOL, TlRec.ToolId), TAG_ASSOC_ACTION_CODE_DISASSOCIATE, Now)
                                 MsgBox("Tag assocation has been deleted.  You may re-use this tag for something else")
                             Else
                                 MsgBox("There was a problem removing the tag assocation for this item")
