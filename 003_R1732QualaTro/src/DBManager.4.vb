@@ -338,7 +338,8 @@ Partial Public Class DBManager
     Public Sub CreateBackupFiles()
         Try
 
-            Dim dir As New DirectoryInfo("C:\FENROZABackup")
+            ' "/" names, under Mono too, the folder whose "\" paths its file streams (MONO_IOMAP) write.
+            Dim dir As New DirectoryInfo("C:/FENROZABackup")
 
             If Not (dir.Exists()) Then
                 dir.Create()
@@ -423,7 +424,7 @@ Partial Public Class DBManager
                     ' the same column count.
                     sLine += (delim & "01/01/1900 00:00:00.000" & delim & ",")
                 Else
-                    sLine += (QDateToInsertValue(CDate(r("TimeStamp")), "MM/dd/yyy hh:mm:ss") & ",")
+                    sLine += (QDateToInsertValue(CDate(r("TimeStamp")), "MM/dd/yyy HH:mm:ss") & ",")
                 End If
                 sLine += delim + r("ActionCode") + delim + ","
                 sLine += delim + r("FirstName") + delim + ","
@@ -437,12 +438,12 @@ Partial Public Class DBManager
                 If r.IsNull("DateIN") Then
                     sLine += (delim & "01/01/1900 00:00:00.000" & delim & ",")
                 Else
-                    sLine += (QDateToInsertValue(CDate(r("DateIN")), "MM/dd/yyy hh:mm:ss") & ",")
+                    sLine += (QDateToInsertValue(CDate(r("DateIN")), "MM/dd/yyy HH:mm:ss") & ",")
                 End If
                 If r.IsNull("DateOUT") Then
                     sLine += (delim & "01/01/1900 00:00:00.000" & delim & ",")
                 Else
-                    sLine += (QDateToInsertValue(CDate(r("DateOUT")), "MM/dd/yyy hh:mm:ss") & ",")
+                    sLine += (QDateToInsertValue(CDate(r("DateOUT")), "MM/dd/yyy HH:mm:ss") & ",")
                 End If
                 sLine += delim + r("LastName") + delim
 

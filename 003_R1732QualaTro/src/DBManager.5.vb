@@ -194,7 +194,7 @@ Partial Public Class DBManager
                 If oDR.IsNull("TimeStamp") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("TimeStamp")), "MM/dd/yyy hh:mm:ss")
+                    sLine += QDateToInsertValue(CDate(oDR("TimeStamp")), "MM/dd/yyy HH:mm:ss")
                 End If
 
                 oSW.WriteLine(sLine)
@@ -280,12 +280,12 @@ Partial Public Class DBManager
                 If oDR.IsNull("LastCalDate") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("LastCalDate")), "MM/dd/yyy hh:mm:ss") + ","
+                    sLine += QDateToInsertValue(CDate(oDR("LastCalDate")), "MM/dd/yyy HH:mm:ss") + ","
                 End If
                 If oDR.IsNull("CalDueDate") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("CalDueDate")), "MM/dd/yyy hh:mm:ss") + ","
+                    sLine += QDateToInsertValue(CDate(oDR("CalDueDate")), "MM/dd/yyy HH:mm:ss") + ","
                 End If
 
 
@@ -294,13 +294,13 @@ Partial Public Class DBManager
                 If oDR.IsNull("InServiceDate") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("InServiceDate")), "MM/dd/yyy hh:mm:ss") + ","
+                    sLine += QDateToInsertValue(CDate(oDR("InServiceDate")), "MM/dd/yyy HH:mm:ss") + ","
                 End If
 
                 If oDR.IsNull("OutServiceDate") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("OutServiceDate")), "MM/dd/yyy hh:mm:ss") + ","
+                    sLine += QDateToInsertValue(CDate(oDR("OutServiceDate")), "MM/dd/yyy HH:mm:ss") + ","
                 End If
 
                 sLine += sQuote + oDR("MaxComRating") + sQuote + ","
@@ -313,7 +313,7 @@ Partial Public Class DBManager
                 If oDR.IsNull("RecordLastUpdated") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("RecordLastUpdated")), "MM/dd/yyy hh:mm:ss") + ","
+                    sLine += QDateToInsertValue(CDate(oDR("RecordLastUpdated")), "MM/dd/yyy HH:mm:ss") + ","
                 End If
                 ' ToolRemoved is the last field, so no comma follows it.
                 sLine += sQuote + oDR("ToolRemoved").ToString() + sQuote
@@ -353,7 +353,7 @@ Partial Public Class DBManager
                 If oDR.IsNull("TimeStamp") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("TimeStamp")), "MM/dd/yyy hh:mm:ss") + ","
+                    sLine += QDateToInsertValue(CDate(oDR("TimeStamp")), "MM/dd/yyy HH:mm:ss") + ","
                 End If
 
                 sLine += sQuote + oDR("EmployeeID") + sQuote + ","
@@ -411,7 +411,7 @@ Partial Public Class DBManager
                 If oDR.IsNull("TimeStamp") Then
                     sLine += sQuote + "01/01/1900 00:00:00.000" + sQuote + ","
                 Else
-                    sLine += QDateToInsertValue(CDate(oDR("TimeStamp")), "MM/dd/yyy hh:mm:ss")
+                    sLine += QDateToInsertValue(CDate(oDR("TimeStamp")), "MM/dd/yyy HH:mm:ss")
                 End If
 
 

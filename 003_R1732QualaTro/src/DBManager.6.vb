@@ -48,8 +48,9 @@ Partial Public Class DBManager
     ''' import folders if needed.
     ''' </summary>
     Public Sub CreateEmployeesFile(ByVal pFname As String)
-        Dim oDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAExport")
-        Dim iDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAImport")
+        ' "/" names, under Mono too, the folder whose "\" paths its file streams (MONO_IOMAP) write.
+        Dim oDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAExport")
+        Dim iDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAImport")
         Dim fName As FileInfo
         Dim q As String = """"
         Dim r As String
@@ -103,8 +104,8 @@ Partial Public Class DBManager
     ''' Exports every tag link as TagId, AssetType, AssetId to C:\FENROZAExport\&lt;pFname&gt;.csv.
     ''' </summary>
     Public Sub CreateTagAssocFile(ByVal pFname As String)
-        Dim oDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAExport")
-        Dim iDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAImport")
+        Dim oDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAExport")
+        Dim iDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAImport")
         Dim fName As FileInfo
         Dim q As String = """"
         Dim r As String
@@ -155,8 +156,8 @@ Partial Public Class DBManager
     ''' Exports the tool description list and the tools table as two files named from pFname.
     ''' </summary>
     Public Sub CreateToolsToolsFile(ByVal pFname As String)
-        Dim oDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAExport")
-        Dim iDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAImport")
+        Dim oDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAExport")
+        Dim iDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAImport")
         Dim dlName As FileInfo
         Dim tlName As FileInfo
         Dim q As String = """"
@@ -216,25 +217,25 @@ Partial Public Class DBManager
             If eRow.IsNull("LastCalDate") Then
                 s = s & q & "01/01/1900 00:00:00.000" & q & ","
             Else
-                s = s & QDateToInsertValue(eRow.Item("LastCalDate"), "MM/dd/yyy hh:mm:ss") & ","
+                s = s & QDateToInsertValue(eRow.Item("LastCalDate"), "MM/dd/yyy HH:mm:ss") & ","
             End If
             If eRow.IsNull("CalDueDate") Then
                 s = s & q & "01/01/1900 00:00:00.000" & q & ","
             Else
-                s = s & QDateToInsertValue(eRow.Item("CalDueDate"), "MM/dd/yyy hh:mm:ss") & ","
+                s = s & QDateToInsertValue(eRow.Item("CalDueDate"), "MM/dd/yyy HH:mm:ss") & ","
             End If
 
             s = s + (q + eRow.Item("UTCNumber") + q + ",")
             If eRow.IsNull("InServiceDate") Then
                 s = s & q & "01/01/1900 00:00:00.000" & q & ","
             Else
-                s = s & QDateToInsertValue(eRow.Item("InServiceDate"), "MM/dd/yyy hh:mm:ss") & ","
+                s = s & QDateToInsertValue(eRow.Item("InServiceDate"), "MM/dd/yyy HH:mm:ss") & ","
             End If
 
             If eRow.IsNull("OutServiceDate") Then
                 s = s & q & "01/01/1900 00:00:00.000" & q & ","
             Else
-                s = s & QDateToInsertValue(eRow.Item("OutServiceDate"), "MM/dd/yyy hh:mm:ss") & ","
+                s = s & QDateToInsertValue(eRow.Item("OutServiceDate"), "MM/dd/yyy HH:mm:ss") & ","
             End If
             s = s + (q + eRow.Item("MaxComRating") + q + ",")
             s = s + (q + eRow.Item("MaxComCategory") + q + ",")
@@ -244,7 +245,7 @@ Partial Public Class DBManager
             If eRow.IsNull("RecordLastUpdated") Then
                 s = s & q & "01/01/1900 00:00:00.000" & q & ","
             Else
-                s = s & QDateToInsertValue(eRow.Item("RecordLastUpdated"), "MM/dd/yyy hh:mm:ss") & ","
+                s = s & QDateToInsertValue(eRow.Item("RecordLastUpdated"), "MM/dd/yyy HH:mm:ss") & ","
             End If
             ' ToolRemoved goes through ToString, so a null value is written as an empty quoted
             ' field and the line still ends with its 18th field.
@@ -265,8 +266,8 @@ Partial Public Class DBManager
     ''' Exports each work group with its zone as two quoted fields per line.
     ''' </summary>
     Public Sub CreateWorkGroupFile(ByVal pFName As String)
-        Dim oDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAExport")
-        Dim iDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAImport")
+        Dim oDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAExport")
+        Dim iDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAImport")
         Dim fName As New FileInfo("C:\FENROZAExport\" & pFName & ".csv")
         Dim q As String = """"
         Dim sqlQuery As String = ""
@@ -302,8 +303,8 @@ Partial Public Class DBManager
     ''' Exports each zone name, quoted, one per line to C:\FENROZAExport\&lt;pFName&gt;.csv.
     ''' </summary>
     Public Sub CreateZoneFile(ByVal pFName As String)
-        Dim oDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAExport")
-        Dim iDir As DirectoryInfo = New DirectoryInfo("C:\FENROZAImport")
+        Dim oDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAExport")
+        Dim iDir As DirectoryInfo = New DirectoryInfo("C:/FENROZAImport")
         Dim fName As New FileInfo("C:\FENROZAExport\" & pFName)
         Dim q As String = """"
         Dim sqlQuery As String = ""
@@ -351,7 +352,8 @@ Partial Public Class DBManager
             Dim rowInserts As String = ""
             Dim eRecord As EmployeeRecord
 
-            Dim eFile As New FileInfo("C:\FENROZAImport\Employees.csv")
+            ' "/" names, under Mono too, the file whose "\" path its file streams (MONO_IOMAP) read.
+            Dim eFile As New FileInfo("C:/FENROZAImport/Employees.csv")
 
             If Not eFile.Exists Then
                 MsgBox("File 'Employees.csv' NOT FOUND.", MsgBoxStyle.Critical, "FENROZA Monitor Error")
@@ -444,7 +446,7 @@ Partial Public Class DBManager
             Dim taExist As TagAssocRecord
             Dim taRecord As TagAssocRecord
 
-            Dim eFile As New FileInfo("C:\FENROZAImport\TagAssoc.csv")
+            Dim eFile As New FileInfo("C:/FENROZAImport/TagAssoc.csv")
 
             If Not eFile.Exists Then
                 MsgBox("File 'TagAssoc.csv' NOT FOUND.", MsgBoxStyle.Critical, "FENROZA Monitor Error")
@@ -551,7 +553,7 @@ Partial Public Class DBManager
             Dim importFile As FileInfo
             Dim fReader As StreamReader
 
-            importFile = New FileInfo("C:\FENROZAImport\ToolDescriptionList.csv")
+            importFile = New FileInfo("C:/FENROZAImport/ToolDescriptionList.csv")
             If Not importFile.Exists Then
                 MsgBox("File 'ToolDescriptionList.csv' NOT FOUND.", MsgBoxStyle.Critical, "FENROZA Monitor Error")
                 If importFile IsNot Nothing Then

@@ -15,7 +15,8 @@ Partial Public Class DBManager
         Dim iCount As Integer = 0
         Dim sCSVRow As String = ""
         Dim values As String() = New String(18) {}
-        Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:\FENROZAImport\Tools.csv")
+        ' "/" names, under Mono too, the file whose "\" path its file streams (MONO_IOMAP) read.
+        Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:/FENROZAImport/Tools.csv")
         Dim sToolID As String
         Dim sToolDesc As String
 
@@ -114,7 +115,7 @@ Partial Public Class DBManager
         Try
             Dim sCSVRow As String = ""
             Dim values As String() = New String(2) {}
-            Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:\FENROZAImport\WorkGroup.csv")
+            Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:/FENROZAImport/WorkGroup.csv")
             Dim iCount As Integer = 0
             Dim WorkGroup As String
             Dim Zone As String
@@ -190,7 +191,7 @@ Partial Public Class DBManager
 
             Dim sCSVRow As String = ""
             Dim values As String() = New String(1) {}
-            Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:\FENROZAImport\Zones.csv")
+            Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:/FENROZAImport/Zones.csv")
             Dim Zone As String
             Dim Zones As New List(Of String)
 

@@ -672,7 +672,7 @@ Partial Public Class frmMain
                 CurrentUsers = New List(Of EmployeeRecord)
             End If
 
-            CurrentUsers.Add(empRec)
+            CurrentUsers.RemoveAll(Function(u) u.EmployeeId = empRec.EmployeeId)
 
             ' "O" marks a sign-out; the sign-in handler records "I".
             DBMgr.InsertUserLogin(empRec, "O")
@@ -803,6 +803,7 @@ Partial Public Class frmMain
                             "<td> " & far.TagID & "</td>" & _
                             "<td> " & far.DateIN & "</td>" & _
                             "<td> " & far.FirstName & " " & far.LastName & "</td>" & _
+                            "<td> " & far.DateOut & "</td>" & _
                             "<td> " & far.Remarks & "</td>" & _
                         "</tr>"
             Next

@@ -7,6 +7,8 @@ Public Class frmWebBrowser
         InitializeComponent()
         Me.Text = Title
         wbReport.DocumentText = Html
+        ' Mono's WebBrowser has no HTML engine and gives no DocumentText back: the page stays here too.
+        wbReport.Tag = Html
     End Sub
 
 End Class
