@@ -91,6 +91,11 @@ Public Class ProgramExitTests
         End Using
     End Function
 
+    ''' <summary>A window's width and height.</summary>
+    Private Shared Function Geometry(ByVal Display As String, ByVal Window As String) As Integer()
+        Return Xdo(Display, "getwindowgeometry " & Window).Split(CChar(vbLf)).Last().Split(" "c).Last().Split("x"c).Select(Function(n) CInt(n)).ToArray()
+    End Function
+
     <Fact>
     Public Sub ExitInTheMenuEndsTheProgram()
         ' A screen tall enough for the menu to open below its button.
@@ -100,17 +105,23 @@ Public Class ProgramExitTests
                 Threading.Thread.Sleep(1000)
                 Dim Exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "003_R1732QualaTro", "src", "bin", "Debug", "net48", "R1732QualaTro.exe")
                 Using Program As Process = Run("mono", """" & Exe & """", Display)
-                    Dim Prompt As String = Xdo(Display, "search --sync --name ""Read Badge""").Split(CChar(vbLf))(0)
+                    ' --onlyvisible: a window is found once it is mapped and can take the focus.
+                    Dim Prompt As String = Xdo(Display, "search --onlyvisible --sync --name ""Read Badge""").Split(CChar(vbLf))(0)
                     Xdo(Display, "windowfocus --sync " & Prompt & " key Return")
-                    Dim Main As String = Xdo(Display, "search --sync --name ""FENROZA Zone Monitor""").Split(CChar(vbLf))(0)
+                    Dim Main As String = Xdo(Display, "search --onlyvisible --sync --name ""FENROZA Zone Monitor""").Split(CChar(vbLf))(0)
                     Threading.Thread.Sleep(3000)
-                    Dim Size() As String = Xdo(Display, "getwindowgeometry " & Main).Split(CChar(vbLf)).Last().Split(" "c).Last().Split("x"c)
-                    Dim Width As Integer = CInt(Size(0)), Height As Integer = CInt(Size(1))
-                    ' The Menu button at the status strip's right end, then Exit, the last of its eight
-                    ' items (again if a busy machine let the click land before the menu was up).
+                    Dim Size() As Integer = Geometry(Display, Main)
+                    ' The Menu button at the status strip's right end opens a window of its own; Exit is
+                    ' the last of its items (again if a busy machine let the click land too early).
                     Dim Ended As Boolean = False
                     For Attempt As Integer = 1 To 3
-                        Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1 sleep 2 mousemove --window {0} {3} {4} sleep 1 click 1", Main, Width - 45, Height - 25, Width - 68, Height + 163))
+                        Dim Before() As String = Xdo(Display, "search --onlyvisible --name """"").Split(CChar(vbLf))
+                        Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1 sleep 2", Main, Size(0) - 45, Size(1) - 25))
+                        Dim Opened As String = Xdo(Display, "search --onlyvisible --name """"").Split(CChar(vbLf)).Except(Before).FirstOrDefault()
+                        If Opened IsNot Nothing Then
+                            Dim MenuSize() As Integer = Geometry(Display, Opened)
+                            Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1", Opened, MenuSize(0) \ 2, MenuSize(1) - 12))
+                        End If
                         Ended = Program.WaitForExit(5000)
                         If Ended Then Exit For
                         Xdo(Display, "key Escape")

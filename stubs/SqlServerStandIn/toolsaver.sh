@@ -8,7 +8,7 @@ cd "$(dirname "$0")/../.."
 SUDO=; [ "$(id -u)" = 0 ] || SUDO=sudo
 asPG() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else sudo -u postgres "$@"; fi; }
 PGV=$(ls /usr/lib/postgresql | sort -n | tail -1)
-$SUDO pg_ctlcluster "$PGV" main status >/dev/null 2>&1 || { $SUDO pg_ctlcluster "$PGV" main start && echo PGSTARTED=1; } || exit 1
+$SUDO pg_ctlcluster "$PGV" main status >/dev/null 2>&1 || { $SUDO pg_ctlcluster "$PGV" main start >&2 && echo PGSTARTED=1; } || exit 1
 PGPORT=$(pg_lsclusters -h | awk -v v="$PGV" '$1==v && $2=="main" {print $3}')
 [ "${1:-}" = fresh ] && { (cd / && asPG psql -q -p "$PGPORT" -c 'DROP DATABASE IF EXISTS "ToolSaver" WITH (FORCE)') || exit 1; }
 STANDIN="dotnet stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll"
