@@ -51,11 +51,14 @@ Public Class PxTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PxControlAutoScanningRaisesTheTagsInTheField()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub PxControlAutoScanningRaisesTheTagsInTheField(ByVal Ethernet As Boolean)
         Using Reader As New StxE2Device(StxE2Device.Families.Px), Pty As New SocatPty("TCP:127.0.0.1:" & Reader.Port)
             Reader.GiveTag(UID.ToString("X"))
-            Dim Control As New PxControl(Pty.PortName, "gate"), Got As List(Of ULong) = Nothing, Done As New ManualResetEvent(False)
+            Dim Control As PxControl = If(Ethernet, New PxControl("127.0.0.1", Reader.Port, "gate"), New PxControl(Pty.PortName, "gate"))
+            Dim Got As List(Of ULong) = Nothing, Done As New ManualResetEvent(False)
             AddHandler Control.RFIDTagsRead, Sub(s, Tags)
                                                  If Tags.Count = 0 Then Return
                                                  Got = Tags

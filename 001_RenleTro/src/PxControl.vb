@@ -111,6 +111,7 @@ Public Class PxControl
         Me.mIPAddress = IPAddress
         Me.mIPPort = Port
         mControlName = Name
+        mComPort = Nothing              'No COM port: the thread connects to the IP address
     End Sub
 
     Public Sub New(ByVal IPAddress As String, ByVal IPPort As Integer, ByVal UserName As String, ByVal Password As String, ByVal Name As String)
@@ -120,6 +121,7 @@ Public Class PxControl
         Me.mUserName = UserName
         Me.mPassword = Password
         Me.mControlName = Name
+        mComPort = Nothing              'No COM port: the thread connects to the IP address
     End Sub
 
     ''' <summary>
@@ -479,7 +481,7 @@ Public Class PxControl
         Dim [Continue] As Boolean = False
         Dim InputState(7), OutputState(7) As Boolean 'Set 8 outputs as the size here in case we instanctiated a hopper with 8 ports
 
-        mP101.Connect(mComPort, 38400)
+        If mComPort Is Nothing Then mP101.ConnectEthernet(mIPAddress, mIPPort) Else mP101.Connect(mComPort, 38400)
 
         [Continue] = mP101.UpdateReaderInfo
         If [Continue] Then
