@@ -94,6 +94,19 @@ Public Class S002Tests
     End Sub
 
     <Fact>
+    Public Sub S002ControlOnAPortThatCannotOpenWaitsBetweenTriesAndShutsDown()
+        Dim Control As New S002Control("/dev/ttyNoSuchPort" & Guid.NewGuid().ToString("N")), Errors As Integer
+        AddHandler Control.StatusChange, Sub(s, Status)
+                                             If Status = S002Control.ReaderTask.Errored Then Interlocked.Increment(Errors)
+                                         End Sub
+        Control.Start()
+        Control.AutoScanning = True
+        Thread.Sleep(1500)
+        Assert.True(Control.ShutdownWithWait(5000))
+        Assert.InRange(Errors, 1, 20)
+    End Sub
+
+    <Fact>
     Public Sub AVariableLengthReplyIsCutWholeFromTheBytesAfterIt()
         ' Two tags' parts (count, data), FFh and the CRC; then the next reply.
         Dim Bytes As Byte() = {&HE, &H28, &HFF, 2, &HAA, &HBB, 1, &HCC, &HFF, 0, 0, &HE, &H28, 0, 0, 0}

@@ -148,9 +148,10 @@ Namespace RFID.TagSys.S002
                     End If
                 Catch ex As Exception
                     ' An exception does not end the loop or clear mIsConnected. The next pass
-                    ' continues as before.
+                    ' comes after the same waits as any other, and a shutdown ends the loop.
                     RaiseEvent StatusChange(Me, ReaderTask.Errored)
                     AppLogger.LogMsg(LogLevel.Log, "S00xControl: Exception in ThreadMain: {0}", ex.Message)
+                    bShutdown = ShutdownEvent.WaitOne(100, False) OrElse System.Threading.WaitHandle.WaitAny(WaitHandles, CInt(mWakeupInterval), False) = 0
                 End Try
             Loop While bShutdown = False
             ' Reached only after shutdown. Stopped is the last event raised.
