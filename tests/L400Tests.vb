@@ -82,4 +82,24 @@ Public Class L400Tests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub L400ControlWithUseUSBKeepsTheReaderOfTheFirstSerialPortThatAnswers()
+        ' Mono's SerialPort.GetPortNames lists /dev/ttyUSB* links; the second link, a line with no reader, is tried after the first.
+        Dim N As Integer = New Random().Next(1000, 9000)
+        Using Reader As New L400Device(), Found As New SocatPty("TCP:127.0.0.1:" & Reader.Port, "/dev/ttyUSB" & N), Later As New SocatPty(, "/dev/ttyUSB" & (N + 1))
+            Dim Control As New L400Control With {.UseUSB = True}, Got As String = Nothing, Done As New ManualResetEvent(False)
+            AddHandler Control.RFIDTagsRead, Sub(s, Tags)
+                                                 If Tags.Count = 0 Then Return
+                                                 Got = Tags(0).DecodeTagId()
+                                                 Done.Set()
+                                             End Sub
+            Control.Start()
+            Control.AutoScanning = True
+            Reader.GiveTag(Id)
+            Assert.True(Done.WaitOne(15000))
+            Control.ShutdownWithWait(5000)
+            Assert.Equal(Id, Got)
+        End Using
+    End Sub
+
 End Class

@@ -447,6 +447,7 @@ Namespace RFID.TagSys.L400
 							Initialized = mL400.SystemGetInformation(Nothing)
 							If Initialized Then
 								RaiseEvent ReaderInformationChange(Me, mL400.ReaderSystemInformation)
+								Exit For
 							End If
 						Catch ex As Exception
 						End Try
