@@ -85,7 +85,8 @@ Public Class Iso15693Tag
                 Case &H2B
                     Return Ok({CByte(&HF)}.Concat(BitConverter.GetBytes(UID)).Concat({DSFID, AFI, CByte(63), CByte(3), CByte(1)}).ToArray())
                 Case &H2C
-                    Return Ok(Locked.Skip(D(0)).Take(D(1) + 1).Select(Function(l) CByte(If(l, 1, 0))).ToArray())
+                    ' In the TagSys drivers' form: six leading bytes (zero here), then a status a block.
+                    Return Ok(New Byte(5) {}.Concat(Locked.Skip(D(0)).Take(D(1) + 1).Select(Function(l) CByte(If(l, 1, 0)))).ToArray())
                 Case Is >= &HA0
                     Select Case Maker
                         Case &H4 : Return NXP(Cmd, D)
