@@ -1113,6 +1113,8 @@ Public Class LR200Comm
 
         ' LastStatus always reflects the most recent exchange, including failed ones.
         Me.mLastStatus = Rsp.StatCode
+        ' With ISO15693Error the first data byte is the transponder's ISO 15693 error code.
+        If (Rsp.StatCode = StatusCode.ISO15693Error) Then Me.mLastISO15693Error = CType(ReplyData(0), ISOErrorCode)
 
         Return Rsp.StatCode
 
