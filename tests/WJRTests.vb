@@ -99,6 +99,7 @@ Public Class WJRTests
         Assert.True(Comm.Gen2RemoveSelectRecord(0))
         ' The reader answers an unknown record with an error status.
         Assert.False(Comm.Gen2RemoveSelectRecord(0))
+        Assert.Equal({"FF", "Error", "Gen2UnknownSelectRecord"}, {Comm.LastStatusCode.ToString("X2"), Comm.LastStatusMessage, Comm.LastError.ToString()})
         Assert.True(Comm.Gen2ReadSelectRecords(Records))
         Assert.Equal(CByte(8), Records.Single().Length)
     End Sub

@@ -104,6 +104,11 @@ Namespace RFID.TriQuint
             End Get
         End Property
         Private mLastError As ErrorCode
+        Public ReadOnly Property LastError() As ErrorCode
+            Get
+                Return mLastError
+            End Get
+        End Property
 
         Private mRFPower As Byte = 22
         'Antenna B - 21 to 30dBm
@@ -1160,12 +1165,13 @@ Namespace RFID.TriQuint
 
                 If Not Rsp Is Nothing Then
                     DebugPrintWJRPayload("Rx", Rsp)
+                    mLastStatus = Rsp.StatCode
                     ' An error response is still returned in Rsp but yields False, so the command
-                    ' loops stop on it.
+                    ' loops stop on it. Its first data byte is the error id.
                     If Rsp.IsError Then
-
+                        mLastError = CType(Rsp.Data(0), ErrorCode)
                     Else
-
+                        mLastError = ErrorCode.NoError
                         Success = True
                     End If
                 Else
