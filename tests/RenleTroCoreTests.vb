@@ -72,13 +72,15 @@ Public Class CommunicationsTests
         Dim Link As New EthernetConnection()
         Assert.True(Link.Connect("127.0.0.1", CType(Server.LocalEndpoint, IPEndPoint).Port))
         Using Peer As TcpClient = Server.AcceptTcpClient()
-            Assert.True(Link.Send(Text.Encoding.ASCII.GetBytes("ping" & vbLf)))
+            Assert.True(Link.Send(Text.Encoding.ASCII.GetBytes("ping" & vbLf & "junk"), 5))
             Dim Buffer(4) As Byte
             Peer.GetStream().Read(Buffer, 0, 5)
             Assert.Equal("ping" & vbLf, Text.Encoding.ASCII.GetString(Buffer))
             Assert.Equal("pong", Received(Link, Sub() Peer.GetStream().Write(Text.Encoding.ASCII.GetBytes("pong" & vbLf), 0, 5)))
+            Link.Disconnect()
+            ' Only Size bytes went out: the peer meets the end of the stream next.
+            Assert.Equal(0, Peer.GetStream().Read(Buffer, 0, 5))
         End Using
-        Link.Disconnect()
         Server.Stop()
     End Sub
 

@@ -86,10 +86,10 @@ Public Class EthernetConnection
         Try
             Dim Transferred As Integer = 0
             Dim Success As Boolean = False
-            ' Success requires the whole array to be accepted in one call. A partial send returns
-            ' False without retrying.
-            Transferred = mSocket.Send(Buffer, Buffer.Length, SocketFlags.None)
-            If Transferred = Buffer.Length Then
+            ' Success requires the first Size bytes to be accepted in one call. A partial send
+            ' returns False without retrying.
+            Transferred = mSocket.Send(Buffer, Size, SocketFlags.None)
+            If Transferred = Size Then
                 Success = True
             Else
                 Success = False
