@@ -35,6 +35,11 @@ Public Class RenleTroFormsTests
             CType(FindDescendant(oskButton, "btnOnScreenKeyboard"), Button).PerformClick()
             Dim osk As Form = Application.OpenForms.OfType(Of OnScreenKeyboard)().Single()
             Dim kb As Keyboard = FindDescendant(osk, "Keyboard1")
+            ' Every key lies inside the keyboard, the keyboard inside the window, and Space is centred.
+            Dim keys As Rectangle = kb.Controls.Cast(Of Control)().Select(Function(c) c.Bounds).Aggregate(AddressOf Rectangle.Union)
+            Assert.True(kb.ClientRectangle.Contains(keys) AndAlso osk.ClientRectangle.Contains(kb.Bounds), keys.ToString())
+            Dim space As Control = FindDescendant(kb, "key_Space")
+            Assert.Equal(keys.Right - space.Right, space.Left - keys.Left)
             Dim pressed As New List(Of String)
             AddHandler kb.UserKeyPressed, Sub(s, e) pressed.Add(e.KeyboardKeyPressed)
             For Each key As String In {"q", "Caps", "w", "Back", "-"}

@@ -43,6 +43,16 @@ Public Class Keyboard
     End Sub
 
     ''' <summary>
+    ''' The keys are laid out for the keyboard's own size, which a form's auto-scaling has already
+    ''' scaled: scaling the keys too would lay them out past its edges.
+    ''' </summary>
+    Protected Overrides ReadOnly Property ScaleChildren() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Named keys are two units wide and Space eight; the widest row fills the control.
     ''' </summary>
     Private Shared Function KeyUnits(ByVal Key As String) As Integer
@@ -71,7 +81,7 @@ Public Class Keyboard
         Dim keyFont As New Font(Font.FontFamily, Math.Max(8, keyHeight \ 3), FontStyle.Regular, GraphicsUnit.Pixel)
         For r As Integer = 0 To rows.Length - 1
             ' The Space row is centred, which leaves the corners free.
-            Dim x As Integer = If(rows(r) = "Space", (maxUnits - KeyUnits("Space")) \ 2 * keyWidth, 0)
+            Dim x As Integer = If(rows(r) = "Space", ((maxUnits - KeyUnits("Space")) \ 2) * keyWidth, 0)
             For Each key As String In rows(r).Split(" "c)
                 Dim btn As New Button
                 btn.Name = "key_" & key
