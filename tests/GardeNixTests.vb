@@ -140,11 +140,23 @@ Public Class UtilitiesTests
     Public Sub ShowSplashScreenShowsTheSplashForm()
         Utilities.ShowSplashScreen()
         Dim Until As Date = Now.AddSeconds(10)
-        While Not System.Windows.Forms.Application.OpenForms.OfType(Of RenleTro.Windows.Forms.SplashScreen)().Any()
-            Assert.True(Now < Until, "no splash form")
+        Dim Splash As Form = Nothing
+        ' Drawn: the screen where the splash lies is no longer all one colour.
+        While Splash Is Nothing OrElse ScreenColours(Splash.Bounds) < 2
+            Assert.True(Now < Until, "no splash drawn")
             Thread.Sleep(50)
+            Splash = Application.OpenForms.OfType(Of RenleTro.Windows.Forms.SplashScreen)().FirstOrDefault()
         End While
-        System.Windows.Forms.Application.OpenForms.OfType(Of RenleTro.Windows.Forms.SplashScreen)().First().Close()
+        Splash.Close()
     End Sub
+
+    Private Shared Function ScreenColours(ByVal Area As Drawing.Rectangle) As Integer
+        Using Shot As New Drawing.Bitmap(Area.Width, Area.Height)
+            Using G As Drawing.Graphics = Drawing.Graphics.FromImage(Shot)
+                G.CopyFromScreen(Area.Location, Drawing.Point.Empty, Area.Size)
+            End Using
+            Return (From X In Enumerable.Range(0, Area.Width \ 2) From Y In Enumerable.Range(0, Area.Height \ 2) Select Shot.GetPixel(2 * X, 2 * Y)).Distinct().Count()
+        End Using
+    End Function
 
 End Class

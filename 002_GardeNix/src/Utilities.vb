@@ -201,7 +201,9 @@ Public Class Utilities
     End Sub
     Public Shared Sub bwSplashy_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwSplashy.DoWork
         Dim oSplash As New frmSplash
-        oSplash.Show()
+        ' The worker's thread has no message loop of its own: Run gives the splash one, so it is
+        ' painted, and returns when the splash is closed.
+        Application.Run(oSplash)
     End Sub
 
     ''' <summary>
