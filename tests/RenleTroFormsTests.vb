@@ -156,6 +156,8 @@ Public Class RenleTroFormsTests
             Dim log As New GUILogger(LogLevel.Configuration, list)
             log.LogMsg(LogLevel.Error, "disk {0}", "full")
             log.LogMsg(LogLevel.Warning, "slow")
+            ' Both rows fit, so neither is scrolled out of view.
+            Assert.Same(list.Items(0), list.TopItem)
             Assert.Equal("disk full", list.Items(0).SubItems(2).Text)
             Assert.Equal(Color.LightPink, list.Items(0).BackColor)
             Assert.Equal(Color.LightGoldenrodYellow, list.Items(1).BackColor)
@@ -164,6 +166,7 @@ Public Class RenleTroFormsTests
             Next
             Assert.Equal(200, list.Items.Count)
             Assert.Equal("row 250", list.Items(199).SubItems(2).Text)
+            Assert.InRange(list.Items(199).Bounds.Bottom, 0, list.ClientSize.Height)
         End Using
     End Sub
 

@@ -107,8 +107,8 @@ Public Class GUILogger
                 )
                 item.BackColor = BackColor
                 mLogListView.Items.Add(item)
-                ' Scrolls so the newest row is visible.
-                mLogListView.TopItem = item
+                ' Scrolls, only when it is not in view already, so the newest row is visible.
+                item.EnsureVisible()
             End If
         Catch ex As Exception
             '  Don't cause the calling code to bomb out, just because
