@@ -35,6 +35,11 @@ Public Class RenleTroFormsTests
             CType(FindDescendant(oskButton, "btnOnScreenKeyboard"), Button).PerformClick()
             Dim osk As Form = Application.OpenForms.OfType(Of OnScreenKeyboard)().Single()
             Dim kb As Keyboard = FindDescendant(osk, "Keyboard1")
+            ' Every key lies inside the keyboard, the keyboard inside the window, and Space is centred.
+            Dim keys As Rectangle = kb.Controls.Cast(Of Control)().Select(Function(c) c.Bounds).Aggregate(AddressOf Rectangle.Union)
+            Assert.True(kb.ClientRectangle.Contains(keys) AndAlso osk.ClientRectangle.Contains(kb.Bounds), keys.ToString())
+            Dim space As Control = FindDescendant(kb, "key_Space")
+            Assert.Equal(keys.Right - space.Right, space.Left - keys.Left)
             Dim pressed As New List(Of String)
             AddHandler kb.UserKeyPressed, Sub(s, e) pressed.Add(e.KeyboardKeyPressed)
             For Each key As String In {"q", "Caps", "w", "Back", "-"}
@@ -151,6 +156,8 @@ Public Class RenleTroFormsTests
             Dim log As New GUILogger(LogLevel.Configuration, list)
             log.LogMsg(LogLevel.Error, "disk {0}", "full")
             log.LogMsg(LogLevel.Warning, "slow")
+            ' Both rows fit, so neither is scrolled out of view.
+            Assert.Same(list.Items(0), list.TopItem)
             Assert.Equal("disk full", list.Items(0).SubItems(2).Text)
             Assert.Equal(Color.LightPink, list.Items(0).BackColor)
             Assert.Equal(Color.LightGoldenrodYellow, list.Items(1).BackColor)
@@ -159,6 +166,7 @@ Public Class RenleTroFormsTests
             Next
             Assert.Equal(200, list.Items.Count)
             Assert.Equal("row 250", list.Items(199).SubItems(2).Text)
+            Assert.InRange(list.Items(199).Bounds.Bottom, 0, list.ClientSize.Height)
         End Using
     End Sub
 
