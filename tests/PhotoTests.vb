@@ -52,6 +52,14 @@ Public Class PhotoTests
         Return Box.Image
     End Function
 
+    ''' <summary>How many colours the control shows on the screen.</summary>
+    Private Shared Function ScreenColours(ByVal Box As Control) As Integer
+        Using Shot As New Bitmap(Box.Width, Box.Height), G As Graphics = Graphics.FromImage(Shot)
+            G.CopyFromScreen(Box.PointToScreen(Point.Empty), Point.Empty, Box.Size)
+            Return Enumerable.Range(0, Box.Width * Box.Height).Select(Function(i) Shot.GetPixel(i Mod Box.Width, i \ Box.Width)).Distinct().Count()
+        End Using
+    End Function
+
     Private Shared Sub ClickLink(ByVal Link As LinkLabel)
         Raise(Link, "LinkClicked", New LinkLabelLinkClickedEventArgs(Link.Links(0)))
     End Sub
@@ -77,6 +85,17 @@ Public Class PhotoTests
             Assert.False(Moving(Main))
             ClickLink(Main.llStartVideo)
             Assert.True(Moving(Main))
+            ' Selected again, the row shows the photo taken in the box on the screen, not one colour
+            ' (once the start-up splash, which fades on its own, is gone from above it).
+            Dim Until As Date = Now.AddSeconds(10)
+            Do While Main.bwSplashy.IsBusy AndAlso Now < Until
+                ProgramDriver.Pump(100)
+            Loop
+            Main.lvCheckInOut.Items(0).Selected = False
+            Main.lvCheckInOut.Items(0).Selected = True
+            Loaded(Main.picTool)
+            ProgramDriver.Pump()
+            Assert.InRange(ScreenColours(Main.picTool), 2, Integer.MaxValue)
             Assert.Equal({"Read Badge", "Read Badge", "Read Tool"}, Driver.Dialogs)
         End Using
     End Sub
@@ -153,9 +172,11 @@ Public Class CameraAndNameServiceTests
         End Using
     End Sub
 
+    ''' <summary>A plain caller: the proxy is its first act, before anything reads the settings.</summary>
     Private Shared Sub GetName()
-        ProgramDriver.Settings("QualaTro_WebM_NIMS_RFID_services_pubService") = AppDomain.CurrentDomain.GetData("Url")
-        Dim Person As WebM.__PersonInfo = New WebM.NIMS_RFID_services_pubService().GetName("987654321")
+        Dim Service As New WebM.NIMS_RFID_services_pubService()
+        Service.Url = AppDomain.CurrentDomain.GetData("Url")
+        Dim Person As WebM.__PersonInfo = Service.GetName("987654321")
         AppDomain.CurrentDomain.SetData("Person", {Person.FirstName, Person.LastName})
     End Sub
 

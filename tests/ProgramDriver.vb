@@ -29,7 +29,7 @@ Friend Class ProgramDriver
 
     ''' <summary>The program's own (app.config), unless TOOLSAVER_CONNECTION names another database.</summary>
     Public Shared ReadOnly ConnectionString As String = If(Environment.GetEnvironmentVariable("TOOLSAVER_CONNECTION"),
-        CType(Configuration.ConfigurationManager.GetSection("userSettings/R1732___QualaTro.My.MySettings"), Configuration.ClientSettingsSection).Settings.Get("SQLConnectionString").Value.ValueXml.InnerText)
+        Configuration.ConfigurationManager.AppSettings("SQLConnectionString"))
 
     Public Sub Answer(ParamArray Answers() As Action(Of Form))
         For Each A As Action(Of Form) In Answers

@@ -41,14 +41,17 @@ Public Class ProgramMenuTests
     Public Sub SignInAndSignOutRecordTheUserAndKeepTheListOfCurrentUsers()
         Dim Other As String = "F" & Id
         ProgramDriver.Exec("Insert Into Employees (EmployeeId, LastName, FirstName) Values (@p0, 'Jones', 'Bob')", Other)
-        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), ProgramDriver.Badge(Other), ProgramDriver.Badge(Other))
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge), ProgramDriver.Badge(Other), ProgramDriver.Badge(Other), ProgramDriver.Badge(""))
             Dim Main As frmMain = Driver.Start()
             Click(Main.SignInToolStripMenuItem1)
             Assert.Equal({Badge, Other}, CurrentUsers.Select(Function(u) u.EmployeeId))
             Click(Main.SignOutToolStripMenuItem1)
             Assert.Equal({Badge}, CurrentUsers.Select(Function(u) u.EmployeeId))
+            ' An empty badge signs no one in (not the last badge read again).
+            Click(Main.SignInToolStripMenuItem1)
+            Assert.Equal({Badge}, CurrentUsers.Select(Function(u) u.EmployeeId))
             Main.Close()
-            Assert.Equal({"Read Badge", "Read Badge", "Read Badge"}, Driver.Dialogs)
+            Assert.Equal({"Read Badge", "Read Badge", "Read Badge", "Read Badge"}, Driver.Dialogs)
             For Each User As String In {Badge, Other}
                 Assert.Equal({"I", "O"}, ProgramDriver.Rows("Select ActionCode From UserActivity Where UserID = @p0 Order By ActionCode", User).Rows.Cast(Of Data.DataRow)().Select(Function(r) r(0)))
             Next
@@ -180,6 +183,10 @@ Public Class ProgramMenuTests
             ProgramDriver.Pump(1000)
             Dim Shown As frmSplashTrans = Application.OpenForms.OfType(Of frmSplashTrans)().Single()
             Assert.Equal("R1732QualaTro", Shown.Invoke(Function() Shown.lblname.Text))
+            ' On the screen (mapped), not only open, while it fades.
+            Using Xdo As Process = Process.Start(New ProcessStartInfo("xdotool", "search --onlyvisible --name frmSplashTrans") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                Assert.NotEqual("", Xdo.StandardOutput.ReadToEnd().Trim())
+            End Using
         End Using
     End Sub
 

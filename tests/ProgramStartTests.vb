@@ -54,20 +54,25 @@ Public Class ProgramStartTests
         End Using
     End Sub
 
+    ''' <summary>The corrected connection (spelt otherwise than app.config's) and reader address are
+    ''' also the ones that the next start reads (Reload: the settings read again from their files).</summary>
     <Fact>
     Public Sub UnreachableDatabaseOffersSetupWhereACorrectedConnectionLetsTheLoginGoOn()
+        Dim Corrected As String = ProgramDriver.ConnectionString & ";Application Name=" & Zone
         Dim SetUp As Action(Of Form) = Sub(f)
                                            Dim Editor As frmSetup = f
-                                           Editor.txtSQLConnectionString.Text = ProgramDriver.ConnectionString
+                                           Editor.txtSQLConnectionString.Text = Corrected
+                                           Editor.txtL400IPAddress.Text = "127.4.0.254"
                                            Editor.btnSave.PerformClick()
                                        End Sub
         Using Driver As New ProgramDriver(ProgramDriver.Click("Yes"), SetUp, ProgramDriver.Badge(Zone))
             ProgramDriver.Settings.SQLConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=ToolSaver;User ID=RFID_SVC;Password=x;Connect Timeout=2"
             Dim Main As frmMain = Driver.Start()
             Assert.Equal({"Database Error", "Setup", "Read Badge"}, Driver.Dialogs)
-            Assert.Equal(ProgramDriver.ConnectionString, ProgramDriver.Settings.SQLConnectionString)
             Assert.Equal("Connected", Main.tsslDBStatus.Text)
             Assert.Equal(1, Logins("I"))
+            ProgramDriver.Settings.Reload()
+            Assert.Equal({Corrected, "127.4.0.254"}, {ProgramDriver.Settings.SQLConnectionString, ProgramDriver.Settings.L400IPAddress})
         End Using
     End Sub
 

@@ -11,8 +11,7 @@ Public Class ToolSaverTests
     Private ReadOnly Tag As String = Guid.NewGuid().ToString("N").Substring(0, 8)
 
     Private Shared Function ConnectionString() As String
-        Dim settings = CType(ConfigurationManager.GetSection("userSettings/R1732___QualaTro.My.MySettings"), ClientSettingsSection)
-        Return settings.Settings.Get("SQLConnectionString").Value.ValueXml.InnerText
+        Return ConfigurationManager.AppSettings("SQLConnectionString")
     End Function
 
     Private Shared Function Db() As DataAccess

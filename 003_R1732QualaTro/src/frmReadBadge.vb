@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Badge entry dialog. After it closes, EmpRec holds the employee found, or Nothing after Cancel or
-''' a failed lookup.
+''' Badge entry dialog. After it closes, EmpRec holds the employee found, or Nothing after Cancel, an
+''' empty badge or a failed lookup.
 ''' </summary>
 Public Class frmReadBadge
 
@@ -99,6 +99,7 @@ Public Class frmReadBadge
             ' read-only before closing.
             If txtBadgeNumber.Text = "" Then
                 If AppLogIn Then IsReadOnly = True
+                EmpRec = Nothing
                 Me.Close()
                 Exit Sub
             End If

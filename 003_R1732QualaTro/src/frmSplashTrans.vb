@@ -22,16 +22,22 @@ Public Class frmSplashTrans
             'Format the version information using the text set into the lblVersion control at design time as the
             '	 formatting string.  This allows for effective localization if desired.
             lblVersion.Text = System.String.Format(lblVersion.Text, My.Application.Info.Version.ToString)
-
-            ' Load only returns once Done is set. DoEvents keeps messages flowing so the form
-            ' paints, Tick fires and Click can set Done.
-            Do
-                Application.DoEvents()
-            Loop Until Done
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' The fade runs once the window is shown (Mono maps a form only after Load returns): Show
+    ''' only returns once Done is set and the form is closed. DoEvents keeps messages flowing so
+    ''' the form paints, Tick fires and Click can set Done.
+    ''' </summary>
+    Private Sub frmSplashTrans_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+        Do
+            Application.DoEvents()
+        Loop Until Done
+        Me.Close()
     End Sub
 
     ''' <summary>

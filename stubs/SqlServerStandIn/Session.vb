@@ -1,5 +1,6 @@
 ' One client connection of the SQL Server stand-in: PRELOGIN (no encryption), LOGIN7 (the user,
-' password and database open a PostgreSQL connection; a refused one fails the login with SQL
+' password and database open a PostgreSQL connection of its own, unpooled, so that none that
+' PostgreSQL ended (a database dropped and made again) is handed on; a refused one fails the login with SQL
 ' Server's error 18456 or 4060), SQL batches, and RPC requests: sp_executesql with parameters, or
 ' a stored procedure by name, which runs the PostgreSQL function of that name with the parameters
 ' passed by name. Rows, row counts and errors come back as TDS tokens.
@@ -108,7 +109,7 @@ Friend Class Session
         Dim password = Text.Encoding.Unicode.GetString(field(2).Select(Function(x) CByte((((x Xor &HA5) << 4) And &HF0) Or ((x Xor &HA5) >> 4))).ToArray())
         Dim database = Text.Encoding.Unicode.GetString(field(8))
         Dim cs As New NpgsqlConnectionStringBuilder(mServer.ConnectionString) With {
-            .Username = user, .Password = password, .Database = If(database = "", user, database), .Options = "-c DateStyle=ISO,MDY"}
+            .Username = user, .Password = password, .Database = If(database = "", user, database), .Options = "-c DateStyle=ISO,MDY", .Pooling = False}
         Try
             mDb = New Backend(New NpgsqlConnection(cs.ConnectionString))
         Catch ex As PostgresException When ex.SqlState = "3D000"

@@ -23,7 +23,8 @@ Public Class WebCam
 
     Private Sub mTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mTimer.Tick
         If mPicture Is Nothing Then Return
-        Dim Size As Size = If(mPicture.ClientSize.IsEmpty, New Size(320, 240), mPicture.ClientSize)
+        ' Frames of the camera's own size, which the picture box scales, as a real camera's are.
+        Dim Size As New Size(320, 240)
         Dim Frame As New Bitmap(Size.Width, Size.Height)
         mFrame += 1
         Using G As Graphics = Graphics.FromImage(Frame)

@@ -9,17 +9,17 @@ Namespace My
     Partial Friend NotInheritable Class MySettings
 
         ''' <summary>
-        ''' Mono reads app.config's userSettings, then lets the user files' level put each built-in
-        ''' default back over them: the app.config value is taken again wherever a setting came out
-        ''' as its built-in default.
+        ''' app.config's appSettings give the settings that point at this machine: each is taken
+        ''' wherever a setting came out as its built-in default, that is where no saved value stands
+        ''' (PropertyValue, not SerializedValue, which Mono gives as empty for a value no file held).
+        ''' The file is opened as it is, not through ConfigurationManager.GetSection, which throws
+        ''' under Mono once its web service client has put System.Web's configuration in place.
         ''' </summary>
         Private Sub MySettings_SettingsLoaded(ByVal sender As Object, ByVal e As SettingsLoadedEventArgs) Handles Me.SettingsLoaded
-            Dim Section As ClientSettingsSection = TryCast(ConfigurationManager.GetSection("userSettings/" & GetType(MySettings).FullName), ClientSettingsSection)
-            If Section Is Nothing Then Return
-            For Each Element As SettingElement In Section.Settings
-                Dim Value As SettingsPropertyValue = Me.PropertyValues(Element.Name)
-                If Value IsNot Nothing AndAlso Equals(Value.SerializedValue, Value.Property.DefaultValue) Then
-                    Value.SerializedValue = Element.Value.ValueXml.InnerText
+            For Each Element As KeyValueConfigurationElement In ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None).AppSettings.Settings
+                Dim Value As SettingsPropertyValue = Me.PropertyValues(Element.Key)
+                If Value IsNot Nothing AndAlso Equals(CStr(Value.PropertyValue), Value.Property.DefaultValue) Then
+                    Value.SerializedValue = Element.Value
                 End If
             Next
         End Sub
