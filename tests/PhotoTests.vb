@@ -86,11 +86,8 @@ Public Class PhotoTests
             ClickLink(Main.llStartVideo)
             Assert.True(Moving(Main))
             ' Selected again, the row shows the photo taken in the box on the screen, not one colour
-            ' (once the start-up splash, which fades on its own, is gone from above it).
-            Dim Until As Date = Now.AddSeconds(10)
-            Do While Main.bwSplashy.IsBusy AndAlso Now < Until
-                ProgramDriver.Pump(100)
-            Loop
+            ' (with the start-up splash gone from above it).
+            ProgramDriver.ClickSplashAway(Main)
             Main.lvCheckInOut.Items(0).Selected = False
             Main.lvCheckInOut.Items(0).Selected = True
             Loaded(Main.picTool)

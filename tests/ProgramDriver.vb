@@ -15,11 +15,18 @@ Friend Class ProgramDriver
     Private ReadOnly mAnswers As New Queue(Of Action(Of Form))
     Private ReadOnly mOpen As New List(Of Form)
     Private mMain As frmMain
+    Private ReadOnly mTestContext As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
     ''' <summary>The title of each dialog the program opened, in order.</summary>
     Public ReadOnly Dialogs As New List(Of String)
 
     Public Sub New(ParamArray Answers() As Action(Of Form))
         DBMgr = Nothing : ReadBadge = Nothing : ReadTools = Nothing : CurrentUsers = Nothing : IsReadOnly = False
+        ' What the program hands back to its UI thread (a background worker's end, a picture box's
+        ' loaded image) comes back through this thread's message loop, as in the program's own run.
+        ' Mono's own context would hand it to the thread that first made one, and its forms put
+        ' that context in place of any other unless AutoInstall is off.
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(New ThisThreadContext())
         ProgramDriver.Settings.SQLConnectionString = ConnectionString
         Answer(Answers)
         mTimer.Start()
@@ -42,6 +49,8 @@ Friend Class ProgramDriver
         mMain = R1732___QualaTro.My.MyProject.Forms.frmMain
         mMain.Show()
         Pump()
+        ' The start-up splash is clicked away, as a user may: its own thread draws beside this one.
+        ClickSplashAway(mMain)
         Return mMain
     End Function
 
@@ -53,17 +62,27 @@ Friend Class ProgramDriver
         Loop While Now < Until
     End Sub
 
+    ''' <summary>The open forms, copied again when the splash's thread opens or closes one meanwhile.</summary>
+    Public Shared Function OpenForms() As List(Of Form)
+        Do
+            Try
+                Return Application.OpenForms.Cast(Of Form)().ToList()
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
+    End Function
+
     Private Sub mTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mTimer.Tick
         mOpen.RemoveAll(Function(o) o.IsDisposed OrElse Not o.Visible)
         ' A dialog of another thread (the start-up splash runs on its own) is not the user's
         ' to answer here: it is recorded and closed.
-        For Each Other As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.InvokeRequired AndAlso o.Modal AndAlso Not mOpen.Contains(o)).ToList()
+        For Each Other As Form In OpenForms().Where(Function(o) o.InvokeRequired AndAlso o.Modal AndAlso Not mOpen.Contains(o)).ToList()
             mOpen.Add(Other)
             Dialogs.Add("other thread: " & String.Join(" ", Descendants(Other).Select(Function(c) c.Text)))
             Other.BeginInvoke(New MethodInvoker(AddressOf Other.Close))
         Next
         ' Only the dialog on top is answered: the one beneath waits until it is on top again.
-        Dim F As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(o) Not o.InvokeRequired AndAlso o.Modal AndAlso o.Visible)
+        Dim F As Form = OpenForms().LastOrDefault(Function(o) Not o.InvokeRequired AndAlso o.Modal AndAlso o.Visible)
         If F Is Nothing OrElse mOpen.Contains(F) Then Return
         mOpen.Add(F)
         Dialogs.Add(F.Text)
@@ -129,24 +148,47 @@ Friend Class ProgramDriver
         Rows(Sql, Values)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' The start-up splash runs on a worker thread of frmMain's; it is clicked away, as a user
-        ' may, and ends before the forms go.
-        For Each Splash As Form In Application.OpenForms.OfType(Of frmSplashTrans)().ToList()
-            Splash.BeginInvoke(New MethodInvoker(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Splash, {EventArgs.Empty})))
-        Next
+    ''' <summary>
+    ''' The splash (start-up or About) runs on a worker thread of frmMain's: it is clicked away, as a
+    ''' user may, until that worker ends (at most 10 s, so that no test waits for good).
+    ''' </summary>
+    Public Shared Sub ClickSplashAway(ByVal Main As frmMain)
         Dim Until As Date = Now.AddSeconds(10)
-        Do While mMain IsNot Nothing AndAlso mMain.bwSplashy.IsBusy AndAlso Now < Until
+        Do While Main IsNot Nothing AndAlso Main.bwSplashy.IsBusy AndAlso Now < Until
+            For Each Splash As Form In OpenForms().OfType(Of frmSplashTrans)().Where(Function(f) f.IsHandleCreated).ToList()
+                Splash.BeginInvoke(New MethodInvoker(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Splash, {EventArgs.Empty})))
+            Next
             Pump(50)
         Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' The splash ends before the forms go.
+        ClickSplashAway(mMain)
         mTimer.Stop()
         If VideoCam IsNot Nothing Then VideoCam.Stop()
-        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
+        For Each F As Form In OpenForms()
             If Not F.InvokeRequired Then F.Dispose()
         Next
         ' The next test starts from new default forms, as a new start of the program would.
         R1732___QualaTro.My.MyProject.Forms.frmMain = Nothing
         R1732___QualaTro.My.MyProject.Forms.frmReadBadge = Nothing
         Pump(100)
+        Threading.SynchronizationContext.SetSynchronizationContext(mTestContext)
+        WindowsFormsSynchronizationContext.AutoInstall = True
     End Sub
+
+    ''' <summary>Posts to the message loop of the thread that made it.</summary>
+    Private Class ThisThreadContext
+        Inherits Threading.SynchronizationContext
+        Private ReadOnly mControl As New Control()
+
+        Public Sub New()
+            mControl.CreateControl()
+        End Sub
+
+        Public Overrides Sub Post(ByVal d As Threading.SendOrPostCallback, ByVal state As Object)
+            mControl.BeginInvoke(d, state)
+        End Sub
+    End Class
 End Class

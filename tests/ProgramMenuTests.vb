@@ -171,17 +171,11 @@ Public Class ProgramMenuTests
     Public Sub AboutShowsTheSplashAgain()
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
             Dim Main As frmMain = Driver.Start()
-            ' The start-up splash stays until it is clicked away under Mono; About needs its worker.
-            For Each Splash As frmSplashTrans In Application.OpenForms.OfType(Of frmSplashTrans)().ToList()
-                Splash.BeginInvoke(New MethodInvoker(Sub() Splash.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Splash, {EventArgs.Empty})))
-            Next
-            Dim Until As Date = Now.AddSeconds(10)
-            Do While Main.bwSplashy.IsBusy AndAlso Now < Until
-                ProgramDriver.Pump(50)
-            Loop
+            ' About needs the worker that the start-up splash still holds.
+            ProgramDriver.ClickSplashAway(Main)
             Click(Main.AboutToolStripMenuItem)
             ProgramDriver.Pump(1000)
-            Dim Shown As frmSplashTrans = Application.OpenForms.OfType(Of frmSplashTrans)().Single()
+            Dim Shown As frmSplashTrans = ProgramDriver.OpenForms().OfType(Of frmSplashTrans)().Single()
             Assert.Equal("R1732QualaTro", Shown.Invoke(Function() Shown.lblname.Text))
             ' On the screen (mapped), not only open, while it fades.
             Using Xdo As Process = Process.Start(New ProcessStartInfo("xdotool", "search --onlyvisible --name frmSplashTrans") With {.UseShellExecute = False, .RedirectStandardOutput = True})

@@ -88,11 +88,12 @@ Public Class ProgramExitTests
         Return Process.Start(Start)
     End Function
 
+    ''' <summary>xdotool's output; a search that finds nothing in 60 s is ended with none.</summary>
     Private Shared Function Xdo(ByVal Display As String, ByVal Arguments As String) As String
         Using Tool As Process = Run("xdotool", Arguments, Display)
-            Dim Output As String = Tool.StandardOutput.ReadToEnd()
-            Tool.WaitForExit()
-            Return Output.Trim()
+            Dim Output As Threading.Tasks.Task(Of String) = Tool.StandardOutput.ReadToEndAsync()
+            If Not Tool.WaitForExit(60000) Then Tool.Kill()
+            Return Output.Result.Trim()
         End Using
     End Function
 
@@ -110,30 +111,33 @@ Public Class ProgramExitTests
                 Threading.Thread.Sleep(1000)
                 Dim Exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "003_R1732QualaTro", "src", "bin", "Debug", "net48", "R1732QualaTro.exe")
                 Using Program As Process = Run("mono", """" & Exe & """", Display)
-                    ' --onlyvisible: a window is found once it is mapped and can take the focus.
-                    Dim Prompt As String = Xdo(Display, "search --onlyvisible --sync --name ""Read Badge""").Split(CChar(vbLf))(0)
-                    Xdo(Display, "windowfocus --sync " & Prompt & " key Return")
-                    Dim Main As String = Xdo(Display, "search --onlyvisible --sync --name ""FENROZA Zone Monitor""").Split(CChar(vbLf))(0)
-                    Threading.Thread.Sleep(3000)
-                    Dim Size() As Integer = Geometry(Display, Main)
-                    ' The Menu button at the status strip's right end opens a window of its own; Exit is
-                    ' the last of its items (again if a busy machine let the click land too early).
-                    Dim Ended As Boolean = False
-                    For Attempt As Integer = 1 To 3
-                        Dim Before() As String = Xdo(Display, "search --onlyvisible --name """"").Split(CChar(vbLf))
-                        Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1 sleep 2", Main, Size(0) - 45, Size(1) - 25))
-                        Dim Opened As String = Xdo(Display, "search --onlyvisible --name """"").Split(CChar(vbLf)).Except(Before).FirstOrDefault()
-                        If Opened IsNot Nothing Then
-                            Dim MenuSize() As Integer = Geometry(Display, Opened)
-                            Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1", Opened, MenuSize(0) \ 2, MenuSize(1) - 12))
-                        End If
-                        Ended = Program.WaitForExit(5000)
-                        If Ended Then Exit For
-                        Xdo(Display, "key Escape")
-                    Next
-                    If Not Ended Then Program.Kill()
-                    Assert.True(Ended)
-                    Assert.Equal(0, Program.ExitCode)
+                    Try
+                        ' --onlyvisible: a window is found once it is mapped and can take the focus.
+                        Dim Prompt As String = Xdo(Display, "search --onlyvisible --sync --name ""Read Badge""").Split(CChar(vbLf))(0)
+                        Xdo(Display, "windowfocus --sync " & Prompt & " key Return")
+                        Dim Main As String = Xdo(Display, "search --onlyvisible --sync --name ""FENROZA Zone Monitor""").Split(CChar(vbLf))(0)
+                        Threading.Thread.Sleep(3000)
+                        Dim Size() As Integer = Geometry(Display, Main)
+                        ' The Menu button at the status strip's right end opens a window of its own; Exit is
+                        ' the last of its items (again if a busy machine let the click land too early).
+                        Dim Ended As Boolean = False
+                        For Attempt As Integer = 1 To 3
+                            Dim Before() As String = Xdo(Display, "search --onlyvisible --name """"").Split(CChar(vbLf))
+                            Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1 sleep 2", Main, Size(0) - 45, Size(1) - 25))
+                            Dim Opened As String = Xdo(Display, "search --onlyvisible --name """"").Split(CChar(vbLf)).Except(Before).FirstOrDefault()
+                            If Opened IsNot Nothing Then
+                                Dim MenuSize() As Integer = Geometry(Display, Opened)
+                                Xdo(Display, String.Format("mousemove --window {0} {1} {2} sleep 1 click 1", Opened, MenuSize(0) \ 2, MenuSize(1) - 12))
+                            End If
+                            Ended = Program.WaitForExit(5000)
+                            If Ended Then Exit For
+                            Xdo(Display, "key Escape")
+                        Next
+                        Assert.True(Ended)
+                        Assert.Equal(0, Program.ExitCode)
+                    Finally
+                        If Not Program.HasExited Then Program.Kill()
+                    End Try
                 End Using
             Finally
                 Screen.Kill()

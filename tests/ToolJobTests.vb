@@ -23,12 +23,7 @@ Public Class ToolJobTests
         Dim Main As frmMain = Driver.Start()
         ' The splash reads the display's events on its own thread, and a list box that scrolls
         ' under Mono waits for one of them: it would wait for good.
-        Do While Main.bwSplashy.IsBusy
-            For Each Splash As Form In Application.OpenForms.OfType(Of frmSplashTrans)().Where(Function(f) f.IsHandleCreated).ToList()
-                Splash.BeginInvoke(New MethodInvoker(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Splash, {EventArgs.Empty})))
-            Next
-            ProgramDriver.Pump(50)
-        Loop
+        ProgramDriver.ClickSplashAway(Main)
         Main.tcMain.SelectedIndex = 0
         ProgramDriver.Pump()
         Return Main
