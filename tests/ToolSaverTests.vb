@@ -2,6 +2,7 @@ Imports System.Configuration
 Imports System.Data
 Imports System.Data.SqlClient
 Imports GardeNix
+Imports Mono.Data.Sqlite
 Imports RenleTro.Data
 
 ''' <summary>The ToolSaver database through the SQL Server stand-in that .ci/run starts, reached with
@@ -102,6 +103,25 @@ Public Class ToolSaverTests
         Assert.Equal(1, db.ExecuteCountQuery("SELECT COUNT(*) FROM Remarks WHERE RemarkText = " & remark))
         db.CloseDatabase()
         Assert.False(db.IsOpen)
+    End Sub
+
+    ''' <summary>From a SQLite file into the database in one SqlClient transaction, replacing what the
+    ''' table held; a copy that fails after the DELETE rolls back and leaves those rows.</summary>
+    <Fact>
+    Public Sub CopyTableCopiesRowsIntoTheDatabase()
+        Dim table = "CopyTools" & Tag
+        Db().ExecuteNonQuery("CREATE TABLE " & table & " (ToolID int, ToolName varchar(20)); INSERT INTO " & table & " VALUES (9, 'old')")
+        Dim src As New SqliteConnection("Data Source=" & IO.Path.GetTempFileName())
+        src.Open()
+        Using cmd As New SqliteCommand("CREATE TABLE " & table & " (ToolID int, ToolName varchar(20)); INSERT INTO " & table & " VALUES (1, 'drill'), (2, 'saw')", src)
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.True(RenleTro.Data.Misc.CopyTable(src, New SqlConnection(ConnectionString()), table))
+        Dim names = Function() Db().ExecuteQuery("SELECT ToolName FROM " & table & " ORDER BY ToolID").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ToolName"))).ToArray()
+        Assert.Equal({"drill", "saw"}, names())
+        Assert.False(RenleTro.Data.Misc.CopyTable(src, "SELECT ToolID, ToolName AS Nowhere FROM " & table, New SqlConnection(ConnectionString()), table))
+        Assert.Equal({"drill", "saw"}, names())
+        Db().ExecuteNonQuery("DROP TABLE " & table)
     End Sub
 
 End Class

@@ -1,6 +1,6 @@
 ' SqlServerStandIn: stands in for the SQL Server that holds the ToolSaver database. It listens on
-' 127.0.0.1 for TDS (SqlClient) connections and hands every login, batch and RPC to PostgreSQL
-' (see Session.vb, and Dialect.vb for what of SQL Server's dialect it translates).
+' 127.0.0.1 for TDS (SqlClient) connections and hands every login, batch, RPC and transaction to
+' PostgreSQL (see Session.vb, and Dialect.vb for what of SQL Server's dialect it translates).
 '   SqlServerStandIn --port 51433 --postgres "Host=127.0.0.1;Port=5432"
 '       serves until stopped; each login's user, password and database open the PostgreSQL
 '       connection, so they must exist there.

@@ -1,9 +1,11 @@
 ' One client connection of the SQL Server stand-in: PRELOGIN (no encryption), LOGIN7 (the user,
 ' password and database open a PostgreSQL connection of its own, unpooled, so that none that
 ' PostgreSQL ended (a database dropped and made again) is handed on; a refused one fails the login with SQL
-' Server's error 18456 or 4060), SQL batches, and RPC requests: sp_executesql with parameters, or
+' Server's error 18456 or 4060), SQL batches, RPC requests (sp_executesql with parameters, or
 ' a stored procedure by name, which runs the PostgreSQL function of that name with the parameters
-' passed by name. Rows, row counts and errors come back as TDS tokens.
+' passed by name) and transaction manager requests that begin, commit or roll back a transaction
+' on the PostgreSQL connection, in which the batches and RPCs between them run. Rows, row counts
+' and errors come back as TDS tokens.
 Imports System.IO
 Imports System.Net.Sockets
 Imports Npgsql
@@ -14,6 +16,8 @@ Friend Class Session
     Private ReadOnly mServer As NpgsqlConnectionStringBuilder
     Private mPacketSize As Integer = 4096
     Private mDb As Backend
+    ''' <summary>The last transaction descriptor handed out.</summary>
+    Private mTransaction As Long
 
     Public Sub New(ByVal client As TcpClient, ByVal server As NpgsqlConnectionStringBuilder)
         mStream = client.GetStream()
@@ -39,6 +43,7 @@ Friend Class Session
                         r.SkipAllHeaders()
                         mDb.Run(w, r.Ucs2((message.Length - r.Pos) \ 2), New List(Of (String, Object)), False)
                     Case &H3 : Rpc(New TdsReader(message), w)
+                    Case &HE : TransMgr(New TdsReader(message), w)
                     Case &H6 : w.Done(TdsWriter.TOKEN_DONE, TdsWriter.DONE_ATTN, 0, 0)
                     Case Else
                         w.Error(40000, 16, "The stand-in does not take TDS message type " & type & ".")
@@ -164,6 +169,31 @@ Friend Class Session
             w.Done(TdsWriter.TOKEN_DONEPROC, If(ok, 0, TdsWriter.DONE_ERROR) Or If(r.AtEnd, 0, TdsWriter.DONE_MORE), 0, 0)
         End While
     End Sub
+
+    ''' <summary>TM_BEGIN_XACT (5, with the isolation level) answered with a new transaction
+    ''' descriptor, TM_COMMIT_XACT (7) and TM_ROLLBACK_XACT (8) with the one that ended.</summary>
+    Private Sub TransMgr(ByVal r As TdsReader, ByVal w As TdsWriter)
+        r.SkipAllHeaders()
+        Dim request = r.U16()
+        Try
+            Select Case request
+                Case 5
+                    mDb.Begin({Data.IsolationLevel.Unspecified, Data.IsolationLevel.ReadUncommitted, Data.IsolationLevel.ReadCommitted,
+                               Data.IsolationLevel.RepeatableRead, Data.IsolationLevel.Serializable, Data.IsolationLevel.Snapshot}(r.B()))
+                    mTransaction += 1
+                    w.TransactionChange(8, mTransaction)
+                Case 7, 8
+                    mDb.End(request = 7)
+                    w.TransactionChange(If(request = 7, 9, 10), mTransaction)
+                Case Else
+                    Throw New NotSupportedException("The stand-in does not take transaction manager request " & request & ".")
+            End Select
+            w.Done(TdsWriter.TOKEN_DONE, 0, 0, 0)
+        Catch ex As Exception
+            w.Error(50000, 16, If(TryCast(ex, PostgresException)?.MessageText, ex.Message))
+            w.Done(TdsWriter.TOKEN_DONE, TdsWriter.DONE_ERROR, 0, 0)
+        End Try
+    End Sub
 End Class
 
 ''' <summary>A client's PostgreSQL connection, with the declared names and types of the columns
@@ -172,6 +202,8 @@ Friend Class Backend
     Implements IDisposable
 
     Private ReadOnly mConn As NpgsqlConnection
+    ''' <summary>The client's open transaction, or Nothing.</summary>
+    Private mTx As NpgsqlTransaction
     Private mDeclared As New Dictionary(Of (UInteger, Short), String())
     Private mDateTimeColumns As New HashSet(Of String)
     Private mByName As New Dictionary(Of String, String)
@@ -243,14 +275,28 @@ Friend Class Backend
         Return True
     End Function
 
+    ''' <summary>Begins the client's transaction, in which what the client sends runs until End.</summary>
+    Public Sub Begin(ByVal level As Data.IsolationLevel)
+        mTx = mConn.BeginTransaction(level)
+    End Sub
+
+    ''' <summary>Commits or rolls back the client's transaction.</summary>
+    Public Sub [End](ByVal commit As Boolean)
+        Using tx = mTx
+            mTx = Nothing
+            If commit Then tx.Commit() Else tx.Rollback()
+        End Using
+    End Sub
+
     ''' <summary>Runs the function named like the procedure, arguments by name, in a transaction
-    ''' whose table statistics before and after give the rows it inserted, updated or deleted.</summary>
+    ''' (the client's, when one is open) whose table statistics before and after give the rows it
+    ''' inserted, updated or deleted.</summary>
     Public Function CallFunction(ByVal w As TdsWriter, ByVal name As String, ByVal params As List(Of (String, Object))) As Boolean
         Const Touched = "SELECT coalesce(sum(n_tup_ins + n_tup_upd + n_tup_del), 0)::bigint FROM pg_stat_xact_user_tables"
         Dim args = String.Join(", ", params.Select(Function(p) p.Item1 & " => @" & p.Item1))
         Dim mark = w.Length
         Try
-            Using tx = mConn.BeginTransaction()
+            Using tx = If(mTx Is Nothing, mConn.BeginTransaction(), Nothing)
                 Dim before = CLng(New NpgsqlCommand(Touched, mConn).ExecuteScalar())
                 Using cmd As New NpgsqlCommand("SELECT * FROM " & name & "(" & args & ")", mConn)
                     For Each p In params
@@ -267,7 +313,7 @@ Friend Class Backend
                     End Using
                 End Using
                 Dim after = CLng(New NpgsqlCommand(Touched, mConn).ExecuteScalar())
-                tx.Commit()
+                tx?.Commit()
                 If after > before Then w.Done(TdsWriter.TOKEN_DONEINPROC, TdsWriter.DONE_MORE Or TdsWriter.DONE_COUNT, &HC5, after - before)
             End Using
             Return True

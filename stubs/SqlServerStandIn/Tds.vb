@@ -82,6 +82,16 @@ Friend Class TdsWriter
                     End Sub)
     End Sub
 
+    ''' <summary>Begin (8), commit (9) or rollback (10) of a transaction: its 8-byte descriptor is
+    ''' the new value on begin, the old one on commit and rollback.</summary>
+    Public Sub TransactionChange(ByVal type As Integer, ByVal descriptor As Long)
+        Dim value = BitConverter.GetBytes(descriptor)
+        Sized(&HE3, Sub(w)
+                        w.B(type)
+                        If type = 8 Then w.B(8) : w.Bytes(value) : w.B(0) Else w.B(0) : w.B(8) : w.Bytes(value)
+                    End Sub)
+    End Sub
+
     Public Sub CollationChange()
         Sized(&HE3, Sub(w)
                         w.B(7)
