@@ -1,7 +1,7 @@
 ' One client connection of the SQL Server stand-in: PRELOGIN (no encryption), LOGIN7 (the user,
 ' password and database open a PostgreSQL connection of its own, unpooled, so that none that
-' PostgreSQL ended (a database dropped and made again) is handed on; a refused one fails the login with SQL
-' Server's error 18456 or 4060), SQL batches, RPC requests (sp_executesql with parameters, or
+' PostgreSQL ended (a database dropped and made again) is handed on; a refused one fails the
+' login with SQL Server's error 18456 or 4060), SQL batches, RPC requests (sp_executesql with parameters, or
 ' a stored procedure by name, which runs the PostgreSQL function of that name with the parameters
 ' passed by name) and transaction manager requests that begin, commit or roll back a transaction
 ' on the PostgreSQL connection, in which the batches and RPCs between them run. Rows, row counts
