@@ -63,22 +63,27 @@ Public Class L400Tests
         End Using
     End Sub
 
+    ''' <summary>Starts the control auto scanning, gives the reader the tag and returns the first tag id raised.</summary>
+    Private Function FirstTagRead(ByVal Control As L400Control, ByVal Reader As L400Device, ByVal Milliseconds As Integer) As String
+        Dim Got As String = Nothing, Done As New ManualResetEvent(False)
+        AddHandler Control.RFIDTagsRead, Sub(s, Tags)
+                                             If Tags.Count = 0 Then Return
+                                             Got = Tags(0).DecodeTagId()
+                                             Done.Set()
+                                         End Sub
+        Control.Start()
+        Control.AutoScanning = True
+        Reader.GiveTag(Id)
+        Assert.True(Done.WaitOne(Milliseconds))
+        Control.ShutdownWithWait(5000)
+        Return Got
+    End Function
+
     <Fact>
     Public Sub L400ControlAutoScanningRaisesTheTagsOfTheReaderAtItsAddress()
         Dim Address As String = "127.4." & New Random().Next(1, 255) & "." & New Random().Next(1, 255)
         Using Reader As New L400Device(Address, 4000)
-            Dim Control As New L400Control With {.IPAddress = Address}, Got As String = Nothing, Done As New ManualResetEvent(False)
-            AddHandler Control.RFIDTagsRead, Sub(s, Tags)
-                                                 If Tags.Count = 0 Then Return
-                                                 Got = Tags(0).DecodeTagId()
-                                                 Done.Set()
-                                             End Sub
-            Control.Start()
-            Control.AutoScanning = True
-            Reader.GiveTag(Id)
-            Assert.True(Done.WaitOne(10000))
-            Control.ShutdownWithWait(5000)
-            Assert.Equal(Id, Got)
+            Assert.Equal(Id, FirstTagRead(New L400Control With {.IPAddress = Address}, Reader, 10000))
         End Using
     End Sub
 
@@ -87,18 +92,7 @@ Public Class L400Tests
         ' Mono's SerialPort.GetPortNames lists /dev/ttyUSB* links; the second link, a line with no reader, is tried after the first.
         Dim N As Integer = New Random().Next(1000, 9000)
         Using Reader As New L400Device(), Found As New SocatPty("TCP:127.0.0.1:" & Reader.Port, "/dev/ttyUSB" & N), Later As New SocatPty(, "/dev/ttyUSB" & (N + 1))
-            Dim Control As New L400Control With {.UseUSB = True}, Got As String = Nothing, Done As New ManualResetEvent(False)
-            AddHandler Control.RFIDTagsRead, Sub(s, Tags)
-                                                 If Tags.Count = 0 Then Return
-                                                 Got = Tags(0).DecodeTagId()
-                                                 Done.Set()
-                                             End Sub
-            Control.Start()
-            Control.AutoScanning = True
-            Reader.GiveTag(Id)
-            Assert.True(Done.WaitOne(15000))
-            Control.ShutdownWithWait(5000)
-            Assert.Equal(Id, Got)
+            Assert.Equal(Id, FirstTagRead(New L400Control With {.UseUSB = True}, Reader, 15000))
         End Using
     End Sub
 
