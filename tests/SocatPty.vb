@@ -11,14 +11,6 @@ Public Class SocatPty
     Public ReadOnly PortName As String = Path.Combine(Path.GetTempPath(), "pty" & Guid.NewGuid().ToString("N").Substring(0, 8))
     Public ReadOnly Socat As Process
 
-    ''' <summary>
-    ''' Mono's WinForms opens the X display once, on first use, and that open fails now and then
-    ''' while a child process ends: it is opened before the first socat starts.
-    ''' </summary>
-    Shared Sub New()
-        Application.DoEvents()
-    End Sub
-
     Public Sub New(Optional ByVal Peer As String = "STDIO", Optional ByVal Link As String = Nothing)
         If Link IsNot Nothing Then PortName = Link
         Socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0} {1}", PortName, Peer)) With {
