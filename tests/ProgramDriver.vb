@@ -28,6 +28,9 @@ Friend Class ProgramDriver
         WindowsFormsSynchronizationContext.AutoInstall = False
         Threading.SynchronizationContext.SetSynchronizationContext(New ThisThreadContext())
         ProgramDriver.Settings.SQLConnectionString = ConnectionString
+        ' A user who started this version before: the first start's Upgrade would read the
+        ' settings again and drop those that the test set before Start.
+        ProgramDriver.Settings.SettingsUpgraded = True
         Answer(Answers)
         mTimer.Start()
     End Sub
