@@ -85,9 +85,7 @@ Public Class PhotoTests
             Assert.False(Moving(Main))
             ClickLink(Main.llStartVideo)
             Assert.True(Moving(Main))
-            ' Selected again, the row shows the photo taken in the box on the screen, not one colour
-            ' (with the start-up splash gone from above it).
-            ProgramDriver.ClickSplashAway(Main)
+            ' Selected again, the row shows the photo taken in the box on the screen, not one colour.
             Main.lvCheckInOut.Items(0).Selected = False
             Main.lvCheckInOut.Items(0).Selected = True
             Loaded(Main.picTool)

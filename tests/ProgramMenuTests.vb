@@ -171,8 +171,6 @@ Public Class ProgramMenuTests
     Public Sub AboutShowsTheSplashAgain()
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
             Dim Main As frmMain = Driver.Start()
-            ' About needs the worker that the start-up splash still holds.
-            ProgramDriver.ClickSplashAway(Main)
             Click(Main.AboutToolStripMenuItem)
             ProgramDriver.Pump(1000)
             Dim Shown As frmSplashTrans = ProgramDriver.OpenForms().OfType(Of frmSplashTrans)().Single()

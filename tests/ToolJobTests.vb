@@ -18,12 +18,11 @@ Public Class ToolJobTests
         ProgramDriver.Settings.LastZone = Zone
     End Sub
 
-    ''' <summary>Logs in, clicks the start-up splash away and opens the first tab.</summary>
+    ''' <summary>Logs in (the driver clicks the start-up splash away: it reads the display's events
+    ''' on its own thread, and a list box that scrolls under Mono would wait for good for one of
+    ''' them) and opens the first tab.</summary>
     Private Function Start(ByVal Driver As ProgramDriver) As frmMain
         Dim Main As frmMain = Driver.Start()
-        ' The splash reads the display's events on its own thread, and a list box that scrolls
-        ' under Mono waits for one of them: it would wait for good.
-        ProgramDriver.ClickSplashAway(Main)
         Main.tcMain.SelectedIndex = 0
         ProgramDriver.Pump()
         Return Main
