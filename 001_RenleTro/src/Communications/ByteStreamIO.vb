@@ -1,4 +1,5 @@
 Imports System.Text
+Imports RenleTro.Logger
 
 Namespace Communications
 
@@ -79,12 +80,17 @@ Public MustInherit Class ByteStreamIO
                     PartialLine = Lines(Lines.Length - 1)
                     Array.Resize(Lines, Lines.Length - 1)
                     For Each Line As String In Lines
-                        OnLineRx(Line)
+                        Try
+                            OnLineRx(Line)
+                        Catch lineEx As Exception
+                            AppLogger.LogMsg(LogLevel.Error, "Exception in ByteStreamIO LineRx handler: {0}", lineEx.Message)
+                        End Try
                     Next
                 End If
             End If
 
         Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.Error, "Exception in ByteStreamIO line processing: {0}", ex.Message)
         End Try
     End Sub
 End Class
