@@ -54,9 +54,10 @@ Public MustInherit Class ODBCConnectionManager
         Retry = False
         Try
           RetryCount += 1
-          Dim OdbcCmd As OdbcCommand = mOdbcConnection.CreateCommand()
-          OdbcCmd.CommandText = CmdText
-          Res = OdbcCmd.ExecuteNonQuery()
+          Using OdbcCmd As OdbcCommand = mOdbcConnection.CreateCommand()
+            OdbcCmd.CommandText = CmdText
+            Res = OdbcCmd.ExecuteNonQuery()
+          End Using
         Catch ex As OdbcException
           ' Native error 1205 is taken as the deadlock-victim case. Because RetryCount must be
           ' below 2, there are at most two attempts; a second failure is logged and -1 is
@@ -111,7 +112,7 @@ Public MustInherit Class ODBCConnectionManager
     Dim Res As Object = Nothing
     SyncLock mOdbcConnection
       Try
-        Dim CountCmd As OdbcCommand = mOdbcConnection.CreateCommand()
+        Using CountCmd As OdbcCommand = mOdbcConnection.CreateCommand()
         CountCmd.CommandText = CmdText
         ' Returns only the first column of the first row. The result is Nothing when there is no
         ' row and DBNull.Value when the value is NULL.
@@ -131,6 +132,7 @@ Public MustInherit Class ODBCConnectionManager
           ' The reader is closed on every path, so the connection can run its next command.
           Reader.Close()
         End Try
+        End Using
       Catch ex As Exception
         LogException(ex, CmdText)
       End Try
@@ -214,7 +216,7 @@ Public MustInherit Class ODBCConnectionManager
 
   Public Shared Function AsValueString(DateTimeVal As DateTime, Optional DateFmt As String = FULL_DATETIME_FORMAT) As String
     ' The formatted text is not escaped, so DateFmt must not produce a single quote.
-    Return "'" & DateTimeVal.ToString(DateFmt) & "'"
+    Return "'" & DateTimeVal.ToString(DateFmt, System.Globalization.CultureInfo.InvariantCulture) & "'"
   End Function
 
 
