@@ -1,4 +1,5 @@
 Imports System.Threading
+Imports System.Globalization
 Imports System.Data.Sql
 Imports System.Data.SqlTypes
 Imports System.Data.SqlServerCe
@@ -116,11 +117,12 @@ Namespace Data
                   TryAgain = False
 
                   ' Create a SQL Non-Query Command
-                  Dim SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
+                  Using SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
                   SqlCmd.CommandText = CmdText
 
                   ' Execute the command
                   retval = SqlCmd.ExecuteNonQuery()
+                  End Using
 
                Catch SqlEx As SqlCeException
                   ' Catch Deadlock Exceptions, Sleep briefly, and try again
@@ -202,7 +204,7 @@ Namespace Data
          Dim ReturnObj As Object = Nothing
          SyncLock mLockObject
             Try
-               Dim SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
+               Using SqlCmd As SqlCeCommand = mSqlConnection.CreateCommand
                SqlCmd.CommandText = CmdText
 
                Dim SqlReader As SqlCeDataReader = SqlCmd.ExecuteReader
@@ -223,6 +225,7 @@ Namespace Data
                   ' connection.
                   SqlReader.Close()
                End Try
+               End Using
 
             Catch ex As Exception
                ' Also catches a failing ExecuteReader, in which case no reader was created and the
@@ -387,7 +390,7 @@ Namespace Data
          ' Output is quoted, uses a 24-hour clock with milliseconds and a literal T separator, and
          ' writes no time zone or offset, so the value's Kind is lost. A custom DateFmt result is
          ' placed between the quotes without escaping.
-         Return "'" & DateTimeVal.ToString(DateFmt) & "'"
+         Return "'" & DateTimeVal.ToString(DateFmt, CultureInfo.InvariantCulture) & "'"
       End Function
 
       ''' <summary>
