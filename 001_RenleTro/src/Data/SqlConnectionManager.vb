@@ -120,11 +120,12 @@ Namespace Data
                   TryAgain = False
 
                   ' Create a SQL Non-Query Command
-                  Dim SqlCmd As SqlCommand = mSqlConnection.CreateCommand
+                  Using SqlCmd As SqlCommand = mSqlConnection.CreateCommand
                   SqlCmd.CommandText = CmdText
 
                   ' Execute the command
                   retval = SqlCmd.ExecuteNonQuery()
+                  End Using
 
                Catch SqlEx As SqlException
                ' Catch Deadlock Exceptions, Sleep briefly, and try again
@@ -206,7 +207,7 @@ Namespace Data
          Dim ReturnObj As Object = Nothing
          SyncLock mLockObject
             Try
-               Dim SqlCmd As SqlCommand = mSqlConnection.CreateCommand
+               Using SqlCmd As SqlCommand = mSqlConnection.CreateCommand
                SqlCmd.CommandText = CmdText
                Dim SqlReader As SqlDataReader = SqlCmd.ExecuteReader
                Try
@@ -225,6 +226,7 @@ Namespace Data
                   ' fails.
                   SqlReader.Close()
                End Try
+               End Using
 
             Catch ex As Exception
                ' Covers a failing ExecuteReader, where no reader exists to close.
@@ -341,7 +343,7 @@ Namespace Data
       ''' <returns></returns>
       ''' <remarks></remarks>
       Public Shared Function AsValueString(ByVal DblVal As Double) As String
-         Return DblVal.ToString()
+         Return DblVal.ToString(System.Globalization.CultureInfo.InvariantCulture)
       End Function
 
       ''' <summary>
@@ -385,7 +387,7 @@ Namespace Data
                                            Optional ByVal DateFmt As String = FULL_DATETIME_FORMAT) As String
          ' Quoted text with milliseconds and a literal T. No offset is written, so local and UTC
          ' times look the same. A custom DateFmt result is not escaped.
-         Return "'" & DateTimeVal.ToString(DateFmt) & "'"
+         Return "'" & DateTimeVal.ToString(DateFmt, System.Globalization.CultureInfo.InvariantCulture) & "'"
       End Function
 
       ''' <summary>
