@@ -16,20 +16,26 @@ Public NotInheritable Class AppLogger
     End Sub
 
     Public Shared Sub Clear()
-        mLoggerList.Clear()
+        SyncLock mLoggerList
+            mLoggerList.Clear()
+        End SyncLock
     End Sub
 
     Public Shared Sub Add(ByVal Logger As Logger)
         ' A logger added twice is still called only once per message.
-        If Not mLoggerList.Contains(Logger) Then
-            mLoggerList.Add(Logger)
-        End If
+        SyncLock mLoggerList
+            If Not mLoggerList.Contains(Logger) Then
+                mLoggerList.Add(Logger)
+            End If
+        End SyncLock
     End Sub
 
     Public Shared Sub Remove(ByVal Logger As Logger)
-        If mLoggerList.Contains(Logger) Then
-            mLoggerList.Remove(Logger)
-        End If
+        SyncLock mLoggerList
+            If mLoggerList.Contains(Logger) Then
+                mLoggerList.Remove(Logger)
+            End If
+        End SyncLock
     End Sub
 
     Public Shared Sub LogMsg(
