@@ -167,6 +167,11 @@ Public Class RenleTroFormsTests
             Assert.Equal(200, list.Items.Count)
             Assert.Equal("row 250", list.Items(199).SubItems(2).Text)
             Assert.InRange(list.Items(199).Bounds.Bottom, 0, list.ClientSize.Height)
+            ' Clear empties the rows and keeps the columns for the next ones.
+            log.Clear()
+            log.LogMsg(LogLevel.Error, "after")
+            Assert.Equal(3, list.Columns.Count)
+            Assert.Equal("after", list.Items.Cast(Of ListViewItem)().Single().SubItems(2).Text)
         End Using
     End Sub
 

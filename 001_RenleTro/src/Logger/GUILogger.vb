@@ -33,8 +33,8 @@ Public Class GUILogger
     End Sub
 
     Public Sub Clear()
-        ' ListView.Clear removes the columns set up in New as well as the items.
-        mLogListView.Clear()
+        ' Only the items are removed; the columns set up in New are kept.
+        mLogListView.Items.Clear()
     End Sub
 
     Protected Friend Overrides Function LogMessage(
