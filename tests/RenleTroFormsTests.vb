@@ -49,6 +49,10 @@ Public Class RenleTroFormsTests
             Assert.Equal({"q", "W", "{BACKSPACE}", "-"}, pressed)
             Assert.Equal("q-", tb.Text)
             oskButton.CloseKeyboard()
+            ' Once closed, the keyboard opens again on the next click.
+            CType(FindDescendant(oskButton, "btnOnScreenKeyboard"), Button).PerformClick()
+            Assert.Single(Application.OpenForms.OfType(Of OnScreenKeyboard)())
+            oskButton.CloseKeyboard()
         End Using
     End Sub
 

@@ -35,6 +35,7 @@ Public Class OnScreenKeyboardButton
     Public Sub CloseKeyboard()
         If mOSK IsNot Nothing Then
             mOSK.Close()
+            mOSK = Nothing
         End If
     End Sub
 
