@@ -304,10 +304,9 @@ Public Class PxControl
 
             mPxControlThread = New System.Threading.Thread(AddressOf P101ControlThreadEntry)
             mPxControlThread.Name = "P101 Control: " & mControlName
-            mPxControlThread.Start()
-            ' The flag is set after Thread.Start, so IsRunning can briefly read False while the
-            ' thread is already running.
+            ' The flag is set before Thread.Start, so a thread that exits at once leaves it False.
             mIsRunning = True
+            mPxControlThread.Start()
         End If
     End Sub
     Public Sub Start()
@@ -344,10 +343,12 @@ Public Class PxControl
 
     'Tasks
     Public Sub StartTask(ByVal Task As ThreadTask)
-        ' Queue(Of T) is not synchronized, and the calling thread and the control thread both use
+        ' Queue(Of T) is not synchronized, so the calling thread and the control thread both lock
         ' this queue.
         If mPxTasks IsNot Nothing Then
-            mPxTasks.Enqueue(Task)
+            SyncLock mPxTasks
+                mPxTasks.Enqueue(Task)
+            End SyncLock
         End If
     End Sub
 
@@ -385,10 +386,16 @@ Public Class PxControl
                         AutoScanThreadEntry()
                     End If
                     'Let's check for a Task
-                    If mPxTasks.Count > 0 Then
-                        ' A task stays current until another is dequeued. A one-shot inventory
-                        ' runs once, then the re-queue step below queues Idle.
-                        mCurrentTask = mPxTasks.Dequeue
+                    Dim Dequeued As Boolean = False
+                    SyncLock mPxTasks
+                        If mPxTasks.Count > 0 Then
+                            ' A task stays current until another is dequeued. A one-shot inventory
+                            ' runs once, then the re-queue step below queues Idle.
+                            mCurrentTask = mPxTasks.Dequeue
+                            Dequeued = True
+                        End If
+                    End SyncLock
+                    If Dequeued Then
                         RaiseEvent StatusChange(Me, mCurrentTask.Task)
                     End If
 
@@ -431,6 +438,7 @@ Public Class PxControl
                     'Handle Automatic operations
                     'NOTE: this isn't wildly inefficient but, if you need something really fast with low polling times you might want
                     '  to start a specialized thread to do this with real threading on a multiprocessor machine this kinda hack here is just dumb
+                    SyncLock mPxTasks
                     If mAutoScanning Then
                         ' Priority is AutoScanning, then C270, then ISO, then Idle. This only
                         ' queues the task; it runs from the next pass.
@@ -454,6 +462,7 @@ Public Class PxControl
                             mPxTasks.Enqueue(mTask)
                         End If
                     End If
+                    End SyncLock
                 End If
 
                 If mShutdownP101ControlThread.WaitOne(0, False) Then
@@ -623,6 +632,12 @@ Public Class PxControl
             Reader = Nothing
         Catch ex As Exception
             ReturnState = False
+            If Reader IsNot Nothing Then
+                Try
+                    Reader.Disconnect()
+                Catch
+                End Try
+            End If
         End Try
         Return ReturnState
     End Function
