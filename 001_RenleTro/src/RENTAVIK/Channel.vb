@@ -135,6 +135,7 @@ Namespace RENTAVIK
                     mLastMSGReply = Nothing
                     If Reply IsNot Nothing Then Reply.SetMessage(Msg)
             End Select
+            Return True
         End Function
 
         Private Function ValidateFrame(ByVal f As Frame) As Boolean
