@@ -128,6 +128,12 @@ Public Class RentavikTests
         Assert.Equal("re: café ☕", Answer.Payload)
         Chan.Close()
         Assert.True(Chan.IsClosed)
+        ' The numbers of closed channels are handed out again.
+        For i As Integer = 1 To 128
+            Dim More As Channel = Client.StartChannel()
+            Assert.NotNull(More)
+            More.Close()
+        Next
         Dim Closed As New ManualResetEvent(False)
         AddHandler Accepted.Closed, Sub(s) Closed.Set()
         Client.Close()

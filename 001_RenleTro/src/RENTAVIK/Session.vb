@@ -21,23 +21,27 @@ Namespace RENTAVIK
         Public Event ChannelStarted As ChannelStartedDelegate
         Public Event ChannelClosed As ChannelClosedDelegate
 
-        Private Const SocketConnectTimeout As Integer = 5000
 
         Public Shared Function CreateInitiator(ByVal Host As String, Optional Port As Integer = DefaultPort) As Session
+            Dim s As Socket = Nothing
             Try
                 Dim IPAddr As IPAddress = IPAddress.Parse(Host)
                 Dim RemoteEP As New IPEndPoint(IPAddr, Port)
-                Dim s As New Socket(RemoteEP.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
+                s = New Socket(RemoteEP.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
                 Dim Connected = SocketConnect(s, RemoteEP, 1000)
                 If Connected Then Return New Session(s, True)
             Catch ex As Exception
+                If s IsNot Nothing Then s.Close()
+                LogMsg(Nothing, Nothing, LogLevel.Error,
+                   "Exception in RENTAVIK.Session.CreateInitiator: {0}", ex.Message)
             End Try
             Return Nothing
         End Function
 
         Public Shared Function CreateListener(Optional Port As Integer = DefaultPort) As Session
+            Dim l As Socket = Nothing
             Try
-                Dim l As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                l = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                 l.Bind(New IPEndPoint(IPAddress.Any, Port))
                 l.Listen(10)
                 Dim IAsyncRes = l.BeginAccept(Nothing, Nothing)
@@ -54,13 +58,16 @@ Namespace RENTAVIK
             Catch ex As Exception
                 LogMsg(Nothing, Nothing, LogLevel.Error,
                    "Exception in RENTAVIK.Session.CreateListener: {0}", ex.Message)
+            Finally
+                If l IsNot Nothing Then l.Close()
             End Try
             Return Nothing
         End Function
 
         Public Shared Function ListenerCreate(Optional Port As Integer = DefaultPort) As Socket
+            Dim l As Socket = Nothing
             Try
-                Dim l As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                l = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
                 l.Bind(New IPEndPoint(IPAddress.Any, Port))
                 l.Listen(10)
                 Return l
@@ -69,15 +76,15 @@ Namespace RENTAVIK
                 LogMsg(Nothing, Nothing, LogLevel.Error,
                    "Exception in RENTAVIK.Session.CreateListener: {0}", ex.Message)
             End Try
+            If l IsNot Nothing Then l.Close()
             Return Nothing
         End Function
 
         Public Shared Function ListenerWait(Listener As Socket, Optional Timeout As Integer = System.Threading.Timeout.Infinite) As Socket
             Try
-                Dim IAsyncRes = Listener.BeginAccept(Nothing, Nothing)
                 Dim s As Socket = Nothing
-                If IAsyncRes IsNot Nothing AndAlso IAsyncRes.AsyncWaitHandle.WaitOne(System.Threading.Timeout.Infinite, False) Then
-                    s = Listener.EndAccept(IAsyncRes)
+                If Listener.Poll(If(Timeout < 0, -1, CInt(Math.Min(Timeout * 1000L, Integer.MaxValue))), SelectMode.SelectRead) Then
+                    s = Listener.Accept()
                 End If
                 Return s
             Catch ex As ThreadInterruptedException
@@ -96,7 +103,7 @@ Namespace RENTAVIK
         End Function
 
         Public Shared Function ListenerWaitAndConnect(Listener As Socket, Optional Timeout As Integer = System.Threading.Timeout.Infinite) As Session
-            Return ListenerConnect(ListenerWait(Listener, SocketConnectTimeout))
+            Return ListenerConnect(ListenerWait(Listener, Timeout))
         End Function
 
         Public ReadOnly Property IsConnected As Boolean
@@ -138,7 +145,12 @@ Namespace RENTAVIK
 
         Public Sub Close()
             If Not mRunning Then Return
-            For Each c As Channel In mChannels.Values
+            mClosing = True
+            Dim Snapshot As ArrayList
+            SyncLock mChannels.SyncRoot
+                Snapshot = New ArrayList(mChannels.Values)
+            End SyncLock
+            For Each c As Channel In Snapshot
                 If Not c.IsClosed Then
                     c.Close()
                 End If
@@ -176,6 +188,7 @@ Namespace RENTAVIK
         Private mChannels As Hashtable
         Private mNextChanNum As Byte
         Private mRunning As Boolean
+        Private mClosing As Boolean
         Private mPktState As New RxPacketState
 
         Private Shared LockObj As New Object
@@ -217,6 +230,7 @@ Namespace RENTAVIK
                 LogMsg(Me, Channel, LogLevel.Error, "Timeout waiting for reply to 'close' message")
             End If
             If Channel.Number <> 0 Then
+                mChannels.Remove(Channel.Number)
                 RaiseEvent ChannelClosed(Channel)
             End If
         End Sub
@@ -236,7 +250,11 @@ Namespace RENTAVIK
         Protected Sub Terminate(Reason As String)
             If Not mRunning Then Return
             LogMsg(Me, Nothing, LogLevel.Error, "Session Terminating: {0}", Reason)
-            For Each c As Channel In mChannels.Values
+            Dim Snapshot As ArrayList
+            SyncLock mChannels.SyncRoot
+                Snapshot = New ArrayList(mChannels.Values)
+            End SyncLock
+            For Each c As Channel In Snapshot
                 c.AbortPendingReply()
                 RaiseEvent ChannelClosed(c)
             Next
@@ -285,7 +303,7 @@ Namespace RENTAVIK
                             Dim NumRd As Integer = mSocket.Receive(RxData, 0, RxData.Length, SocketFlags.None) 'blocks
                             If NumRd > 0 Then
                                 ProcessRxData(RxData, NumRd)
-                            ElseIf mRunning And mChannels.Count > 0 Then
+                            ElseIf mRunning And Not mClosing Then
                                 Terminate("Socket.Receive returned zero bytes")
                             End If
                         Catch ex As SocketException
@@ -397,7 +415,11 @@ Namespace RENTAVIK
         End Sub
 
         Private Sub ReceiveCloseChannelZero(msg As Message)
-            For Each c As Channel In mChannels.Values
+            Dim Snapshot As ArrayList
+            SyncLock mChannels.SyncRoot
+                Snapshot = New ArrayList(mChannels.Values)
+            End SyncLock
+            For Each c As Channel In Snapshot
                 RaiseEvent ChannelClosed(c)
             Next
             mChannels.Clear()
@@ -407,9 +429,12 @@ Namespace RENTAVIK
         End Sub
 
         Private Function GetNextChannelNumber() As Byte
-            Dim retVal As Byte = mNextChanNum
-            If mNextChanNum <= 253 Then mNextChanNum += 2
-            Return retVal
+            For i As Integer = 1 To 128
+                Dim retVal As Byte = mNextChanNum
+                If mNextChanNum <= 253 Then mNextChanNum += 2 Else mNextChanNum = 2 - (mNextChanNum And &H1)
+                If Not mChannels.ContainsKey(retVal) Then Return retVal
+            Next
+            Return mNextChanNum
         End Function
 
         Private Function BuildGreetingMessagePayload() As String
@@ -559,10 +584,7 @@ Namespace RENTAVIK
 
         Private Function FindChannelByNumber(ChanNum As Byte) As Channel
             If ChanNum = 0 Then Return mZeroChannel
-            For Each c As Channel In mChannels.Values
-                If c.Number = ChanNum Then Return c
-            Next
-            Return Nothing
+            Return TryCast(mChannels(ChanNum), Channel)
         End Function
 
         Private Sub DebugPrintFrame(Direction As Char, f As Frame)
