@@ -26,6 +26,10 @@ Public Class EpcTests
                                            EPCAbstract.ParseURI(Epc.GetEPCTagURIString), EPCAbstract.ParseURI(Epc.GetRawURIString)}
             Assert.True(Epc.Equals(Parsed), Scheme)
         Next
+        ' The bytes parsed are left as they were.
+        Dim Bytes As Byte() = Epc.GetBytes
+        EPCAbstract.ParseByteArray(Bytes)
+        Assert.Equal(Hex, BitConverter.ToString(Bytes).Replace("-", ""))
     End Sub
 
     <Fact>
