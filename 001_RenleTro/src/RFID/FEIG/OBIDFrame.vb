@@ -196,8 +196,7 @@ Public Class OBIDFrame
     End Function
 
     ''' <summary>
-    ''' Returns Nothing on any exception. Bytes is only replaced at the end of Parse, so it is left
-    ''' as it was.
+    ''' Returns Nothing on any exception, with Bytes as Parse last left it.
     ''' </summary>
     Public Shared Function TryParse(ByRef Bytes() As Byte) As OBIDFrame
         Try
@@ -210,7 +209,8 @@ Public Class OBIDFrame
 
     ''' <summary>
     ''' Reads one response frame from the front of Bytes and replaces Bytes with what follows it.
-    ''' Returns Nothing, without touching Bytes, while the frame is still incomplete.
+    ''' A leading byte that cannot start a valid frame is skipped. Returns Nothing, without touching
+    ''' the remaining bytes, while the frame is still incomplete.
     ''' </summary>
     Public Shared Function Parse(ByRef Bytes() As Byte) As OBIDFrame
         If (Bytes Is Nothing) OrElse (Bytes.Length = 0) Then Return Nothing
@@ -227,7 +227,15 @@ Public Class OBIDFrame
         ' A length byte of 08h gives 2 data bytes at offsets 4 and 5, CRC at 6 and 7, and the next
         ' frame starting at 8.
         DataLen = Bytes(0) - MIN_RSP_FRAME_LENGTH
+        If DataLen < 0 Then Return SkipByte(Bytes)
         If DataLen > (Bytes.Length - MIN_RSP_FRAME_LENGTH) Then Return Nothing
+
+        Dim FrameLen As Integer = Bytes(0)
+        Dim CRC As UShort = CalcCRC(Bytes, 0, FrameLen - 2)
+        If Bytes(FrameLen - 2) <> CType(CRC And &HFF, Byte) OrElse _
+           Bytes(FrameLen - 1) <> CType(CRC >> 8, Byte) Then
+            Return SkipByte(Bytes)
+        End If
 
         OBIDFrame.SetData(Bytes, 4, DataLen)
 
@@ -240,6 +248,15 @@ Public Class OBIDFrame
         Bytes = HoldBuff
 
         Return OBIDFrame
+    End Function
+
+    Private Shared Function SkipByte(ByRef Bytes() As Byte) As OBIDFrame
+        Dim Rest(Bytes.Length - 2) As Byte
+
+        Array.Copy(Bytes, 1, Rest, 0, Rest.Length)
+        Bytes = Rest
+
+        Return Parse(Bytes)
     End Function
 End Class
 End Namespace
