@@ -67,10 +67,11 @@ Public Class OBIDProtocol
     End Sub
 
     Public Sub Disconnect()
-        ' The handler is detached and the link closed only while it reports connected.
-        If (mRdrCom IsNot Nothing) AndAlso mRdrCom.IsConnected Then
+        ' The handler is detached and the link closed whether or not it still reports connected.
+        If mRdrCom IsNot Nothing Then
             RemoveHandler mRdrCom.DataRx, AddressOf mRdrCom_DataRx
             mRdrCom.Disconnect()
+            mRdrCom = Nothing
         End If
     End Sub
 
@@ -118,7 +119,7 @@ Public Class OBIDProtocol
         ' process all of the frames in the data stream
         Do While RxData.Length > 0
             ' TryParse removes a parsed frame from the front of RxData. When it returns Nothing,
-            ' RxData is unchanged and is kept for the next chunk.
+            ' what is left of RxData after any skipped bytes is kept for the next chunk.
             Dim RxFrame As OBIDFrame
 
             ' extract the next frame from the buffer
