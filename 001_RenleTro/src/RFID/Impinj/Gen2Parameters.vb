@@ -86,6 +86,8 @@ Public Class Gen2Parameters
                     Parms.ModeId = CType(Params.ReadOptFixUInt16, ModeIdCode)
                 Case 10
                     Parms.InventorySearchMode = CType(Params.ReadOptFixUInt8, InventorySearchModeCode)
+                Case Else
+                    Return Nothing
             End Select
         Loop
 
