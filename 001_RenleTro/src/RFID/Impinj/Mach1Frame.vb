@@ -190,7 +190,7 @@ Public Class Mach1Frame
             Str = "Ntf: "
         End If
 
-        Str &= String.Format("{0:X4}h {1:##0}: ", mHeader And &H3FF, DataLength)
+        Str &= String.Format("{0:X4}h {1:##0}: ", mHeader And &HFFF, DataLength)
         Str &= DataString()
 
         Return Str
@@ -254,6 +254,7 @@ Public Class Mach1Frame
 
         Frame.SetData(Bytes, Idx, DataLen) : Idx += DataLen
         CRC = Bytes(Idx) : Idx += 1
+        Dim CRCValid As Boolean = (CRC = CalculateCRC(Bytes, Idx - 1))
 
         'read remaining hold over data
         Dim HoldBuffLen As Integer = Bytes.Length - Frame.FrameLength
@@ -263,6 +264,8 @@ Public Class Mach1Frame
 
         Array.Copy(Bytes, Frame.FrameLength, HoldBuff, 0, HoldBuffLen)
         Bytes = HoldBuff
+
+        If Not CRCValid Then Return Parse(Bytes)
 
         Return Frame
     End Function
