@@ -253,7 +253,7 @@ Namespace RFID.Infineon
 		''' <summary>
 		''' Succeeds only for a non-error reply with exactly 8 data bytes.
 		''' </summary>
-		Public Shared Function ParseRead(Rsp As ISO15693Response, ByRef Data As UInt64, Optional Errorcode As Byte = 0) As Boolean
+		Public Shared Function ParseRead(Rsp As ISO15693Response, ByRef Data As UInt64, Optional ByRef Errorcode As Byte = 0) As Boolean
 			Return ParseGenericRead(Rsp, Data, Errorcode)
 		End Function
 
