@@ -542,6 +542,7 @@ Public Class SLI
         ' overload writes it. The two-argument overload's 0 is dropped, not sent.
         If UseAFI Then
             dw.Write(AFI)
+            Cmd.Flags = Cmd.Flags Or ISO15693.RequestFlags.AFIFieldPresent
         End If
 
         ' With mask length 0 no mask bytes follow, so FirstPage comes directly after it.
@@ -593,6 +594,7 @@ Public Class SLI
 
         If UseAFI Then
             dw.Write(AFI)
+            Cmd.Flags = Cmd.Flags Or ISO15693.RequestFlags.AFIFieldPresent
         End If
 
         dw.Write(CByte(0)) ' Masklength 0 No Mask UID
@@ -734,6 +736,8 @@ Public Class SLI
                 b = True
 
             End If
+        Else
+            ErrorCode = Rsp.ErrId
         End If
 
         Return b
