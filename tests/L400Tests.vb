@@ -59,6 +59,11 @@ Public Class L400Tests
             Assert.True(L400.ISO15693WriteMultipleBlocks(3, 2, {5, 6, 7, 8, 9, 10, 11, 12}))
             Assert.True(L400.ISO15693ReadMultipleBlocks(2, 3, Data, UID))
             Assert.Equal(Enumerable.Range(1, 12).Select(Function(i) CByte(i)), Data)
+            ' Block 63 is the tag's last: writes that run past it fail and say why.
+            Assert.False(L400.ISO15693WriteTagBuffer(62, 4, New Byte(15) {}, UID))
+            Assert.Equal(StatusCodes.COMMINVPAR, L400.LastStatusCode)
+            Assert.False(L400.ISO15693WriteMultipleBlocks(63, 2, New Byte(7) {}))
+            Assert.Equal(StatusCodes.ISO15693Error, L400.LastStatusCode)
             L400.Disconnect()
         End Using
     End Sub

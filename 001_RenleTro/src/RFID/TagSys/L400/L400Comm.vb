@@ -1209,8 +1209,8 @@ Public Class L400Comm
         Dim BlockBuffer(3) As Byte
 
         Dim sw = Stopwatch.StartNew()
-        ' Block 63 is the highest block number this loop will write to, whatever NumBlocks asks
-        ' for.
+        ' Block 63 is the highest block number this loop will write to. A request that runs past
+        ' it returns False with COMMINVPAR.
         For BlockNumber As Byte = FirstBlock To 63
             ' Separate Out the Current Block Buffer
             Array.Copy(BlockData, DataIndex, BlockBuffer, 0, 4)
@@ -1223,6 +1223,10 @@ Public Class L400Comm
                 Exit For
             End If
         Next
+        If DataIndex < NumBytes Then
+            mError = StatusCodes.COMMINVPAR
+            Return False
+        End If
         sw.Stop()
         ' This overall timing replaces the per-block timings only when every block succeeded.
         ' After an early False, LastCommandTiming holds the last single-block exchange.
@@ -1252,7 +1256,7 @@ Public Class L400Comm
                 ' Once completed, poll the EventQueue for the tag read result
                 Dim TagEvents As New List(Of TagEvent)
                 Dim BufferEmpty As Boolean
-                If EventsPoll(TagEvents, BufferEmpty) Then
+                If EventsPoll(TagEvents, BufferEmpty) AndAlso TagEvents.Count > 0 Then
                     Dim ISOTagReadResult As TagEvent
                     ISOTagReadResult = TagEvents(0)
                     If ISOTagReadResult.EventType = TagEventType.TagRead Then
@@ -1280,6 +1284,8 @@ Public Class L400Comm
                             Case Else
                                 Result = False
                         End Select
+                    Else
+                        mError = StatusCodes.UnexpectedReply
                     End If
                 End If
             Else
@@ -1291,7 +1297,7 @@ Public Class L400Comm
 
     ''' <summary>
     ''' Same request-then-poll scheme as the single block write. The tag's error code lands in
-    ''' mISOError, while mError keeps what the command exchange and poll set.
+    ''' mISOError, and a tag-level failure leaves mError set to ISO15693Error.
     ''' </summary>
     Public Function ISO15693WriteMultipleBlocks(ByVal FirstBlock As Byte, ByVal NumberOfBlocks As Byte, ByVal Data() As Byte, Optional ByVal TagUID() As Byte = Nothing) As Boolean
         Dim Result As Boolean = False
@@ -1309,14 +1315,16 @@ Public Class L400Comm
                 ' Once completed, poll the EventQueue for the tag read result
                 Dim TagEvents As New List(Of TagEvent)
                 Dim BufferEmpty As Boolean
-                If EventsPoll(TagEvents, BufferEmpty) Then
+                If EventsPoll(TagEvents, BufferEmpty) AndAlso TagEvents.Count > 0 Then
                     Dim ISOTagReadResult As TagEvent
                     ISOTagReadResult = TagEvents(0)
                     If ISOTagReadResult.EventType = TagEventType.TagRead Then
+                        mError = StatusCodes.ISO15693Error
                         Select Case ISOTagReadResult.TagInfo >> 8
                             Case 0 ' Tag Response  (All is okay)
                                 mISOError = ISOTagReadResult.TagInfo And &HFF
                                 If mISOError = ISO15693.ErrorId.NoError Then
+                                    mError = StatusCodes.OKAY
                                     Result = True
                                 Else
                                     Result = False
@@ -1330,6 +1338,8 @@ Public Class L400Comm
                             Case Else
                                 Result = False
                         End Select
+                    Else
+                        mError = StatusCodes.UnexpectedReply
                     End If
                 End If
             Else
@@ -1359,14 +1369,16 @@ Public Class L400Comm
                 ' Once completed, poll the EventQueue for the tag read result
                 Dim TagEvents As New List(Of TagEvent)
                 Dim BufferEmpty As Boolean
-                If EventsPoll(TagEvents, BufferEmpty) Then
+                If EventsPoll(TagEvents, BufferEmpty) AndAlso TagEvents.Count > 0 Then
                     Dim ISOTagReadResult As TagEvent
                     ISOTagReadResult = TagEvents(0)
                     If ISOTagReadResult.EventType = TagEventType.TagRead Then
+                        mError = StatusCodes.ISO15693Error
                         Select Case ISOTagReadResult.TagInfo >> 8
                             Case 0 ' Tag Response  (All is okay)
                                 mISOError = ISOTagReadResult.TagInfo And &HFF
                                 If mISOError = ISO15693.ErrorId.NoError Then
+                                    mError = StatusCodes.OKAY
                                     ISOTagReadResult.GetTagData(Data)
                                     Result = True
                                 Else
@@ -1381,6 +1393,8 @@ Public Class L400Comm
                             Case Else
                                 Result = False
                         End Select
+                    Else
+                        mError = StatusCodes.UnexpectedReply
                     End If
                 End If
             Else
@@ -1492,6 +1506,7 @@ Public Class L400Comm
             ' rejected replies too, but not when an exception is thrown.
             mLastCommandTiming = sw.ElapsedMilliseconds
         Catch ex As Exception
+            mError = StatusCodes.COMMBUFFEREMPTY
             AppLogger.LogMsg(Logger.LogLevel.Error, "Exception in L400Comm.TxCmdRxRsp: {0}", ex.Message)
         End Try
         Return PassFail
