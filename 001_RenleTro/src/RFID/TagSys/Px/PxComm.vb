@@ -224,9 +224,8 @@ Namespace RFID.TagSys.Px
                 If Rsp.Data IsNot Nothing AndAlso Rsp.Data.Count = 1 Then
                     Response = ISO15693Response.TryParse(Rsp.Data(0))
                     B = True
-                Else   'for writes all block commands only
-                    Call Rsp.SetData(Rsp.Data)
-                    B = True
+                Else
+                    mError = &HFFFFFFF7 '(-9)
                 End If
             End If
 
@@ -622,11 +621,10 @@ Namespace RFID.TagSys.Px
             ' Integer division gives the blocks per reader call. With 4-byte blocks that is 18
             ' blocks, and with 8-byte blocks it is 9.
             Dim BufSize As Integer = 72 \ BlockSize
-            ' BlocksToRead * BlockSize and StartBlock + BlocksToRead are Byte arithmetic and must
-            ' stay at or below 255. With BlocksToRead = 0 the buffer is empty, the loop never
-            ' runs, and True is returned with an empty array.
-            Dim ApexBufferData(CByte(BlocksToRead * BlockSize) - 1) As Byte
-            Dim EndBlock As Integer = CByte(StartBlock + BlocksToRead) - 1
+            ' With BlocksToRead = 0 the buffer is empty, the loop never runs, and True is returned
+            ' with an empty array.
+            Dim ApexBufferData((CInt(BlocksToRead) * BlockSize) - 1) As Byte
+            Dim EndBlock As Integer = (CInt(StartBlock) + BlocksToRead) - 1
             'Read Times: BlocksToRead /BufSize
             For Block As Integer = StartBlock To EndBlock Step BufSize
                 Dim BlocksRead As Integer = BufSize
@@ -653,10 +651,10 @@ Namespace RFID.TagSys.Px
         Public Function ISOReadTagBuffer(ByVal StartBlock As Byte, ByVal BlocksToRead As Byte, ByRef BlockData As Byte(), Optional ByVal BlockSize As Byte = 4) As Boolean
             BlockData = Nothing
             Dim BufSize As Integer = 72 \ BlockSize
-            ' Same chunking and byte limits as the UID-addressed overload, but every read goes out
+            ' Same chunking as the UID-addressed overload, but every read goes out
             ' non-addressed.
-            Dim ApexBufferData(CByte(BlocksToRead * BlockSize) - 1) As Byte
-            Dim EndBlock As Integer = CByte(StartBlock + BlocksToRead) - 1
+            Dim ApexBufferData((CInt(BlocksToRead) * BlockSize) - 1) As Byte
+            Dim EndBlock As Integer = (CInt(StartBlock) + BlocksToRead) - 1
             'Read Times: BlocksToRead /BufSize
             For Block As Integer = StartBlock To EndBlock Step BufSize
                 Dim BlocksRead As Integer = BufSize
@@ -1207,8 +1205,8 @@ Namespace RFID.TagSys.Px
 
             ' Cleared first so a caller never reads a response left over from an earlier command.
             Rsp = Nothing
-            ' An exception in here is dropped and the call returns False. mError keeps whatever
-            ' the steps reached had set, and mLastCommandTiming is not updated.
+            ' An exception in here is dropped and the call returns False. mError is set to -1,
+            ' and mLastCommandTiming is not updated.
             Try
                 Dim s As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
                 DebugPrintPxPayload("Tx", Cmd)
@@ -1247,6 +1245,7 @@ Namespace RFID.TagSys.Px
                 ' The timing is recorded only when no exception occurred.
                 mLastCommandTiming = s.ElapsedMilliseconds
             Catch ex As Exception
+                mError = -1
             End Try
 
             Return B
