@@ -66,7 +66,6 @@ Public Class RFIDTag
         ReDim mUID(tagID.Length - 1)
         Array.Copy(tagID, 0, mUID, 0, tagID.Length)
 
-        mUID = tagID
         mTagType = protocol
     End Sub
 
