@@ -22,6 +22,8 @@ Public Class S004Tests
             Assert.Equal(New Byte() {4, 3, 2, 1}, Data)
             Assert.True(S004.ISOWriteTagBuffer(2, 2, {5, 6, 7, 8, 9, 10, 11, 12}, 4, False) AndAlso S004.ISOReadTagBuffer(UID, 1, 3, Data, 4))
             Assert.Equal(Enumerable.Range(1, 12).Select(Function(i) CByte(i)), Data)
+            Assert.True(S004.ISOReadTagBuffer(UID, 0, 64, Data, 4))
+            Assert.Equal(256, Data.Length)
             Assert.True(S004.ISOLockBlock(UID, 1, False) AndAlso S004.ISOGetMultipleBlockSecurityStatus(UID, 0, 3, Data))
             Assert.Equal(New Byte() {0, 1, 0}, Data)
             Assert.False(S004.ISOWriteSingleBlock(1, {9, 9, 9, 9}, 4, False))

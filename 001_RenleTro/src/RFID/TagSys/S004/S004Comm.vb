@@ -232,7 +232,7 @@ Namespace RFID.TagSys.S004
                     End If
 
                 Else
-                    Retval = True
+                    mError = StatusCodes.UnexpectedReply
                 End If
             End If
             Return Retval
@@ -873,9 +873,9 @@ Namespace RFID.TagSys.S004
             ' The result buffer is sized up front, and each chunk is copied into its slot. The
             ' buffer is handed back only if every chunk succeeded. BlocksToRead 0 gives an empty
             ' buffer, the loop never runs and the call returns True.
-            Dim RetBuffer As Byte() = New Byte((BlocksToRead * BlockSize) - 1) {}
+            Dim RetBuffer As Byte() = New Byte((CInt(BlocksToRead) * BlockSize) - 1) {}
 
-            LastBlock = (StartBlock + BlocksToRead) - 1
+            LastBlock = (CInt(StartBlock) + BlocksToRead) - 1
 
             ' Example: StartBlock 2, BlocksToRead 40, BlockSize 4 gives LastBlock 41. That makes
             ' requests of 18, 18 and 4 blocks starting at 2, 20 and 38.
@@ -1326,6 +1326,7 @@ Namespace RFID.TagSys.S004
                 ' The time covers sending, waiting and parsing for this exchange only.
                 mLastCommandTiming = watch.ElapsedMilliseconds
             Catch ex As Exception
+                mError = StatusCodes.COMMBUFFEREMPTY
             End Try
 
             Return (RetVal)
