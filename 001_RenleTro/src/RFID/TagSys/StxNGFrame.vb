@@ -184,6 +184,12 @@ Namespace RFID.TagSys
       ' untouched for a later call.
       If Bytes.Length < flen Then Return Nothing
 
+      If CalcChecksum(Bytes, 0, flen - 1) <> Bytes(flen - 1) Then
+        AppLogger.LogMsg(LogLevel.WARN, "Invalid StxNG Frame Checksum: {0:X2}", Bytes(flen - 1))
+        ReDim Bytes(-1)
+        Return Nothing
+      End If
+
       Dim frame As New StxNGFrame
 
       frame.Adrs = Bytes(1)
