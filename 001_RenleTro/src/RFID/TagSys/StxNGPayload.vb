@@ -116,8 +116,8 @@ Namespace RFID.TagSys
       AppendAndReverse({Value})
     End Sub
     Public Sub AppendData(ByVal Value As SByte)
-      ' The value is widened to Short, so it takes two bytes. For example, -1 is written as FF FF.
-      AppendAndReverse(BitConverter.GetBytes(CShort(Value)))
+      ' The value takes one byte, its two's complement form. For example, -1 is written as FF.
+      AppendAndReverse({CByte(Value And &HFF)})
     End Sub
 
     Public Sub AppendData(ByVal Value As UShort)
