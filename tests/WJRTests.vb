@@ -95,6 +95,7 @@ Public Class WJRTests
         Assert.True(Comm.Gen2ReadSelectRecords(Records))
         Assert.Equal(2, Records.Length)
         Assert.Equal({&H30, &H8, 0}, Records(0).Mask.Take(3).Select(Function(b) CInt(b)))
+        Assert.Equal(SelectRecord.MaskByteLength, Records(0).Mask.Length)
         Assert.Equal(MemoryBank.TID, CType(Records(1).MemBank, MemoryBank))
         Assert.True(Comm.Gen2RemoveSelectRecord(0))
         ' The reader answers an unknown record with an error status.

@@ -12,7 +12,7 @@ Namespace RFID.TriQuint
 	Private _MemBank As Byte
 	Private _Pointer() As Byte = New Byte(1) {}
 	Private _Length As Byte
-	Private _Mask() As Byte = New Byte(MaskByteLength) {}
+	Private _Mask() As Byte = New Byte(MaskByteLength - 1) {}
 	Private _Truncate As Byte
 
 	Public Const [ByteLength] As Integer = 39
