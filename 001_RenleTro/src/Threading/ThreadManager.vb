@@ -103,10 +103,11 @@ Public MustInherit Class ThreadManager
 
     Private Sub ShutdownThread()
         ' Setting the event will trigger the thread to respond and determine how it should exit.
-        If (mShutdownEvent IsNot Nothing) Then
+        Dim evt As ManualResetEvent = mShutdownEvent
+        If (evt IsNot Nothing) Then
             ' The event is set before OnShutdownEventSet runs, so an override already sees the
             ' shutdown request.
-            mShutdownEvent.Set()
+            evt.Set()
             OnShutdownEventSet()
 
             AppLogger.LogMsg(LogLevel.Trace, "ThreadManager({0}): Requested Thread Shutdown", mThread.Name)
