@@ -246,9 +246,9 @@ Public Module ControlUtils
                     If cloneTSMI IsNot Nothing Then
                         dstTSMI.DropDownItems.Add(cloneTSMI)
                         ' A drop-down item's Visible reads False while its drop-down is closed, so
-                        ' the copied value would hide the copy; it is forced back to True after
-                        ' being added.
-                        cloneTSMI.Visible = True
+                        ' the copied value would hide the copy; the source's Available value is
+                        ' applied after being added.
+                        cloneTSMI.Available = childTSI.Available
                     End If
                 Next
                 dstTSMI.Checked = srcTSMI.Checked
