@@ -27,7 +27,7 @@ Public Class DataAccess
     Private _SQLCEConn As SqlServerCe.SqlCeConnection
     ''' <summary>
     ''' The value is in seconds and is shared by all instances; 0 means no limit. It is applied to
-    ''' every SqlClient and ODBC command and to the compact scalar command.
+    ''' every SqlClient and ODBC command; the compact scalar command always uses 0.
     ''' </summary>
     Public Shared CommandTimeout As Integer = 30
     ''' <summary>
@@ -790,7 +790,7 @@ Public Class DataAccess
             Try
                 sqlCmd = New SqlServerCe.SqlCeCommand
                 sqlCmd.CommandType = CommandType.Text
-                sqlCmd.CommandTimeout = CommandTimeout
+                sqlCmd.CommandTimeout = 0
                 sqlCmd.CommandText = sqlStatement
                 sqlCmd.Connection = sqlConn
             Catch ex As Exception
@@ -834,8 +834,8 @@ Public Class DataAccess
                 ' leave the loop. The Finally below closes the connection on every pass.
                 _executeSQLQuery = _executeSQLQuery(sqlConn, sqlStatement, datasetName)
                 Exit Do
-            Catch sEx As SqlClient.SqlException
-                If sEx.GetBaseException.Message.StartsWith("General network error") Then
+            Catch sEx As Exception When TypeOf sEx.GetBaseException Is SqlClient.SqlException
+                If sEx.GetBaseException.Message.StartsWith("General network error") AndAlso waitCount < 2 Then
                     waitCount = waitCount + 1
                 Else
                     Throw
