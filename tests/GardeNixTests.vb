@@ -89,13 +89,14 @@ Public Class UtilitiesTests
     <Fact>
     Public Sub ExtendedFileMoveFindsAFreeName()
         Dim Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName & "\"
-        For Each Name In {"a.pdf", "b.pdf", "report.pdf", "report[1].pdf"}
+        For Each Name In {"a.pdf", "b.pdf", "report.pdf", "report[1].pdf", "memo", "notes"}
             File.WriteAllText(Dir & Name, Name)
         Next
         Assert.Equal("report[2].pdf", Utilities.ExtendedFileMove(Dir & "a.pdf", Dir & "report.pdf"))
         Assert.Equal("new.pdf", Utilities.ExtendedFileMove(Dir & "b.pdf", Dir, "new.pdf"))
         Assert.Equal("a.pdf", File.ReadAllText(Dir & "report[2].pdf"))
         Assert.Equal("b.pdf", File.ReadAllText(Dir & "new.pdf"))
+        Assert.Equal("notes[1]", Utilities.ExtendedFileMove(Dir & "memo", Dir & "notes"))
         Dim Ex As Exception = Assert.Throws(Of Exception)(Function() Utilities.ExtendedFileMove(Dir & "a.pdf", Dir & "c.pdf"))
         Assert.Equal("Input file does not exist.", Ex.InnerException.Message)
     End Sub
@@ -123,6 +124,8 @@ Public Class UtilitiesTests
         Next
         Dim Sorted As DataSet = Utilities.SortDataSet(DS, "Qty desc, Name asc")
         Assert.Equal({"drill", "axe", "saw"}, Sorted.Tables("Tools").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))))
+        ' The caller's own view is left as it was.
+        Assert.Equal("", Table.DefaultView.Sort)
         Assert.Throws(Of Exception)(Function() Utilities.SortDataSet(DS, "Weight"))
     End Sub
 

@@ -58,7 +58,8 @@ Public Class Utilities
         Try
             ' CreateSubKey also opens a key that already exists, so a second call still returns
             ' True. Missing parent keys in the path are created too.
-            Registry.CurrentUser.CreateSubKey(strKey)
+            Using objKey As RegistryKey = Registry.CurrentUser.CreateSubKey(strKey)
+            End Using
             Return True
 
         Catch ex As Exception
@@ -167,7 +168,8 @@ Public Class Utilities
             ElseIf File.Exists(newPath & newFileName) Then
                 ' Only the name and extension of newFileName are used here; the path in front is
                 ' ignored. For example, a taken "report.pdf" becomes "report[1].pdf".
-                workingFileName = getFilePathBits(oldPath & newFileName).FilenameNoExt & "[" & CStr(intPostfix) & "]." & getFilePathBits(oldPath & newFileName).Extension
+                Dim newBits As tFilePathBits = getFilePathBits(oldPath & newFileName)
+                workingFileName = If(newBits.Extension Is Nothing, newBits.Filename & "[" & CStr(intPostfix) & "]", newBits.FilenameNoExt & "[" & CStr(intPostfix) & "]." & newBits.Extension)
                 ' Each pass bumps the postfix, so "report[1].pdf" becomes "report[2].pdf", until a
                 ' free name is found.
                 Do While File.Exists(newPath & workingFileName) = True
@@ -268,7 +270,7 @@ Public Class Utilities
             setupXMLDocument = New XmlDocument
             ' Whitespace nodes are kept on load, so a later save keeps the original layout.
             setupXMLDocument.PreserveWhitespace = True
-            setupXMLDocument.CreateProcessingInstruction("xml", "version='1.0'")
+            setupXMLDocument.AppendChild(setupXMLDocument.CreateProcessingInstruction("xml", "version='1.0'"))
 
         Catch ex As Exception
             Throw New Exception("Error in " & New StackFrame().GetMethod().Name & "().", ex)
@@ -384,7 +386,7 @@ Public Class Utilities
 
     ''' <summary>
     ''' Each part is found in its own Try, so a failure leaves only that field Nothing. A name with
-    ''' no dot leaves FilenameNoExt Nothing and PathAndFilenameNoExt equal to Path. Nothing input
+    ''' no dot leaves FilenameNoExt and Extension Nothing and PathAndFilenameNoExt equal to Path. Nothing input
     ''' leaves every field Nothing except PathAndFilenameNoExt, which becomes an empty string.
     ''' </summary>
     Public Shared Function getFilePathBits(ByVal strFilepath As String) As tFilePathBits
@@ -404,7 +406,7 @@ Public Class Utilities
         End Try
 
         Try
-            getFilePathBits.Extension = strFilepath.Substring(strFilepath.LastIndexOf(".") + 1)
+            getFilePathBits.Extension = getFilePathBits.Filename.Substring(getFilePathBits.Filename.LastIndexOf(".")).Substring(1)
 
         Catch
         End Try
@@ -439,6 +441,7 @@ Public Class Utilities
         Try
             ' Only the first table is sorted and filled. Other tables come back from Clone with no
             ' rows.
+            oDS = oDS.Copy
             oDV = oDS.Tables(0).DefaultView
             oDV.Sort = sortOrder
 
@@ -627,35 +630,24 @@ Public Class Utilities
     ''' "Imports System.Threading", try Namespace.Thread: eg System.Threading.Thread:</remarks>
     Public Class FreeThreadMsgbox
         ''' <summary>
-        ''' Prompt and options reach the new thread through shared fields holding the values of the
-        ''' latest Show call.
+        ''' Prompt and options reach the new thread as its start argument, so each box shows its
+        ''' own.
         ''' </summary>
         Private Shared execute As System.Threading.Thread
-        Private Shared mPrompt As String
-        Private Shared mButtons As MsgBoxStyle
-        Private Shared mTitle As String
 
         '****************************************************************************************************
 
         Public Shared Sub Show(ByVal Prompt As String, Optional ByVal Buttons As MsgBoxStyle = MsgBoxStyle.OkOnly, _
                          Optional ByVal Title As String = "")
-            mPrompt = Prompt
-            mButtons = Buttons
-            mTitle = Title
             ' Show returns at once. The box runs on its own thread, and its result is discarded.
-            execute = New System.Threading.Thread(New ThreadStart(AddressOf showMsgbox))
-            execute.Start()
+            execute = New System.Threading.Thread(New ParameterizedThreadStart(AddressOf showMsgbox))
+            execute.Start(New Object() {Prompt, Buttons, Title})
         End Sub
 
         '****************************************************************************************************
 
-        Private Shared Sub showMsgbox()
-            MsgBox(mPrompt, mButtons, mTitle)
-            Try
-                execute.Abort()
-                execute = Nothing
-            Catch
-            End Try
+        Private Shared Sub showMsgbox(ByVal Args As Object)
+            MsgBox(Args(0), Args(1), Args(2))
         End Sub
     End Class
 #End Region
