@@ -448,8 +448,9 @@ Partial Public Class DBManager
                                 If Me.InsertEmployee(EmployeeRec) Then
                                     Me.InsertTagAssoc(EmployeeRec.GetTagAssocRec())
                                     Me.InsertTagAssocHistory(EmployeeRec.GetTagAssocRec(), "A"c, Date.Now)
+                                    Return True
                                 End If
-                                Return True
+                                EmployeeRec = Nothing
                             End If
                         End If
                     Catch ex As Exception
@@ -483,7 +484,7 @@ Partial Public Class DBManager
                 Dim EmployeeInfo As EmployeeRecord
                 For Each Row As DataRow In oDS.Tables(0).Rows
                     EmployeeInfo = New EmployeeRecord
-                    Dim o As Object = Row("TagId").ToString
+                    Dim o As Object = Row("TagId")
                     If Not IsDBNull(o) Then
                         EmployeeInfo.TagID = CType(o, String)
                     Else : EmployeeInfo.TagID = Nothing
