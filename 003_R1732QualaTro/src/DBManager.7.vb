@@ -19,6 +19,7 @@ Partial Public Class DBManager
         Dim oFileInfo As System.IO.FileInfo = New System.IO.FileInfo("C:/FENROZAImport/Tools.csv")
         Dim sToolID As String
         Dim sToolDesc As String
+        Dim objReader As System.IO.StreamReader = Nothing
 
         Try
             'check to see if file exists
@@ -31,7 +32,7 @@ Partial Public Class DBManager
                 Exit Sub
             End If
 
-            Dim objReader As New System.IO.StreamReader("C:\FENROZAImport\Tools.csv")
+            objReader = New System.IO.StreamReader("C:\FENROZAImport\Tools.csv")
 
             'delete all tool records
             If DeleteAllTools() = False Then
@@ -102,6 +103,10 @@ Partial Public Class DBManager
 
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.Error, "Error in " & (New StackFrame).GetMethod.Name & "().", Utilities.getFullErrorMessage(ex)) 'call the centralized exception handler
+        Finally
+            If objReader IsNot Nothing Then
+                objReader.Dispose()
+            End If
         End Try
 
     End Sub
@@ -112,6 +117,7 @@ Partial Public Class DBManager
     ''' to InsertWorkGroup each time it appears.
     ''' </summary>
     Public Sub ImportWorkGroup()
+        Dim objReader As System.IO.StreamReader = Nothing
         Try
             Dim sCSVRow As String = ""
             Dim values As String() = New String(2) {}
@@ -136,7 +142,7 @@ Partial Public Class DBManager
                 Exit Sub
             End If
 
-            Dim objReader As New System.IO.StreamReader("C:\FENROZAImport\WorkGroup.csv")
+            objReader = New System.IO.StreamReader("C:\FENROZAImport\WorkGroup.csv")
 
             Do While objReader.EndOfStream = False
                 sCSVRow = objReader.ReadLine()
@@ -179,6 +185,10 @@ Partial Public Class DBManager
 
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.Error, "Error in " & (New StackFrame).GetMethod.Name & "().", Utilities.getFullErrorMessage(ex)) 'call the centralized exception handler
+        Finally
+            If objReader IsNot Nothing Then
+                objReader.Dispose()
+            End If
         End Try
     End Sub
 
