@@ -145,6 +145,7 @@ Public Class clsCamera
         ' offers.
         rkey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("CLSID\{D2923B86-15F1-46FF-A19A-DE825F919576}\SupportedExtension\.jpg")
         ext = rkey.GetValue("FormatGUID")
+        rkey.Close()
 
         For Each i As String In item.Formats
             If i = ext Then
