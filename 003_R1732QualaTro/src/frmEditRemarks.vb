@@ -34,8 +34,9 @@ Public Class frmEditRemarks
 
     Private Sub btnRemoveRemark_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRemoveRemark.Click
         Try
-            ' Item(0) throws when nothing is selected; the empty Catch below turns that into a
+            ' Item(0) throws when nothing is selected, so that case returns early as a
             ' silent no-op.
+            If lstRemarks.SelectedItems.Count = 0 Then Exit Sub
             Dim sItem As String = lstRemarks.SelectedItems.Item(0)
 
             If sItem <> "" Then
@@ -47,7 +48,7 @@ Public Class frmEditRemarks
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
