@@ -14,7 +14,7 @@ Public Class frmEditToolRecord
                 txtQuantityCheckedIn.Text = FENROZA_AR.Quantity.ToString
                 chkInspected.Checked = FENROZA_AR.Inspected
                 chkLanyard.Checked = FENROZA_AR.Lanyard
-                ' Dispositions 0 and 3 leave the radios as the designer set them, with rbDispo1
+                ' Disposition 0 leaves the radios as the designer set them, with rbDispo1
                 ' checked.
                 Select Case FENROZA_AR.Disposition
                     Case 0
@@ -23,7 +23,7 @@ Public Class frmEditToolRecord
                     Case 2
                         rbDispo2.Checked = True
                     Case 3
-
+                        rbDispo2.Checked = True
                 End Select
 
                 If Not FENROZA_AR.ToolRec Is Nothing Then
@@ -97,7 +97,9 @@ Public Class frmEditToolRecord
                 txtDescription.Focus()
                 Exit Sub
             End If
-            FENROZA_AR.ToolRec.Description = txtDescription.Text
+            If Not FENROZA_AR.ToolRec Is Nothing Then
+                FENROZA_AR.ToolRec.Description = txtDescription.Text
+            End If
             FENROZA_AR.Remarks = txtRemarks.Text
             FENROZA_AR.Quantity = CInt(txtQuantityCheckedIn.Text)
             FENROZA_AR.Inspected = chkInspected.Checked
