@@ -244,6 +244,8 @@ Public Class ToolJobTests
                                        End Sub
         Dim Groups As Action(Of Form) = Sub(f)
                                             Dim Editor As frmEditWorkGroups = f
+                                            ' Remove with nothing selected does nothing.
+                                            Editor.btnRemoveWorkGroup.PerformClick()
                                             Editor.lstWorkGroups.SelectedItem = WorkGroup
                                             Editor.btnRemoveWorkGroup.PerformClick()
                                             Editor.txtNewWorkGroup.Text = "New " & Id

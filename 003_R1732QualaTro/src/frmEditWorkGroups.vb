@@ -31,7 +31,7 @@ Public Class frmEditWorkGroups
 
     Private Sub btnRemoveWorkGroup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRemoveWorkGroup.Click
         Try
-            If Not lstWorkGroups.SelectedItems(0) Is Nothing Then
+            If lstWorkGroups.SelectedItems.Count > 0 Then
                 Dim wg As String = lstWorkGroups.SelectedItems(0).ToString
 
                 ' Nothing is deleted unless the user answers Yes, and the list is reread only when
