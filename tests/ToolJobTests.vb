@@ -123,6 +123,18 @@ Public Class ToolJobTests
             Assert.Equal({Known, Known, 1, "", False, False, 1, WorkGroup, "Ann"}, Saved(0).ItemArray)
             Assert.Equal({"N" & Id, NewTag, 3, "Boxed " & Id, True, True, 1, WorkGroup, "Ann"}, Saved(1).ItemArray)
             Assert.Equal(2, Main.lvTemplate.Items.Count)
+
+            ' An item with no tag is checked in under a made-up id once the user agrees.
+            Driver.Dialogs.Clear()
+            Driver.Answer(ProgramDriver.Badge(Badge), ProgramDriver.Click("Cancel"), ProgramDriver.Click("Cancel"))
+            Click(Main.btnCheckInTools)
+            Click(Main.btnAddNewItem)
+            Main.txtDescription.Text = "Rag " & Id
+            Main.txtQuantityCheckedIn.Text = "1"
+            Driver.Answer(ProgramDriver.Click("Yes"), ProgramDriver.Click("Cancel"))
+            Click(Main.btnSaveItem)
+            Assert.Equal({"Read Badge", "Read Tool", "Read Tool", "Not RFID Enabled", "Read Tool"}, Driver.Dialogs)
+            Assert.StartsWith("MAN", CStr(Rows("Select ToolId From Tools Where Description = @p0", "Rag " & Id)(0)(0)))
         End Using
     End Sub
 

@@ -334,7 +334,7 @@ Partial Public Class frmMain
                 chkInspected.Checked = FMR_AR.Inspected
 
                 chkLanyard.Checked = FMR_AR.Lanyard
-                ' Unknown and Damaged leave the radio buttons as they were.
+                ' Unknown leaves the radio buttons as they were.
                 Select Case FMR_AR.Disposition
                     Case FENROZAActivity.Dispositions.Unknown
                     Case FENROZAActivity.Dispositions.NormalOperation
@@ -342,6 +342,7 @@ Partial Public Class frmMain
                     Case FENROZAActivity.Dispositions.Quarantined
                         rbDispo2.Checked = True
                     Case FENROZAActivity.Dispositions.Damaged
+                        rbDispo2.Checked = True
                 End Select
 
                 If FMR_AR.Lanyard Then
@@ -394,6 +395,7 @@ Partial Public Class frmMain
 #End Region
 
     Private Sub btnSaveAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveAll.Click
+        Dim KeepCheckInWorker As Boolean = False
         Try
             Dim FMEAR As FENROZAActivityRecord
             btnNextItem.Visible = False
@@ -410,6 +412,7 @@ Partial Public Class frmMain
                         ' One Tomato row blocks the whole save before anything is written.
                         If item.BackColor = Color.Tomato Then
                             MsgBox("Please make sure all the items in the list are green before trying to save")
+                            KeepCheckInWorker = True
                             Exit Sub
                         End If
 
@@ -455,10 +458,11 @@ Partial Public Class frmMain
             MsgBox(Utilities.getFullErrorMessage(ex))
         Finally
             ' Finally also runs after the early Exit Sub for a Tomato row, so the buttons come
-            ' back and CurrentlyCheckingIn is cleared even when nothing was saved.
+            ' back even when nothing was saved; CurrentlyCheckingIn is kept then so the save can
+            ' be tried again.
             btnCheckInTools.Enabled = True
             btnCheckOutTools.Enabled = True
-            CurrentlyCheckingIn = Nothing
+            If Not KeepCheckInWorker Then CurrentlyCheckingIn = Nothing
 
         End Try
     End Sub
@@ -528,7 +532,7 @@ Partial Public Class frmMain
 
         Try
             'Check to make sure we have a tagid we are using to associate an item
-            If lblTagID.Text = "" Then
+            If lblTagID.Text = "" AndAlso CurrentState = AppState.InitializeTags Then
                 MsgBox("Error - When Initializing Tags a Tag ID is required.", MsgBoxStyle.Critical, "Tag Initialization Error")
                 tsslMessage.Text = "Tag ID is required."
                 Exit Sub
@@ -669,6 +673,10 @@ Partial Public Class frmMain
                             tmrLastID.Enabled = True
                             tsslMessage.Text = "Error inserting tag association record"
                         End If
+                    Else
+                        MsgBox("Tool NOT Added", MsgBoxStyle.OkOnly, "Error in Save Item")
+                        tsslMessage.Text = "Error inserting tool record"
+                        Exit Sub
                     End If
                 Else
                     ' An existing tool only blocks initialization; check-in and checkout go on and
