@@ -83,7 +83,7 @@ Public Class ProgramMenuTests
             For Each Report As ToolStripMenuItem In Reports.Concat({Main.ReportDatesMenuItem}).Concat(Reports)
                 Click(Report)
             Next
-            Assert.Equal({"Read Badge", "Items in Zone", "Consumed Items", "Items in Zone", "Items in Zone", "Report Dates", "Items in Zone", "Consumed Items", "Items in Zone", "Items in Zone"}, Driver.Dialogs)
+            Assert.Equal({"Read Badge", "Items in Zone", "Consumed Items", "History Report", "Exception Log", "Report Dates", "Items in Zone", "Consumed Items", "History Report", "Exception Log"}, Driver.Dialogs)
             Assert.Equal({Today, Today.AddDays(1)}, {ProgramDriver.Settings.ReportDateFrom, ProgramDriver.Settings.ReportDateTo})
             ' Each page's rows of this test, by remark: none out of the dates, then the right ones.
             Assert.Equal({"", "", "", "", "kept", "fitted", "kept fitted stray", "stray"}, Pages.Select(Function(p) String.Join(" ", {"kept", "fitted", "stray"}.Where(Function(w) p.Contains(w & " " & Id)))))

@@ -59,6 +59,7 @@ Partial Public Class frmMain
             lcRenderedHTML += "</table></body></html>"
             lcTempFrm = New frmWebBrowser(lcBuildHTML & lcRenderedHTML, "Items in Zone")
             lcTempFrm.ShowDialog()
+            lcTempFrm.Dispose()
         Catch ex As Exception
             MsgBox(Utilities.getFullErrorMessage(ex))
         End Try
@@ -136,8 +137,9 @@ NotAvailable:
                                 "</td><td> " & lcString & "</td></tr>"
             Next
             lcRenderedHTML += "</table></body></html>"
-            lcTempFrm = New frmWebBrowser(lcBuildHTML & lcRenderedHTML, "Items in Zone")
+            lcTempFrm = New frmWebBrowser(lcBuildHTML & lcRenderedHTML, "History Report")
             lcTempFrm.ShowDialog()
+            lcTempFrm.Dispose()
         Catch ex As Exception
             MsgBox(Utilities.getFullErrorMessage(ex))
         End Try
@@ -182,8 +184,9 @@ NotAvailable:
                                 "</td><td> " & System.Net.WebUtility.HtmlEncode(lcRecord.FirstName) & " " & System.Net.WebUtility.HtmlEncode(lcRecord.LastName) & "</td></tr>"
             Next
             lcRenderedHTML += "</table></body></html>"
-            lcTempFrm = New frmWebBrowser(lcBuildHTML & lcRenderedHTML, "Items in Zone")
+            lcTempFrm = New frmWebBrowser(lcBuildHTML & lcRenderedHTML, "Exception Log")
             lcTempFrm.ShowDialog()
+            lcTempFrm.Dispose()
         Catch ex As Exception
             MsgBox(Utilities.getFullErrorMessage(ex))
         End Try
