@@ -57,7 +57,7 @@ Partial Class frmStartUp
         Me.txtIDNumber.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
         Me.txtIDNumber.Size = New System.Drawing.Size(121, 22)
         Me.txtIDNumber.TabIndex = 2
-        Me.txtIDNumber.Text = "123456789"
+        Me.txtIDNumber.Text = ""
         '
         'frmStartUp
         '
