@@ -691,9 +691,7 @@ Partial Public Class S002Comm
                     mError = Rsp.Data(0)(0)
                 End If
             Else
-                ' A reply with no data, or with more than one data block, still returns True and
-                ' leaves Response as it was passed in.
-                sc = True
+                mError = -9
             End If
         End If
 
@@ -1187,9 +1185,9 @@ Partial Public Class S002Comm
         Dim rdSize As Integer
         ' Sized for the whole request. With BlocksToRead 0 it is empty, the loop never runs, and
         ' the call returns True with an empty array.
-        Dim rdData(BlocksToRead * BlockSize - 1) As Byte
+        Dim rdData(CInt(BlocksToRead) * BlockSize - 1) As Byte
 
-        Dim lastBlockNumber As Integer = StartBlock + BlocksToRead - 1
+        Dim lastBlockNumber As Integer = CInt(StartBlock) + BlocksToRead - 1
         ' Example with StartBlock 0, BlocksToRead 10 and BlockSize 4: 7 blocks fit per read, so
         ' batches start at block 0 (7 blocks) and block 7 (3 blocks). They land at byte 0 and byte
         ' 28 of a 40-byte result.
@@ -1227,9 +1225,9 @@ Partial Public Class S002Comm
         'Determine Read Batches
         Dim BlocksPerRead As Integer = (32 \ BlockSize) - 1
         Dim rdSize As Integer
-        Dim rdData(BlocksToRead * BlockSize - 1) As Byte
+        Dim rdData(CInt(BlocksToRead) * BlockSize - 1) As Byte
 
-        Dim lastBlockNumber As Integer = StartBlock + BlocksToRead - 1
+        Dim lastBlockNumber As Integer = CInt(StartBlock) + BlocksToRead - 1
         ' Same batching as the addressed overload, without the UID.
         For curBlock As Integer = StartBlock To lastBlockNumber Step BlocksPerRead
 
@@ -1666,7 +1664,7 @@ Partial Public Class S002Comm
         Rsp = Nothing
 
         ' Exceptions past the connection check are swallowed. The call then returns False, and
-        ' mError keeps whatever value it held at that point.
+        ' mError is set to COMMBUFFEREMPTY.
         Try
             ' The measured time covers sending the frame and waiting for the reply, up to
             ' CMD_RESPONSE_TIME_OUT.
@@ -1714,6 +1712,7 @@ Partial Public Class S002Comm
             ' place.
             mLastCommandTiming = t.ElapsedMilliseconds
         Catch ex As Exception
+            mError = COMMBUFFEREMPTY
         End Try
 
         Return sc
