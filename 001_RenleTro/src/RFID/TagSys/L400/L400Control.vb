@@ -604,6 +604,12 @@ Namespace RFID.TagSys.L400
 			Catch ex As Exception
 
 				bReturn = False
+				If L400 IsNot Nothing Then
+					Try
+						L400.Disconnect()
+					Catch
+					End Try
+				End If
 
 			End Try
 
