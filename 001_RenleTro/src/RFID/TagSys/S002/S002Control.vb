@@ -326,6 +326,12 @@ Namespace RFID.TagSys.S002
                 S002 = Nothing
             Catch ex As Exception
                 bFound = False
+                If S002 IsNot Nothing Then
+                    Try
+                        S002.Disconnect()
+                    Catch
+                    End Try
+                End If
             End Try
             Return bFound
         End Function
