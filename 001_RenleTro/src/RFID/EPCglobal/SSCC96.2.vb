@@ -76,9 +76,10 @@ Namespace RFID.EPCglobal
                 Throw New ArgumentException("Invalid ByteArray Length")
             End If
 
-            ' Reverses the caller's array in place.
-            Array.Reverse(ByteArray)
-            Me.SetFromBitSet(New BitSet(ByteArray))
+            ' Reverses a copy, so the passed array is left as it was.
+            Dim ReversedBytes As Byte() = CType(ByteArray.Clone(), Byte())
+            Array.Reverse(ReversedBytes)
+            Me.SetFromBitSet(New BitSet(ReversedBytes))
         End Sub
 
         Public Overrides ReadOnly Property Header() As Byte
