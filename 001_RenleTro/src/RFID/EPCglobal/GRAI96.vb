@@ -97,13 +97,13 @@ Public Class GRAI96
     End Sub
 
     ''' <summary>
-    ''' Array.Reverse works in place, so the caller's array is left reversed after this constructor
-    ''' runs.
+    ''' A copy is reversed, so the passed array is left as it was.
     ''' </summary>
     Public Sub New(ByVal ByteArray() As Byte)
         If (ByteArray.Length <> Me.NumBytes) Then Throw New ArgumentException("Invalid ByteArray Length")
-        Array.Reverse(ByteArray)
-        Me.SetFromBitSet(New BitSet(ByteArray))
+        Dim ReversedBytes As Byte() = CType(ByteArray.Clone(), Byte())
+        Array.Reverse(ReversedBytes)
+        Me.SetFromBitSet(New BitSet(ReversedBytes))
     End Sub
 
 #Region "Properties"
