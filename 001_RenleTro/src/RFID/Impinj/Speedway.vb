@@ -616,6 +616,8 @@ Namespace RFID.Impinj
                         Select Case Reader.PeekOptParamId
                             Case &H1
                                 MessageFlushBehavior = Reader.ReadOptFixUInt8()
+                            Case Else
+                                Exit Do
                         End Select
                     Loop
 
@@ -735,6 +737,8 @@ Namespace RFID.Impinj
                         Select Case Reader.PeekOptParamId
                             Case &H1 'Tx Power per Antenna
                                 TxPowerPerAntenna = Reader.ReadOptVarUInt8()
+                            Case Else
+                                Exit Do
                         End Select
                     Loop
 
