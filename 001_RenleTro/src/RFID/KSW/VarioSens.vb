@@ -406,7 +406,7 @@ Public Class VarioSens
         Return ParseGeneric(Rsp, ErrorCode)
     End Function
 
-    Public Shared Function ParseSetLogMode(ByVal Rsp As ISO15693Response, Optional ByVal ErrorCode As Byte = 0) As Boolean
+    Public Shared Function ParseSetLogMode(ByVal Rsp As ISO15693Response, Optional ByRef ErrorCode As Byte = 0) As Boolean
         Return ParseGeneric(Rsp, ErrorCode)
     End Function
 
@@ -478,7 +478,7 @@ Public Class VarioSens
         Return RetVal
     End Function
 
-    Public Shared Function ParseGetState(ByVal Rsp As ISO15693Response, ByRef State As TagState, Optional ByVal ErrorCode As Byte = 0) As Boolean
+    Public Shared Function ParseGetState(ByVal Rsp As ISO15693Response, ByRef State As TagState, Optional ByRef ErrorCode As Byte = 0) As Boolean
         Dim RetVal As Boolean
         If Not Rsp.IsError Then
             If Rsp.DataLength = 8 Then
