@@ -342,6 +342,7 @@ Partial Public Class DBManager
     ''' before anything is deleted.
     ''' </summary>
     Public Sub ImportEmployees()
+        Dim fReader As StreamReader = Nothing
         Try
             Dim itemCount As Integer = 0
             Dim fileLine As String = ""
@@ -371,7 +372,7 @@ Partial Public Class DBManager
                 Return
             End If
 
-            Dim fReader As StreamReader = New StreamReader("C:\FENROZAImport\Employees.csv")
+            fReader = New StreamReader("C:\FENROZAImport\Employees.csv")
 
             While Not fReader.EndOfStream
                 fileLine = fReader.ReadLine()
@@ -428,6 +429,10 @@ Partial Public Class DBManager
             fReader.Dispose()
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.ERR_MSG, "Error in " + (New StackFrame).GetMethod.Name + "().", Utilities.getFullErrorMessage(ex))
+        Finally
+            If fReader IsNot Nothing Then
+                fReader.Dispose()
+            End If
         End Try
     End Sub
 
@@ -435,6 +440,7 @@ Partial Public Class DBManager
     ''' Replaces all tag links with the contents of C:\FENROZAImport\TagAssoc.csv.
     ''' </summary>
     Public Sub ImportTagAssoc()
+        Dim fReader As StreamReader = Nothing
         Try
             Dim itemCount As Integer = 0
             Dim fileLine As String = ""
@@ -456,7 +462,7 @@ Partial Public Class DBManager
                 Return
             End If
 
-            Dim fReader As StreamReader = New StreamReader("C:\FENROZAImport\TagAssoc.csv")
+            fReader = New StreamReader("C:\FENROZAImport\TagAssoc.csv")
 
             ' All tag links are deleted before any line is read, so a failure partway leaves only
             ' the rows inserted so far.
@@ -525,6 +531,10 @@ Partial Public Class DBManager
             fReader.Dispose()
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.ERR_MSG, "Error in " + (New StackFrame).GetMethod.Name + "().", Utilities.getFullErrorMessage(ex))
+        Finally
+            If fReader IsNot Nothing Then
+                fReader.Dispose()
+            End If
         End Try
     End Sub
 
