@@ -815,6 +815,7 @@ Partial Public Class frmMain
 
             wbForm = New frmWebBrowser(sTitle1 & sHTML, "Consumed Items")
             wbForm.ShowDialog()
+            wbForm.Dispose()
 
         Catch ex As Exception
             MsgBox(Utilities.getFullErrorMessage(ex))
