@@ -2,7 +2,7 @@ Imports System.IO
 Imports R1732___QualaTro
 
 ''' <summary>frmMain's menu jobs as a user does them: sign in and out, the reports and their dates,
-''' CSV export, import and backup, Clear History and About (issue 8).</summary>
+''' CSV export, import and backup, Clear History and About.</summary>
 Public Class ProgramMenuTests
 
     Private ReadOnly Id As String = Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -3,7 +3,7 @@ Imports System.Drawing
 Imports R1732___QualaTro
 
 ''' <summary>frmMain's tool jobs as a user does them: zones and work groups, check-in, check-out,
-''' tag initialisation and decommissioning, and the editors (issue 8).</summary>
+''' tag initialisation and decommissioning, and the editors.</summary>
 Public Class ToolJobTests
 
     Private ReadOnly Id As String = Guid.NewGuid().ToString("N").Substring(0, 8)
