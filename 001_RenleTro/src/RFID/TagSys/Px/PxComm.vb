@@ -225,7 +225,7 @@ Namespace RFID.TagSys.Px
                     Response = ISO15693Response.TryParse(Rsp.Data(0))
                     B = True
                 Else
-                    mError = &HFFFFFFF7 '(-9)
+                    mError = StatusCodes.UnexpectedReply
                 End If
             End If
 
@@ -1205,8 +1205,8 @@ Namespace RFID.TagSys.Px
 
             ' Cleared first so a caller never reads a response left over from an earlier command.
             Rsp = Nothing
-            ' An exception in here is dropped and the call returns False. mError is set to -1,
-            ' and mLastCommandTiming is not updated.
+            ' An exception in here is dropped and the call returns False. mError is set to
+            ' COMMNOTACTIVE, and mLastCommandTiming is not updated.
             Try
                 Dim s As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
                 DebugPrintPxPayload("Tx", Cmd)
@@ -1219,13 +1219,12 @@ Namespace RFID.TagSys.Px
                             ' the ErrId field. Any other value counts as a mismatched reply and
                             ' fails the call.
                             If CByte(Rsp.ErrId) = Cmd.FrameId Then
-                                mError = 0
+                                mError = StatusCodes.OKAY
                                 B = True
                             Else
-                                ' As an Integer this literal is -9 in two's complement. ErrorMsg
-                                ' has no case for it, so LastStatusMessage shows "Unknown SRAD
-                                ' Error Code: -9".
-                                mError = &HFFFFFFF7 '(-9)
+                                ' ErrorMsg has no case for UnexpectedReply (-9), so
+                                ' LastStatusMessage shows "Unknown SRAD Error Code: -9".
+                                mError = StatusCodes.UnexpectedReply
                             End If
                         Else
                             ' Reader-side error codes pass through CByte, so they land in 0 to
@@ -1233,19 +1232,19 @@ Namespace RFID.TagSys.Px
                             mError = CByte(Rsp.ErrId)
                         End If
                     Else
-                        ' -1 means nothing parsable came back within CMD_RESPONSE_TIME_OUT. -2
-                        ' below means the transmit itself failed. Both map to the same user
-                        ' message.
-                        mError = -1
+                        ' COMMNOTACTIVE means nothing parsable came back within
+                        ' CMD_RESPONSE_TIME_OUT. COMMBUFFEREMPTY below means the transmit itself
+                        ' failed. Both map to the same user message.
+                        mError = StatusCodes.COMMNOTACTIVE
                     End If
                 Else
-                    mError = -2
+                    mError = StatusCodes.COMMBUFFEREMPTY
                 End If
                 s.Stop()
                 ' The timing is recorded only when no exception occurred.
                 mLastCommandTiming = s.ElapsedMilliseconds
             Catch ex As Exception
-                mError = -1
+                mError = StatusCodes.COMMNOTACTIVE
             End Try
 
             Return B

@@ -581,13 +581,13 @@ Partial Public Class S002Comm
         If C240ClearAccessRights Then
             C240ClearAccessRights = C240WriteBlockPage(0, 1, Me.Password2)
             If C240ClearAccessRights = False Then
-                ' &HFB replaces the reader's own code, so LastStatusMessage shows "Clear Access
-                ' Rights Failed!" instead of the underlying cause.
-                mError = &HFB
+                ' ClearAccessRightsFailed replaces the reader's own code, so LastStatusMessage shows
+                ' "Clear Access Rights Failed!" instead of the underlying cause.
+                mError = StatusCodes.ClearAccessRightsFailed
             End If
         Else
-            ' &HFA likewise replaces the reader's code, and it reads as "Login Failed!".
-            mError = &HFA
+            ' LoginFailed likewise replaces the reader's code, and it reads as "Login Failed!".
+            mError = StatusCodes.LoginFailed
         End If
     End Function
 
@@ -691,7 +691,7 @@ Partial Public Class S002Comm
                     mError = Rsp.Data(0)(0)
                 End If
             Else
-                mError = -9
+                mError = StatusCodes.UnexpectedReply
             End If
         End If
 
@@ -1685,13 +1685,13 @@ Partial Public Class S002Comm
                         If CType(Rsp.ErrId, Byte) = Cmd.FrameId Then
                             ' A good reply carries no error and echoes the command's frame id in
                             ' ErrId. Only then does the call count as a success and clear mError.
-                            mError = 0
+                            mError = COMMSUCCESS
                             sc = True
                         Else
                             ' Any other echoed id means the reply belongs to a different command.
-                            ' -9 has no entry in ErrorMsg, so LastStatusMessage shows it as an
-                            ' unknown code.
-                            mError = -9
+                            ' UnexpectedReply (-9) has no entry in ErrorMsg, so LastStatusMessage
+                            ' shows it as an unknown code.
+                            mError = StatusCodes.UnexpectedReply
                         End If
                     Else
                         'Got A S00x Error
