@@ -101,9 +101,7 @@ Public Class GRAI96
     ''' </summary>
     Public Sub New(ByVal ByteArray() As Byte)
         If (ByteArray.Length <> Me.NumBytes) Then Throw New ArgumentException("Invalid ByteArray Length")
-        Dim ReversedBytes As Byte() = CType(ByteArray.Clone(), Byte())
-        Array.Reverse(ReversedBytes)
-        Me.SetFromBitSet(New BitSet(ReversedBytes))
+        Me.SetFromBitSet(New BitSet(ArrayEx.GetInReverse(ByteArray)))
     End Sub
 
 #Region "Properties"

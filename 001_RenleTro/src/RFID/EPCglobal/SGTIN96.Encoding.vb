@@ -87,9 +87,7 @@ Namespace RFID.EPCglobal
                 Throw New ArgumentException("Invalid ByteArray Length")
             End If
             ' Reverses a copy, so the passed array is left as it was.
-            Dim ReversedBytes As Byte() = CType(ByteArray.Clone(), Byte())
-            Array.Reverse(ReversedBytes)
-            Me.SetFromBitSet(New BitSet(ReversedBytes))
+            Me.SetFromBitSet(New BitSet(ArrayEx.GetInReverse(ByteArray)))
         End Sub
 
         Public Overrides ReadOnly Property Header() As Byte
