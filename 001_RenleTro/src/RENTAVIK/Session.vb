@@ -146,11 +146,7 @@ Namespace RENTAVIK
         Public Sub Close()
             If Not mRunning Then Return
             mClosing = True
-            Dim Snapshot As ArrayList
-            SyncLock mChannels.SyncRoot
-                Snapshot = New ArrayList(mChannels.Values)
-            End SyncLock
-            For Each c As Channel In Snapshot
+            For Each c As Channel In ChannelsSnapshot()
                 If Not c.IsClosed Then
                     c.Close()
                 End If
@@ -250,11 +246,7 @@ Namespace RENTAVIK
         Protected Sub Terminate(Reason As String)
             If Not mRunning Then Return
             LogMsg(Me, Nothing, LogLevel.Error, "Session Terminating: {0}", Reason)
-            Dim Snapshot As ArrayList
-            SyncLock mChannels.SyncRoot
-                Snapshot = New ArrayList(mChannels.Values)
-            End SyncLock
-            For Each c As Channel In Snapshot
+            For Each c As Channel In ChannelsSnapshot()
                 c.AbortPendingReply()
                 RaiseEvent ChannelClosed(c)
             Next
@@ -415,11 +407,7 @@ Namespace RENTAVIK
         End Sub
 
         Private Sub ReceiveCloseChannelZero(msg As Message)
-            Dim Snapshot As ArrayList
-            SyncLock mChannels.SyncRoot
-                Snapshot = New ArrayList(mChannels.Values)
-            End SyncLock
-            For Each c As Channel In Snapshot
+            For Each c As Channel In ChannelsSnapshot()
                 RaiseEvent ChannelClosed(c)
             Next
             mChannels.Clear()
@@ -581,6 +569,16 @@ Namespace RENTAVIK
                        "Exception in RENTAVIK.Session.ProcessRxPacket: {0}", ex.Message)
             End Try
         End Sub
+
+        ''' <summary>
+        ''' A copy of the channel table taken under its lock, for loops that other threads could
+        ''' otherwise break by adding or removing channels.
+        ''' </summary>
+        Private Function ChannelsSnapshot() As ArrayList
+            SyncLock mChannels.SyncRoot
+                Return New ArrayList(mChannels.Values)
+            End SyncLock
+        End Function
 
         Private Function FindChannelByNumber(ChanNum As Byte) As Channel
             If ChanNum = 0 Then Return mZeroChannel
