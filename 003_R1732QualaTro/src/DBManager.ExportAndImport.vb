@@ -426,7 +426,6 @@ Partial Public Class DBManager
                 End If
             End While
             frmMain.tsslMessage.Text = "Successfully Imported " & itemCount.ToString & " Employees"
-            fReader.Dispose()
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.ERR_MSG, "Error in " + (New StackFrame).GetMethod.Name + "().", Utilities.getFullErrorMessage(ex))
         Finally
@@ -528,7 +527,6 @@ Partial Public Class DBManager
                 End If
             End While
             frmMain.tsslMessage.Text = "Successfully Imported " & itemCount.ToString & " Tag Associations"
-            fReader.Dispose()
         Catch ex As Exception
             AppLogger.LogMsgUncond(LogLevel.ERR_MSG, "Error in " + (New StackFrame).GetMethod.Name + "().", Utilities.getFullErrorMessage(ex))
         Finally

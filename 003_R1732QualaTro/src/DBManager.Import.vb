@@ -97,7 +97,6 @@ Partial Public Class DBManager
                     End If
                 End If
             Loop
-            objReader.Dispose()
 
             frmMain.tsslMessage.Text = "Successfully Imported " & iCount.ToString & " Tools"
 
@@ -179,7 +178,6 @@ Partial Public Class DBManager
                 End If
             Loop
 
-            objReader.Dispose()
 
             frmMain.tsslMessage.Text = "Successfully Imported " & iCount.ToString & " WorkGroups"
 
