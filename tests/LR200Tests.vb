@@ -99,6 +99,7 @@ Public Class LR200Tests
         Assert.True(Reader.ISO15693GetSystemInformation(ISOMode.Addressed, Uid(1), Info))
         Assert.Equal(Uid(1), Info.UID)
         Assert.Equal({&H12, &H34, 112}, {Info.AFI, Info.DSFID, Info.TotalMemory})
+        Assert.Equal(1024, New LR200Comm.ISOSystemInfo With {.BlockSize = 3, .NumBlocks = 255}.TotalMemory)
     End Sub
 
 End Class

@@ -604,9 +604,9 @@ Public Class LR200Comm
             End Get
         End Property
 
-        Public ReadOnly Property ActualNumBlocks() As Byte
+        Public ReadOnly Property ActualNumBlocks() As Integer
             Get
-                ActualNumBlocks = CByte(Me.NumBlocks + 1)
+                ActualNumBlocks = Me.NumBlocks + 1
             End Get
         End Property
 

@@ -99,17 +99,16 @@ Public Class ISO15693Tag
 
     ''' <summary>
     ''' The stored values are one less than the actual ones. BlockSize 3 means 4-byte blocks,
-    ''' NumBlocks 27 means 28 blocks, and TotalMemory is then 112. A stored 255 has no Byte result,
-    ''' so CByte throws OverflowException.
+    ''' NumBlocks 27 means 28 blocks, and TotalMemory is then 112. A stored 255 means 256 blocks.
     ''' </summary>
     Public ReadOnly Property ActualBlockSize() As Byte
         Get
             Return CByte(mBlockSize + 1)
         End Get
     End Property
-    Public ReadOnly Property ActualNumBlocks() As Byte
+    Public ReadOnly Property ActualNumBlocks() As Integer
         Get
-            Return CByte(mNumBlocks + 1)
+            Return mNumBlocks + 1
         End Get
     End Property
 
