@@ -115,4 +115,11 @@ Public Class S002Tests
         Assert.Equal(New Byte() {&HE, &H28, 0, 0, 0}, Bytes)
     End Sub
 
+    <Fact>
+    Public Sub ANotSecuredFrameIsSentWithNoCrc()
+        Dim Frame As New RenleTro.RFID.TagSys.StxE2Frame(&H6) With {.Adrs = 1, .FrameId = &H28}
+        Frame.SetData(New Byte() {&HAA})
+        Assert.Equal(New Byte() {6, 1, &H28, 1, &HAA}, Frame.GetFrameBytes())
+    End Sub
+
 End Class

@@ -5,7 +5,7 @@ Namespace RFID.TagSys
 ''' <summary>
 ''' A reader frame: header byte giving the frame type, an address byte for STANDARD and NOTSECURED
 ''' only, the frame id, a length byte, the data, and from GetFrameBytes a two-byte CRC in the last
-''' two positions.
+''' two positions, except in a NOTSECURED frame, which carries no CRC.
 ''' </summary>
 Public Class StxE2Frame
 
@@ -314,7 +314,7 @@ Public Class StxE2Frame
                 Next
 
                 ' put ushort value of CRC into 2 bytes, and reversing the 2 bytes...
-                System.BitConverter.GetBytes(CalcCRC(CommandBytes, 1, CommandBytes.Length - 2)).PutInReverse(CommandBytes, CommandBytes.Length - 2)
+                If FrameType = StxE2FrameType.STANDARD Then System.BitConverter.GetBytes(CalcCRC(CommandBytes, 1, CommandBytes.Length - 2)).PutInReverse(CommandBytes, CommandBytes.Length - 2)
 
             Case StxE2FrameType.NOTADDRESSED, StxE2FrameType.FASTMODE
 
