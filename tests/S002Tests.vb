@@ -40,6 +40,9 @@ Public Class S002Tests
             Assert.True(S002.TurnRFOn(False))
             Assert.True(S002.C210ReadTagId(Id210) AndAlso S002.C240ReadTagId(Id240) AndAlso S002.C270UnselectedReadTag(Id270))
             Assert.Equal({UID, UID, UID}, {Id210, Id240, Id270})
+            Dim Blocks As Byte() = Nothing
+            Assert.True(S002.C270SelectedReadBlock(0, 2, 0, Blocks))
+            Assert.Equal(BitConverter.GetBytes(UID), Blocks)
             Assert.True(S002.C240WriteBlockPage(3, 2, &H1122334455667788UL) AndAlso S002.C240ReadBlockPage(3, 2, Page))
             Assert.Equal(&H1122334455667788UL, Page)
             Assert.True(S002.C240ReadBlock(3, Pages))

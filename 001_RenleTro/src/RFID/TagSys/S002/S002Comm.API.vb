@@ -1628,7 +1628,7 @@ Partial Public Class S002Comm
 
     Public Function C270SelectedReadBlock _
         (ByVal FirstBlock As Byte, ByVal NumBlocks As Byte, ByVal TimeSlot As Integer, _
-         ByVal BlockData As Byte()) As Boolean
+         ByRef BlockData As Byte()) As Boolean
 
         Return C270ReadBlock(C270ReadType.SelectedRW, FirstBlock, NumBlocks, 0, 0, TimeSlot, BlockData)
     End Function
