@@ -59,10 +59,15 @@ Public Class RenleTroFormsTests
 
     <Fact>
     Public Sub FormValidatorRefusesEmptyAndOutOfRangeFields()
-        Using name As New TextBox, int As New TextBox, lng As New TextBox, dbl As New TextBox
+        Using name As New TextBox, int As New TextBox, lng As New TextBox, dbl As New TextBox, neg As New TextBox
             Dim validator As New FormValidator
             validator.AddNotBlank(name, "")
             validator.AddInteger(int, "", 1, 100)
+            validator.AddInteger(neg, "", -50, 9)
+            Dim Minus As New KeyPressEventArgs("-"c)
+            GetType(TextBox).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(neg, {Minus})
+            neg.Text = "-5"
+            Assert.False(Minus.Handled OrElse Not validator.IsControlValid(neg))
             validator.AddLong(lng, "", 1, 10000000000L)
             validator.AddDouble(dbl, "", 0.5, 9.5)
             Assert.Same(name, validator.GetFirstInvalidControl())

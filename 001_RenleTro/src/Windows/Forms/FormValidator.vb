@@ -338,9 +338,10 @@ Namespace Windows.Forms
 			End Sub
 
 			Public Overrides Sub OnKeyPress(ByVal Ctrl As System.Windows.Forms.Control, ByVal e As System.Windows.Forms.KeyPressEventArgs)
-				' Control characters such as backspace are let through so editing still works.
-				' Every other non-digit keystroke is swallowed.
-				e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar))
+				' Control characters such as backspace are let through so editing still works, and
+				' a minus sign when the minimum is negative. Every other non-digit keystroke is
+				' swallowed.
+				e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) OrElse (e.KeyChar = "-"c AndAlso mMinValue < 0))
 			End Sub
 
 			Public Overrides Function DoValidation(Ctrl As Control) As Boolean
@@ -350,11 +351,11 @@ Namespace Windows.Forms
 					Return mAllowBlank
 				End If
 				RawText = Ctrl.Text
-				' Only the ASCII digits 0-9 pass here. Char.IsDigit in OnKeyPress also lets
-				' through other Unicode digits, and pasted text skips OnKeyPress entirely, so this
-				' check is the final gate. Text that is only spaces fails here rather than
+				' Only the ASCII digits 0-9, after an optional minus sign, pass here. Char.IsDigit
+				' in OnKeyPress also lets through other Unicode digits, and pasted text skips
+				' OnKeyPress entirely, so this check is the final gate. Text that is only spaces fails here rather than
 				' counting as blank.
-				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+$") Then
+				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^-?[0123456789]+$") Then
 					Return False
 				End If
 				Dim tmp As Integer = CInt(RawText)
@@ -443,7 +444,7 @@ Namespace Windows.Forms
 			End Sub
 
 			Public Overrides Sub OnKeyPress(ByVal Ctrl As System.Windows.Forms.Control, ByVal e As System.Windows.Forms.KeyPressEventArgs)
-				e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar))
+				e.Handled = Not (Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) OrElse (e.KeyChar = "-"c AndAlso mMinValue < 0))
 			End Sub
 
 			Public Overrides Function DoValidation(Ctrl As Control) As Boolean
@@ -452,7 +453,7 @@ Namespace Windows.Forms
 					Return mAllowBlank
 				End If
 				RawText = Ctrl.Text
-				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+$") Then
+				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^-?[0123456789]+$") Then
 					Return False
 				End If
 				Dim tmp As Long = CLng(RawText)
