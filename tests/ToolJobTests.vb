@@ -141,6 +141,8 @@ Public Class ToolJobTests
     <Fact>
     Public Sub CheckOutListsTheOpenRowsMarksATagReadAndAManualOneAndSavesTheirDisposition()
         Dim One As String = AddTool("A", 1), Five As String = AddTool("B", 5), Kept As String = AddTool("C", 1)
+        ' A row with no date out is still listed under its tool.
+        ProgramDriver.Exec("Update FENROZA_Activity Set DateOut = Null Where ToolID = @p0", Kept)
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
             Dim Main As frmMain = Start(Driver)
             Driver.Answer(ProgramDriver.Badge(Badge), ProgramDriver.ToolTag(One))

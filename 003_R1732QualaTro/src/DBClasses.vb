@@ -276,9 +276,9 @@ Public Class FENROZAActivityRecord
     End Sub
     Public Sub New(ByVal oDR As DataRow)
         Try
-            ' Each column is read by name and converted implicitly. The first missing or
-            ' unconvertible column ends the constructor, and the fields after it keep their
-            ' defaults.
+            ' Each column is read by name and converted implicitly; a null date or number keeps
+            ' its default. The first missing or unconvertible column ends the constructor, and
+            ' the fields after it keep their defaults.
             EntryID = oDR("EntryID").ToString()
             CartId = oDR("CartID").ToString()
             Zone = oDR("Zone").ToString()
@@ -286,18 +286,16 @@ Public Class FENROZAActivityRecord
             FirstName = oDR("FirstName").ToString()
             LastName = oDR("LastName").ToString()
             WorkGroup = oDR("WorkGroup").ToString()
-            Timestamp = oDR("TimeStamp").ToString()
+            If Not oDR.IsNull("TimeStamp") Then Timestamp = oDR("TimeStamp").ToString()
             ToolId = oDR("ToolID").ToString()
             TagID = oDR("TagID").ToString()
             Remarks = oDR("Remarks").ToString()
             Inspected = anythingToBoolean(oDR("Inspected"))
             Lanyard = anythingToBoolean(oDR("Lanyard"))
-            ' Assigned without ToString, so a null Quantity throws here and skips every later
-            ' field.
-            Quantity = oDR("Quantity")
-            Disposition = oDR("Disposition").ToString()
-            DateIN = oDR("DateIN").ToString()
-            DateOut = oDR("DateOUT").ToString()
+            If Not oDR.IsNull("Quantity") Then Quantity = oDR("Quantity")
+            If Not oDR.IsNull("Disposition") Then Disposition = oDR("Disposition").ToString()
+            If Not oDR.IsNull("DateIN") Then DateIN = oDR("DateIN").ToString()
+            If Not oDR.IsNull("DateOUT") Then DateOut = oDR("DateOUT").ToString()
             ' These lookups run only after every column has been read, and they use the ToolId
             ' taken from the row.
             Photos = DBMgr.GetPhotosForTool(ToolId)
