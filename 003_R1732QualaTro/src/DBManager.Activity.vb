@@ -182,7 +182,7 @@ Partial Public Class DBManager
         Return "'" & DateVal.ToString(DateFmt) & "'"
     End Function
 
-    Public Function QDateToInsertValue(ByVal DateVal As DateTime, Optional ByVal DateFmt As String = "MM/dd/yyy hh:mm:ss") As String
+    Public Function QDateToInsertValue(ByVal DateVal As DateTime, Optional ByVal DateFmt As String = "MM/dd/yyy HH:mm:ss") As String
         '' Convert the Date to a string to be inserted 
 
         If IsDBNull(DateVal) Then DateVal = "1/1/1900"
