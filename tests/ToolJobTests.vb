@@ -279,6 +279,8 @@ Public Class ToolJobTests
             Assert.Equal(0, Rows("Select * From WorkGroups Where WorkGroup = @p0", WorkGroup).Count)
             Assert.Equal({"New " & Id, "All Work Groups"}, Main.tcMain.TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
             Assert.Contains("New " & Id, AllRemarks)
+            ' Saving the list as it stands tells its success.
+            Assert.True(DBMgr.SaveToolDescriptions(Rows("Select ToolDescription From ToolDescriptionList").Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToList()))
         End Using
     End Sub
 

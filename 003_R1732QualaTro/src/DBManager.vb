@@ -190,11 +190,11 @@ Partial Class DBManager
                 End Try
 
             Next
-            ' Failure is reported only by the thrown exception. The function never assigns its
-            ' Boolean result.
+            ' Failure is reported by the thrown exception; success returns True.
             If ErrorCount > 0 Then
                 Throw New Exception("There were " & ErrorCount.ToString & " errors adding Tool Descriptions")
             End If
+            Return True
         Catch ex As Exception
             ' New StackFrame().GetMethod() names the enclosing method, so the log and the wrapped
             ' exception both carry the method name.
