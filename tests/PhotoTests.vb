@@ -96,6 +96,26 @@ Public Class PhotoTests
     End Sub
 
     <Fact>
+    Public Sub TakePictureForAListedItemWithNoToolRecordSavesTheCapture()
+        ' Checked in to the zone for a tool that the Tools table no longer holds.
+        ProgramDriver.Exec("Insert Into FENROZA_Activity (ActionCode, Zone, WorkGroup, ToolID, TagID, Disposition, Quantity, TimeStamp, DateIN, DateOut) " &
+                           "Values ('I', @p0, 'Welders', @p1, @p1, 1, 1, @p2, @p2, '1900-01-01')", Id, "N" & Id, Now)
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Id), ProgramDriver.Badge(Id), ProgramDriver.Click("Cancel"))
+            Dim Main As frmMain = Driver.Start()
+            Main.tcMain.SelectedIndex = 0
+            Main.btnCheckOutTools.PerformClick()
+            ProgramDriver.Pump()
+            Main.lvCheckInOut.Items(0).Selected = True
+            ProgramDriver.Pump()
+            Main.btnTakePicture.PerformClick()
+            ProgramDriver.Pump()
+            Assert.Equal("No Tool ID", Main.lvCheckInOut.Items(0).Text)
+            Assert.True(File.Exists(Path.Combine(ProgramDriver.Settings.PhotoStorageLocation.TrimEnd("\"c), "Photo.jpg")))
+            Assert.Equal({"Read Badge", "Read Badge", "Read Tool"}, Driver.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub StoredPhotosShowWhenTheToolIsReadAgainAndCanBeBrowsedEnlargedAndDeleted()
         ' Without a camera, as a fresh start with UseCamera off has it.
         ProgramDriver.Settings.UseCamera = False

@@ -132,8 +132,9 @@ Partial Public Class frmMain
             ''Looks like we have a tag to which  this picture can be assigned.
             'Assign it a name as toolid_number.jpg            
             q = 1
-            ' Files are named <ToolId>_<n>.jpg in the photo folder.
-            tn = far.ToolRec.ToolId
+            ' Files are named <ToolId>_<n>.jpg in the photo folder. With no tool record the photo is
+            ' filed under the tag id.
+            If far.ToolRec IsNot Nothing Then tn = far.ToolRec.ToolId Else tn = lblTagID.Text
             PictureName = sPath & tn & "_" & q.ToString & ".jpg"
 
             ' Finds the first unused suffix. If ToolA_1.jpg and ToolA_2.jpg exist, the loop ends
@@ -165,7 +166,7 @@ Partial Public Class frmMain
                     DBMgr.InsertPhotoForTool(lblTagID.Text, "")
                 End If
 
-                far.Photos = DBMgr.GetPhotosForTool(far.ToolRec.ToolId)
+                far.Photos = DBMgr.GetPhotosForTool(tn)
 
                 If Not far.Photos Is Nothing Then
                     ' Singular and plural label: 1 gives "1 Photo", 3 gives "3 Photos".
