@@ -23,8 +23,13 @@ Public Class PhotoTests
     Private Function ReadTool(ByVal Driver As ProgramDriver) As frmMain
         Driver.Answer(ProgramDriver.Badge(Id), ProgramDriver.Badge(Id), ProgramDriver.ToolTag(Id))
         Dim Main As frmMain = Driver.Start()
+        Return SelectFirstRow(Main, Main.btnCheckInTools)
+    End Function
+
+    ''' <summary>Opens the check-in or check-out list with its button and selects the first row.</summary>
+    Private Shared Function SelectFirstRow(ByVal Main As frmMain, ByVal Button As Button) As frmMain
         Main.tcMain.SelectedIndex = 0
-        Main.btnCheckInTools.PerformClick()
+        Button.PerformClick()
         ProgramDriver.Pump()
         Main.lvCheckInOut.Items(0).Selected = True
         ProgramDriver.Pump()
@@ -102,11 +107,7 @@ Public Class PhotoTests
                            "Values ('I', @p0, 'Welders', @p1, @p1, 1, 1, @p2, @p2, '1900-01-01')", Id, "N" & Id, Now)
         Using Driver As New ProgramDriver(ProgramDriver.Badge(Id), ProgramDriver.Badge(Id), ProgramDriver.Click("Cancel"))
             Dim Main As frmMain = Driver.Start()
-            Main.tcMain.SelectedIndex = 0
-            Main.btnCheckOutTools.PerformClick()
-            ProgramDriver.Pump()
-            Main.lvCheckInOut.Items(0).Selected = True
-            ProgramDriver.Pump()
+            SelectFirstRow(Main, Main.btnCheckOutTools)
             Main.btnTakePicture.PerformClick()
             ProgramDriver.Pump()
             Assert.Equal("No Tool ID", Main.lvCheckInOut.Items(0).Text)

@@ -353,8 +353,8 @@ Namespace Windows.Forms
 				RawText = Ctrl.Text
 				' Only the ASCII digits 0-9, after an optional minus sign, pass here. Char.IsDigit
 				' in OnKeyPress also lets through other Unicode digits, and pasted text skips
-				' OnKeyPress entirely, so this check is the final gate. Text that is only spaces fails here rather than
-				' counting as blank.
+				' OnKeyPress entirely, so this check is the final gate. Text that is only spaces
+				' fails here rather than counting as blank.
 				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^-?[0123456789]+$") Then
 					Return False
 				End If
