@@ -49,6 +49,17 @@ Public Class DataAccessTests
     End Sub
 
     <Fact>
+    Public Sub DataAccessKeepingItsConnectionOpenRunsEveryCallOnIt()
+        Dim Db As New DataAccess(DataAccess.enumDBType.ODBC, OdbcConnectionString, True)
+        Try
+            Assert.Single(Enumerable.Range(0, 3).Select(Function(i) Db.executeScalar("SELECT pg_backend_pid()")).Distinct().ToArray())
+        Finally
+            ' The flag is shared by every instance: it is set back for the other tests.
+            Dim Reset As New DataAccess(DataAccess.enumDBType.ODBC, OdbcConnectionString, False)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OdbcManagerRunsEscapedStatements()
         Dim Db As New OdbcDb()
         Db.OpenDatabase(OdbcConnectionString)

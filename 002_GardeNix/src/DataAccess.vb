@@ -32,8 +32,8 @@ Public Class DataAccess
     Public Shared CommandTimeout As Integer = 30
     ''' <summary>
     ''' This is Shared, so the four-argument constructor changes it for every instance in the
-    ''' process. While it is True the Close helpers do nothing, and each per-call connection stays
-    ''' open and undisposed.
+    ''' process. While it is True the Close helpers do nothing, and an instance that holds its own
+    ''' connection runs every call on it (UseKept).
     ''' </summary>
     Private Shared KeepConnectionOpen As Boolean = False
 
@@ -72,6 +72,17 @@ Public Class DataAccess
 
     End Sub
 
+    ''' <summary>
+    ''' True while KeepConnectionOpen is set and this instance holds its own connection (the
+    ''' four-argument constructor makes it), which is opened here when it is not; the call then
+    ''' runs on it instead of on a connection of its own that would never be closed.
+    ''' </summary>
+    Private Function UseKept(ByVal Conn As Object) As Boolean
+        If Not KeepConnectionOpen OrElse Conn Is Nothing Then Return False
+        If Conn.State <> ConnectionState.Open Then Conn.Open()
+        Return True
+    End Function
+
 #Region "ExecuteQuery"
 
     Public Function ExecuteQuery(ByVal SqlStatement As String) As DataSet
@@ -87,13 +98,13 @@ Public Class DataAccess
             DS = New DataSet
             Select Case DataBaseType
                 Case enumDBType.ODBC
-                    DS = _executeODBCQuery(ConnectionString, SqlStatement, DSName)
+                    If UseKept(_ODBCConn) Then DS = _executeODBCQuery(_ODBCConn, SqlStatement, DSName) Else DS = _executeODBCQuery(ConnectionString, SqlStatement, DSName)
                     Exit Select
                 Case enumDBType.SqlServer
-                    DS = _executeSQLQuery(ConnectionString, SqlStatement, DSName)
+                    If UseKept(_SQLConn) Then DS = _executeSQLQuery(_SQLConn, SqlStatement, DSName) Else DS = _executeSQLQuery(ConnectionString, SqlStatement, DSName)
                     Exit Select
                 Case enumDBType.SQLServerCE
-                    DS = _executeSQLCEQuery(ConnectionString, SqlStatement, DSName)
+                    If UseKept(_SQLCEConn) Then DS = _executeSQLCEQuery(_SQLCEConn, SqlStatement, DSName) Else DS = _executeSQLCEQuery(ConnectionString, SqlStatement, DSName)
                     Exit Select
             End Select
         Catch ex As Exception
@@ -134,13 +145,13 @@ Public Class DataAccess
             ' An unrecognised DataBaseType value matches no Case and returns 0.
             Select Case DataBaseType
                 Case enumDBType.ODBC
-                    result = _ExecuteODBCNonQuery(ConnectionString, SqlStatement)
+                    If UseKept(_ODBCConn) Then result = _ExecuteODBCNonQuery(_ODBCConn, SqlStatement) Else result = _ExecuteODBCNonQuery(ConnectionString, SqlStatement)
                     Exit Select
                 Case enumDBType.SqlServer
-                    result = _executeSQLNonQuery(ConnectionString, SqlStatement)
+                    If UseKept(_SQLConn) Then result = _executeSQLNonQuery(_SQLConn, SqlStatement) Else result = _executeSQLNonQuery(ConnectionString, SqlStatement)
                     Exit Select
                 Case enumDBType.SQLServerCE
-                    result = _executeSQLCENonQuery(ConnectionString, SqlStatement)
+                    If UseKept(_SQLCEConn) Then result = _executeSQLCENonQuery(_SQLCEConn, SqlStatement) Else result = _executeSQLCENonQuery(ConnectionString, SqlStatement)
                     Exit Select
             End Select
         Catch ex As Exception
@@ -177,7 +188,7 @@ Public Class DataAccess
                 Case enumDBType.ODBC
                     Exit Select
                 Case enumDBType.SqlServer
-                    DS = _executeSQLSP(ConnectionString, spName, DSName, Args)
+                    If UseKept(_SQLConn) Then DS = _executeSQLSP(_SQLConn, spName, DSName, Args) Else DS = _executeSQLSP(ConnectionString, spName, DSName, Args)
                     Exit Select
                 Case enumDBType.SQLServerCE
                     Exit Select
@@ -214,7 +225,7 @@ Public Class DataAccess
                 Case enumDBType.ODBC
                     Exit Select
                 Case enumDBType.SqlServer
-                    result = _executeSQLSPNonQuery(ConnectionString, spName, arguments)
+                    If UseKept(_SQLConn) Then result = _executeSQLSPNonQuery(_SQLConn, spName, arguments) Else result = _executeSQLSPNonQuery(ConnectionString, spName, arguments)
                     Exit Select
                 Case enumDBType.SQLServerCE
                     Exit Select
@@ -242,13 +253,13 @@ Public Class DataAccess
 
             Select Case DataBaseType
                 Case enumDBType.ODBC
-                    result = _executeODBCScalar(ConnectionString, sqlStatement)
+                    If UseKept(_ODBCConn) Then result = _executeODBCScalar(_ODBCConn, sqlStatement) Else result = _executeODBCScalar(ConnectionString, sqlStatement)
                     Exit Select
                 Case enumDBType.SqlServer
-                    result = _executeSQLScalar(ConnectionString, sqlStatement)
+                    If UseKept(_SQLConn) Then result = _executeSQLScalar(_SQLConn, sqlStatement) Else result = _executeSQLScalar(ConnectionString, sqlStatement)
                     Exit Select
                 Case enumDBType.SQLServerCE
-                    result = _executeSQLCEScalar(ConnectionString, sqlStatement)
+                    If UseKept(_SQLCEConn) Then result = _executeSQLCEScalar(_SQLCEConn, sqlStatement) Else result = _executeSQLCEScalar(ConnectionString, sqlStatement)
                     Exit Select
             End Select
         Catch ex As Exception
