@@ -93,6 +93,24 @@ Public Class L400Tests
     End Sub
 
     <Fact>
+    Public Sub L400ControlScansAgainWhenTheLostReaderIsBack()
+        Dim Address As String = "127.5." & New Random().Next(1, 255) & "." & New Random().Next(1, 255)
+        Dim Control As New L400Control With {.IPAddress = Address}, Seen As New AutoResetEvent(False)
+        AddHandler Control.RFIDTagsRead, Sub(s, Tags) If Tags.Count > 0 Then Seen.Set()
+        Dim First As New L400Device(Address, 4000)
+        Control.Start()
+        Control.AutoScanning = True
+        First.GiveTag(Id)
+        Assert.True(Seen.WaitOne(10000))
+        First.Stop()
+        Using Second As New L400Device(Address, 4000)
+            Second.GiveTag(Id)
+            Assert.True(Seen.WaitOne(15000))
+        End Using
+        Control.ShutdownWithWait(5000)
+    End Sub
+
+    <Fact>
     Public Sub L400ControlWithUseUSBKeepsTheReaderOfTheFirstSerialPortThatAnswers()
         ' Mono's SerialPort.GetPortNames lists /dev/ttyUSB* links; the second link, a line with no reader, is tried after the first.
         Dim N As Integer = New Random().Next(1000, 9000)

@@ -528,6 +528,12 @@ Namespace RFID.TagSys.L400
 			If Initialized Then
 				mIsConnected = True
 				RaiseEvent StatusChange(Me, ReaderTask.Idle)
+				' The reader was stopped with RF off above, so auto scanning that ran before a lost
+				' connection is started again.
+				If mAutoScanning Then
+					mAutoScanning = False
+					mCommandQueue.Enqueue(ControlCommands.AutoScanStart)
+				End If
 			Else
 				' A negative status code shuts the control down. Any other failure leaves
 				' mIsConnected False, so ThreadMain retries on a later pass.
