@@ -85,6 +85,19 @@ Public Class CommunicationsTests
     End Sub
 
     <Fact>
+    Public Sub EthernetConnectionThatThePeerClosesIsNoLongerConnected()
+        Dim Server As New TcpListener(IPAddress.Loopback, 0), Lost As New ManualResetEvent(False)
+        Server.Start()
+        Dim Link As New EthernetConnection()
+        AddHandler Link.ConnectionStatusChanged, Sub(s, IsConnected) If Not IsConnected Then Lost.Set()
+        Assert.True(Link.Connect("127.0.0.1", CType(Server.LocalEndpoint, IPEndPoint).Port))
+        Server.AcceptTcpClient().Close()
+        Assert.True(Lost.WaitOne(5000))
+        Assert.False(Link.IsConnected)
+        Server.Stop()
+    End Sub
+
+    <Fact>
     Public Sub SerialConnectionSendsAndReceivesOnAPty()
         Using Pty As New SocatPty()
             Dim Link As New SerialConnection()

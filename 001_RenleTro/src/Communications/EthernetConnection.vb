@@ -111,13 +111,16 @@ Public Class EthernetConnection
                     Dim SocketError As SocketError
                     Count = mSocket.EndReceive(ar, SocketError)
                     ' A zero count means the peer closed the connection. In that case, or on an
-                    ' error, no further read is started and the chain ends.
+                    ' error, no further read is started: the socket is closed and the loss raised.
                     If Count > 0 And SocketError = System.Net.Sockets.SocketError.Success Then
                         OnDataRx(SO.Buffer, Count)
                         ' A fresh buffer for every read means arrays already passed to DataRx
                         ' handlers are not overwritten by later data.
                         SO.Buffer = New Byte(StateObject.BUFFER_SIZE) {}
                         mSocket.BeginReceive(SO.Buffer, 0, StateObject.BUFFER_SIZE, SocketFlags.None, AddressOf mSocket_ReceiveAsyncCallback, SO)
+                    Else
+                        mSocket.Close()
+                        OnConnectionStatusChanged(False)
                     End If
                 End If
             End If
