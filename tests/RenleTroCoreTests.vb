@@ -154,6 +154,31 @@ Public Class RentavikTests
         Server.Stop()
     End Sub
 
+    <Fact>
+    Public Sub AStartThatThePeerRefusesMakesNoChannel()
+        Dim Port As Integer = FreePort()
+        Dim Peer As New TcpListener(IPAddress.Loopback, Port)
+        Peer.Start()
+        Dim Refuse As Tasks.Task = Tasks.Task.Run(Sub()
+                                          Using Link As TcpClient = Peer.AcceptTcpClient(), Stream As NetworkStream = Link.GetStream()
+                                              Dim Send = Sub(Frame As String) Stream.Write(Text.Encoding.ASCII.GetBytes(Frame), 0, Frame.Length)
+                                              Send("[RPY:0:0:11]" & vbCrLf & "<greeting/>")
+                                              Dim Got As String = "", Buffer(255) As Byte
+                                              Do Until Got.Contains("<start")
+                                                  Got &= Text.Encoding.ASCII.GetString(Buffer, 0, Stream.Read(Buffer, 0, Buffer.Length))
+                                              Loop
+                                              Dim Refusal As String = "<error code='501'>busy</error>"
+                                              Send("[RPY:0:" & Text.RegularExpressions.Regex.Match(Got, "\[MSG:0:(\d+):").Groups(1).Value & ":" & Refusal.Length & "]" & vbCrLf & Refusal)
+                                              Thread.Sleep(500)
+                                          End Using
+                                      End Sub)
+        Dim Client As Session = Session.CreateInitiator("127.0.0.1", Port)
+        Client.Start()
+        Assert.Null(Client.StartChannel())
+        Refuse.Wait()
+        Peer.Stop()
+    End Sub
+
     Friend Shared Function FreePort() As Integer
         Dim Probe As New TcpListener(IPAddress.Loopback, 0)
         Probe.Start()

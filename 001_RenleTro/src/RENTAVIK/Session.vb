@@ -379,7 +379,10 @@ Namespace RENTAVIK
             mZeroChannel.SendMSG(payload, reply)
             If Not reply.WaitForReply(10000) Then
                 LogMsg(Me, mZeroChannel, LogLevel.Error, "Timeout waiting for reply to 'start' message")
+                Return Nothing
             End If
+            ' The peer refuses the start with an ERR or an <error> reply; no channel is made then.
+            If reply.Type = MessageType.ERR OrElse reply.Payload.StartsWith("<error") Then Return Nothing
             Dim chan As New Channel(Me, ChanNum)
             mChannels.Add(chan.Number, chan)
             RaiseEvent ChannelStarted(chan)
