@@ -42,8 +42,11 @@ Public Class WJRTests
     <Fact>
     Public Sub ConnectOverSerialAndEthernetReadsTheReadersIdentity()
         Using Pty As New SocatPty("TCP:127.0.0.1:" & Port)
-            Comm.Connect(Pty.PortName)
+            Comm.Connect(Pty.PortName, 19200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None)
             Assert.True(Comm.IsConnected)
+            ' The line is opened at the speed asked for.
+            Dim Stty As Process = Process.Start(New ProcessStartInfo("stty", "-F " & Pty.PortName & " speed") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.Equal("19200", Stty.StandardOutput.ReadToEnd().Trim())
             Assert.Equal("WJR7000 ", Comm.DeviceModelNumber)
             Assert.Equal("2009/04/01", Comm.ManufactureDate)
             Assert.Equal("02.05", Comm.FirmwareVersion)

@@ -303,7 +303,7 @@ Namespace RFID.TriQuint
         Public Sub Connect()
 
             'connect and open com port
-            mWJR.ConnectSerial(mPortName, 57600, Parity.None, 8, StopBits.One)
+            mWJR.ConnectSerial(mPortName, mBaudRate, mParity, mDataBits, mStopBits)
 
 
             If mWJR.IsConnected Then
