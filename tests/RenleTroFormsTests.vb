@@ -78,6 +78,14 @@ Public Class RenleTroFormsTests
             int.Text = "100" : lng.Text = "10000000000" : dbl.Text = (2.5).ToString
             Assert.True(validator.AllControlsAreValid())
             Assert.NotEqual(FormValidator.InvalidBackColor, dbl.BackColor)
+            ' Numbers past the type's limit are invalid: a combo box's text has no length limit, and
+            ' a UInteger maximum of ten digits lets more than 4294967295 be typed.
+            Using cbo As New ComboBox, uint As New TextBox
+                validator.AddInteger(cbo, "", 1, 100)
+                validator.AddUInteger(uint, "", 1, 4000000000UI)
+                cbo.Text = "99999999999" : uint.Text = "9999999999"
+                Assert.False(validator.IsControlValid(cbo) OrElse validator.IsControlValid(uint))
+            End Using
         End Using
     End Sub
 

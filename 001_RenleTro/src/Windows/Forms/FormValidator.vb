@@ -358,7 +358,8 @@ Namespace Windows.Forms
 				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^-?[0123456789]+$") Then
 					Return False
 				End If
-				Dim tmp As Integer = CInt(RawText)
+				Dim tmp As Integer
+				If Not Integer.TryParse(RawText, tmp) Then Return False
 				If mMinValue <= tmp AndAlso tmp <= mMaxValue Then
 					Return True
 				End If
@@ -408,7 +409,8 @@ Namespace Windows.Forms
 				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+$") Then
 					Return False
 				End If
-				Dim tmp As UInt32 = CUInt(RawText)
+				Dim tmp As UInt32
+				If Not UInt32.TryParse(RawText, tmp) Then Return False
 				If mMinValue <= tmp AndAlso tmp <= mMaxValue Then
 					Return True
 				End If
@@ -456,7 +458,8 @@ Namespace Windows.Forms
 				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^-?[0123456789]+$") Then
 					Return False
 				End If
-				Dim tmp As Long = CLng(RawText)
+				Dim tmp As Long
+				If Not Long.TryParse(RawText, tmp) Then Return False
 				If mMinValue <= tmp AndAlso tmp <= mMaxValue Then
 					Return True
 				End If
@@ -504,7 +507,8 @@ Namespace Windows.Forms
 				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+$") Then
 					Return False
 				End If
-				Dim tmp As UInt64 = CULng(RawText)
+				Dim tmp As UInt64
+				If Not UInt64.TryParse(RawText, tmp) Then Return False
 				If mMinValue <= tmp AndAlso tmp <= mMaxValue Then
 					Return True
 				End If
@@ -554,7 +558,8 @@ Namespace Windows.Forms
 				If Not Text.RegularExpressions.Regex.IsMatch(RawText, "^[0123456789]+(" & Text.RegularExpressions.Regex.Escape(DecimalSeparator) & "[0123456789]+)?$") Then
 					Return False
 				End If
-				Dim tmp As Double = CDbl(RawText)
+				Dim tmp As Double
+				If Not Double.TryParse(RawText, tmp) Then Return False
 				If mMinValue <= tmp AndAlso tmp <= mMaxValue Then
 					Return True
 				End If
