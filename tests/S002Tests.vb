@@ -116,6 +116,10 @@ Public Class S002Tests
         Dim Bytes As Byte() = {&HE, &H28, &HFF, 2, &HAA, &HBB, 1, &HCC, &HFF, 0, 0, &HE, &H28, 0, 0, 0}
         Assert.NotNull(RenleTro.RFID.TagSys.StxE2Frame.Parse(Bytes))
         Assert.Equal(New Byte() {&HE, &H28, 0, 0, 0}, Bytes)
+        ' Parts of more than 255 bytes in all fail to parse: the bytes are dropped, not kept to fail again.
+        Bytes = New Byte() {&HE, &H28, &HFF, 200}.Concat(New Byte(199) {}).Concat({100}).Concat(New Byte(99) {}).Concat({&HFF, 0, 0}).ToArray()
+        Assert.Null(RenleTro.RFID.TagSys.StxE2Frame.TryParse(Bytes))
+        Assert.Empty(Bytes)
     End Sub
 
     <Fact>

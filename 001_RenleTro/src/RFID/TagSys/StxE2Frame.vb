@@ -438,9 +438,8 @@ Public Class StxE2Frame
 #Region "FUNCTIONS..."
 
     ''' <summary>
-    ''' Any exception from Parse gives Nothing. Bytes is only reassigned just before Parse returns,
-    ''' so after an exception the buffer is unchanged and the same bytes are tried again with the
-    ''' next read.
+    ''' Any exception from Parse gives Nothing and empties Bytes, as an unknown header does, since
+    ''' the same bytes would fail again with every later read.
     ''' </summary>
     Public Shared Function TryParse(ByRef Bytes() As Byte) As StxE2Frame
 
@@ -449,6 +448,8 @@ Public Class StxE2Frame
             Return Parse(Bytes)
 
         Catch ex As Exception
+
+            Bytes = New Byte(-1) {}
 
         End Try
 
