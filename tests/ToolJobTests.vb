@@ -228,6 +228,17 @@ Public Class ToolJobTests
     End Sub
 
     <Fact>
+    Public Sub AToolWithANullDateIsLookedUpWithTheColumnsAfterIt()
+        Dim Tool As String = AddTool("L")
+        ProgramDriver.Exec("Update Tools Set LastCalDate = NULL, UTCNumber = 'U-1' Where ToolId = @p0", Tool)
+        Using Driver As New ProgramDriver(ProgramDriver.Badge(Badge))
+            Start(Driver)
+            Dim Found As ToolRecord = DBMgr.LookUpToolByTagID(Tool)
+            Assert.Equal({"U-1", "S-1"}, {Found.UTCNumber, Found.SAMMId})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheListEditorsAddAndDeleteToolDescriptionsRemarksZonesAndWorkGroups()
         ProgramDriver.Exec("Insert Into ToolDescriptionList (ToolDescription) Values (@p0)", "Old " & Id)
         ProgramDriver.Exec("Insert Into Remarks (RemarkText) Values (@p0)", "Old " & Id)

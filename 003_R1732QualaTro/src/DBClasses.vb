@@ -59,13 +59,12 @@ Public Class ToolRecord
                     Case "CATID" : Me.CatID = oDR(oCol.ColumnName).ToString & ""
                     Case "MFRNAME" : Me.MFRName = oDR(oCol.ColumnName).ToString & ""
                     Case "MFRPART" : Me.MFRPart = oDR(oCol.ColumnName).ToString & ""
-                    ' The text is converted to Date with the current culture. A null column gives
-                    ' an empty string, which throws, and the columns after it in the loop are then
-                    ' left unset.
-                    Case "LASTCALDATE" : Me.LastCalDate = oDR(oCol.ColumnName).ToString & ""
-                    Case "CALDUEDATE" : Me.CalDueDate = oDR(oCol.ColumnName).ToString & ""
-                    Case "INSERVICEDATE" : Me.InServiceDate = oDR(oCol.ColumnName).ToString & ""
-                    Case "OUTSERVICEDATE" : Me.OutServiceDate = oDR(oCol.ColumnName).ToString & ""
+                    ' The text is converted to Date with the current culture. A null column keeps
+                    ' the field's default.
+                    Case "LASTCALDATE" : If Not oDR.IsNull(oCol) Then Me.LastCalDate = oDR(oCol.ColumnName).ToString & ""
+                    Case "CALDUEDATE" : If Not oDR.IsNull(oCol) Then Me.CalDueDate = oDR(oCol.ColumnName).ToString & ""
+                    Case "INSERVICEDATE" : If Not oDR.IsNull(oCol) Then Me.InServiceDate = oDR(oCol.ColumnName).ToString & ""
+                    Case "OUTSERVICEDATE" : If Not oDR.IsNull(oCol) Then Me.OutServiceDate = oDR(oCol.ColumnName).ToString & ""
                     Case "MAXCOMRATING" : Me.MaxComRating = oDR(oCol.ColumnName).ToString & ""
                     Case "MAXCOMCATEGORY" : Me.MaxComCategory = oDR(oCol.ColumnName).ToString & ""
                     Case "SAMM_ID" : Me.SAMMId = oDR(oCol.ColumnName).ToString & ""
