@@ -135,9 +135,9 @@ Public Class ProgramMenuTests
 
     <Fact>
     Public Sub BackUpWritesACsvFileOfEveryTableWithItsRows()
-        Activity("I", 1, "kept", New Date(1900, 1, 1))
+        Activity("I", 1, "kept ""1""", New Date(1900, 1, 1))
         ProgramDriver.Exec("Insert Into PhotoInfo (ToolID, PhotoLocation, FileName) Values (@p0, 'photos/', @p1)", Tool, Id & ".jpg")
-        ProgramDriver.Exec("Insert Into Remarks (RemarkText) Values (@p0)", "Remark " & Id)
+        ProgramDriver.Exec("Insert Into Remarks (RemarkText) Values (@p0)", "Remark """ & Id & """")
         ProgramDriver.Exec("Insert Into TagAssocHistory (TagId, AssetType, AssetId, ActionCode, Timestamp) Values (@p0, 'T', @p1, 'A', @p2)", "G" & Id, Tool, Today.AddHours(13.5))
         ProgramDriver.Exec("Insert Into ToolDescriptionList (ToolDescription) Values (@p0)", "Wrench " & Id)
         ProgramDriver.Exec("Insert Into ToolStatus (ToolID, TimeStamp, CurrentStatus, EmployeeID, CurrentZone, CurrentWorkGroup, Quantity) Values (@p0, @p1, 'I', @p2, @p3, 'Welders', 1)", Tool, Now, Badge, Zone)
@@ -149,6 +149,8 @@ Public Class ProgramMenuTests
                 Assert.True(Count(Table) = Lines.Length, Table)
                 If Table <> "NextSeqNumber" Then Assert.True(Lines.Any(Function(l) l.Contains(Id)), Table)
             Next
+            Assert.Contains("""Remark """"" & Id & """""""", File.ReadAllLines(Backup & "Remarks.csv"))
+            Assert.Contains(",""kept """"1"""" " & Id & """,""", File.ReadAllText(Backup & "FENROZAActivity.csv"))
             Assert.Contains("""G" & Id & """,""T"",""" & Tool & """,""A"",""" & Today.AddHours(13.5).ToString("MM/dd/yyyy HH:mm:ss") & """", File.ReadAllLines(Backup & "TagAssocHistory.csv"))
         End Using
     End Sub

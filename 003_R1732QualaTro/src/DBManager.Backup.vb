@@ -75,7 +75,8 @@ Partial Public Class DBManager
     End Sub
 
     ''' <summary>
-    ''' Writes Remarks.csv with one quoted RemarkText per line and no other columns.
+    ''' Writes Remarks.csv with one quoted RemarkText per line and no other columns; a quote in the
+    ''' text is doubled.
     ''' </summary>
     Public Sub CreateBakUpRemarks()
         Dim oFileInfo As New FileInfo("C:\FENROZABackup\Remarks.csv")
@@ -96,7 +97,7 @@ Partial Public Class DBManager
             Dim oDR As DataRow
             For Each oDR In oDS.Tables(0).Rows
                 With oSW
-                    .WriteLine(sQuote + oDR("RemarkText") + sQuote)
+                    .WriteLine(sQuote + oDR("RemarkText").ToString.Replace(sQuote, sQuote + sQuote) + sQuote)
                 End With
 
             Next

@@ -432,7 +432,7 @@ Partial Public Class DBManager
                 sLine += delim + r("FirstName") + delim + ","
                 sLine += delim + r("WorkGroup") + delim + ","
                 sLine += r("Disposition").ToString & ","
-                sLine += delim + r("Remarks") + delim + ","
+                sLine += delim + r("Remarks").ToString.Replace(delim, delim + delim) + delim + ","
                 sLine += delim + r("TagID") + delim + ","
                 sLine += r("Inspected").ToString & ","
                 sLine += r("Lanyard").ToString & ","
