@@ -622,7 +622,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub lstRemarks_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles lstRemarks.SelectedIndexChanged
-        ' Copies the picked remark into txtRemarks, replacing any existing text.
+        ' Copies the picked remark into txtRemarks, replacing any existing text. Refilling the list
+        ' clears the selection, which picks nothing.
+        If lstRemarks.SelectedItems.Count = 0 Then Exit Sub
         txtRemarks.Text = CStr(lstRemarks.SelectedItems(0))
         lstRemarks.Visible = False
     End Sub
